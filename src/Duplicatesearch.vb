@@ -23,7 +23,7 @@ Public Class Duplicatesearch
                     If menu1.eliminate.Checked Then
                         fread.postread()
                     End If
-                    dodupin1(1, commonequls, commonskips, debug, 0)
+                    dodupin1a(1, commonequls, commonskips, debug, 0)
 
                 Case 2 'check 2 gedcomfiles for duplicated individuals
                     dodupin2(1, 2, commonequls, commonskips, False, 3)
@@ -61,7 +61,7 @@ Public Class Duplicatesearch
                     skipchecks = False
                     menu1.eliminate.Checked = True
 
-                    dodupin1(0, commonequls, commonskips, debug, 0)
+                    dodupin1a(0, commonequls, commonskips, debug, 0)
 
                     gsets.dc(dsn).removeblanks()
                     ' The merged result moves from set 0 into slot 1 and is renumbered 1; slot 0

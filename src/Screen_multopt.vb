@@ -86,7 +86,7 @@ Public Class Screen_multopt
     End Sub
 #End Region
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
 
         ' SelectedIndex is -1 when no item is selected, and check marks are not read.
         conv_procopt = ListBox1.SelectedIndex
@@ -99,7 +99,7 @@ Public Class Screen_multopt
 
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
         f4closing = False
         stopprog(False)

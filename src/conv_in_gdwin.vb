@@ -164,13 +164,13 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
         ' grew by one record.
         insertgedcomrec(recsout, 2, -1, 1)
         recsout(2).level = 1
-        recsout(2).tag = commonconstandstrucs.gedtags.tag_ALIA
+        recsout(2).tag = commonconstandstrucs.gedtags.TALIA
         recsout(2).data = recsin(i).data
         j = j + 1
     End Sub
     Private Sub proc_witn(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As commonconstandstrucs.gedcomrec, ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = recsin(i).level
-        recsout(j).tag = commonconstandstrucs.gedtags.tag_WITN
+        recsout(j).tag = commonconstandstrucs.gedtags.TWITN
         recsout(j).data = recsin(i).data
         j = j + 1
     End Sub
@@ -178,7 +178,7 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
         recnochange(i, j, recsin, recsout)
         ' TYPE is written into slot j, right after the copied MARR record.
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.tag_TYPE
+        recsout(j).tag = commonconstandstrucs.gedtags.TTYPE
         recsout(j).data = "Civil"
         j = j + 1
     End Sub
@@ -188,10 +188,10 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
         ' The ORDI record becomes a level-1 MARR whose data stays empty. The ORDI data is not
         ' copied.
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.tag_MARR
+        recsout(j).tag = commonconstandstrucs.gedtags.TMARR
         j = j + 1
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.tag_TYPE
+        recsout(j).tag = commonconstandstrucs.gedtags.TTYPE
         recsout(j).data = "Religious"
         j = j + 1
     End Sub
@@ -204,8 +204,8 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
         Do While k <= recsin.GetUpperBound(0)
             Select Case recsin(k).tag
                 ' Subordinate records are matched by tag alone, whatever their level.
-                Case commonconstandstrucs.gedtags.tag_DATA, commonconstandstrucs.gedtags.tag_PAGE, _
-                    commonconstandstrucs.gedtags.tag_QUAY, commonconstandstrucs.gedtags.tag_ROLE
+                Case commonconstandstrucs.gedtags.TDATA, commonconstandstrucs.gedtags.TPAGE, _
+                    commonconstandstrucs.gedtags.TQUAY, commonconstandstrucs.gedtags.TROLE
                     recnochange(k, j, recsin, recsout)
                 Case Else
                     Exit Do

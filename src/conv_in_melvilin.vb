@@ -173,7 +173,7 @@ Module conv_in_melvilin
         Dim currentlevel As Integer = recsin(i).level
 
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.TFACT
+        recsout(j).tag = gedtags.TEVEN
         recsout(j).data = ""
         datavalue = recsin(i).data
         j = j + 1
@@ -203,14 +203,14 @@ Module conv_in_melvilin
         Dim datavalue As String
         Dim currentlevel As Integer = recsin(i).level
 
-        ' A filled EVEN becomes a FACT with an empty value, and its value moves to a NOTE one
+        ' A filled EVEN becomes an EVEN with an empty value, and its value moves to a NOTE one
         ' level down.
         If recsin(i).data = "" Then
             'lege events niet produceren
             recnochange(i, j, recsin, recsout)
         Else
             recsout(j).level = recsin(i).level
-            recsout(j).tag = gedtags.TFACT
+            recsout(j).tag = gedtags.TEVEN
             recsout(j).data = ""
             datavalue = recsin(i).data
             j = j + 1
@@ -239,7 +239,7 @@ Module conv_in_melvilin
         Dim currentlevel As Integer = recsin(i).level
 
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.TFACT
+        recsout(j).tag = gedtags.TEVEN
         recsout(j).data = ""
         datavalue = recsin(i).data
         j = j + 1

@@ -51,8 +51,6 @@ Module conv_in_progen
             ' insert records into recsin.
             Do While i <= recsin.GetUpperBound(0)
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
-                ' unknown tags sometimes get long names, to protect substring we put it to the max here
-                If recsin(i).tag = gedtags.unknowtag Then recsin(i).tag = gedtags.note
                 currentlevel = recsin(i).level
                 'get the right part for the current level, up till the first blank (does not matter for most code but for unknown tags there really is a blank between tag and actual data)
                 'For testing it might be handy to turn this off
@@ -109,7 +107,7 @@ Module conv_in_progen
                     ' The record just copied sits at j - 1, and only its tag is replaced.
                     Case "INDI _CREM"
                         recnochange(i, j, recsin, recsout)
-                        recsout(j - 1).tag = gedtags.crem
+                        recsout(j - 1).tag = gedtags.TCREM
 
                     Case "INDI _CREM SOUR", "INDI _CREM SOUR TITL", "INDI _CREM SOUR REFN", "INDI _CREM SOUR TEXT"
                         proc_sour(i, j, recsin, recsout)
@@ -134,15 +132,15 @@ Module conv_in_progen
 
                     Case "INDI NAME NICK"  ' alias is recorded as donic in gdl
                         recnochange(i, j, recsin, recsout)
-                        recsout(j - 1).tag = gedtags.alia
+                        recsout(j - 1).tag = gedtags.TALIA
 
                     Case "INDI NAME ALIA", "INDI NAME COMM"
                         recnochange(i, j, recsin, recsout)
-                        recsout(j - 1).tag = gedtags.alia
+                        recsout(j - 1).tag = gedtags.TALIA
 
                     Case "INDI CODE"
                         recnochange(i, j, recsin, recsout)
-                        recsout(j - 1).tag = gedtags.rfn
+                        recsout(j - 1).tag = gedtags.TRFN
 
                     Case "INDI SEX"
                         proc_indisex(i, j, recsin, recsout)
@@ -168,7 +166,7 @@ Module conv_in_progen
                     Case "FAM REGS"
                         ' The tag is changed in recsin itself, and recsin is ByRef, so the
                         ' caller's array also ends up with MARR.
-                        recsin(i).tag = gedtags.marr
+                        recsin(i).tag = gedtags.TMARR
                         recnochange(i, j, recsin, recsout)
 
                     Case "FAM REGS _WITN", "FAM REGS WITN"
@@ -225,7 +223,7 @@ Module conv_in_progen
                     ' with text 104 and ": ".
                     Case "FAM REFN", "FAM CODE"
                         recsout(j).level = 1
-                        recsout(j).tag = gedtags.note
+                        recsout(j).tag = gedtags.TNOTE
                         recsout(j).data = gedouttext(104) + ": " + recsin(i).data
                         j += 1
 
@@ -264,28 +262,28 @@ Module conv_in_progen
     Private Sub proc_indialia(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         insertgedcomrec(recsout, 2, -1, 1)
         recsout(2).level = 1
-        recsout(2).tag = gedtags.nick
+        recsout(2).tag = gedtags.TNICK
         recsout(2).data = recsin(i).data
         j += 1
     End Sub
     Private Sub proc_witn(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         ' _WITN and WITN both become WITN at the same level, with the data kept.
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.witn
+        recsout(j).tag = gedtags.TWITN
         recsout(j).data = recsin(i).data
         j += 1
     End Sub
     Private Sub proc_comm(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         ' COMM becomes NOTE at the same level, with the data kept.
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.note
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = recsin(i).data
         j += 1
     End Sub
 
     Private Sub proc_rfn(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.rfn
+        recsout(j).tag = gedtags.TRFN
         recsout(j).data = recsin(i).data
         j += 1
     End Sub
@@ -295,7 +293,7 @@ Module conv_in_progen
         ' Level 2 is fixed because the "FAM MARR" path puts MARR at level 1. The TYPE directly
         ' follows MARR, before MARR's own children.
         recsout(j).level = 2
-        recsout(j).tag = gedtags.type
+        recsout(j).tag = gedtags.TTYPE
         recsout(j).data = "Civil"
         j += 1
     End Sub
@@ -304,10 +302,10 @@ Module conv_in_progen
         ' by 1 EVEN plus 2 TYPE, and the following DATE, PLAC and SOUR children attach to the
         ' EVEN.
         recsout(j).level = 1
-        recsout(j).tag = gedtags.even
+        recsout(j).tag = gedtags.TEVEN
         j += 1
         recsout(j).level = 2
-        recsout(j).tag = gedtags.type
+        recsout(j).tag = gedtags.TTYPE
         recsout(j).data = "Religious"
         j += 1
     End Sub
@@ -315,10 +313,10 @@ Module conv_in_progen
     Private Sub proc_fam_liv(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         ' Same replacement as ORDI, with the type "Living together".
         recsout(j).level = 1
-        recsout(j).tag = gedtags.even
+        recsout(j).tag = gedtags.TEVEN
         j += 1
         recsout(j).level = 2
-        recsout(j).tag = gedtags.type
+        recsout(j).tag = gedtags.TTYPE
         recsout(j).data = "Living together"
         j += 1
     End Sub
@@ -334,7 +332,7 @@ Module conv_in_progen
                 ' Only these tags are absorbed into the source block. A deeper child with any
                 ' other tag ends the run and goes back to the main loop, which routes it by its
                 ' own path; that is why the TITL, REFN and TEXT paths are listed there too.
-                Case gedtags.evdt, gedtags.rfn, gedtags.text, gedtags.note
+                Case gedtags.TDATA, gedtags.TRFN, gedtags.TTEXT, gedtags.TNOTE
                 Case Else
                     Exit Do
             End Select
@@ -352,7 +350,7 @@ Module conv_in_progen
         ' Each PERI record that directly follows is folded into the copied TITL, e.g. TITL "A"
         ' then PERI "B" gives "A B". The loop bound keeps i + 1 within the array.
         Do While i < recsin.GetUpperBound(0)
-            If recsin(i + 1).tag <> gedtags.peri Then Exit Do
+            If recsin(i + 1).tag <> gedtags.TPERI Then Exit Do
             i += 1
             recsout(j - 1).data += " " + recsin(i).data
         Loop
@@ -363,7 +361,7 @@ Module conv_in_progen
         ' inserted slot. The CHR NICK record itself is not copied.
         insertgedcomrec(recsout, 2, -1, 1)
         recsout(2).level = 1
-        recsout(2).tag = gedtags.alia
+        recsout(2).tag = gedtags.TALIA
         recsout(2).data = recsin(i).data
         j += 1
     End Sub
@@ -372,7 +370,7 @@ Module conv_in_progen
         ' Written as a level-1 note at slot 2 in the form "(" + text 102 + ": )" + data.
         insertgedcomrec(recsout, 2, -1, 1)
         recsout(2).level = 1
-        recsout(2).tag = gedtags.note
+        recsout(2).tag = gedtags.TNOTE
         recsout(2).data = "(" + upfirst(gedouttext(102)) + ": )" + recsin(i).data
         j += 1
     End Sub
@@ -383,38 +381,38 @@ Module conv_in_progen
 
         ' find first occurrence of fone before ourselves, if any
         For k = j - 1 To 1 Step -1
-            If recsout(k).tag = gedtags.fone Then Exit For
+            If recsout(k).tag = gedtags.TPHON Then Exit For
         Next
 
         ' if none, find first occurrence coming afte ourselves, if any
         If k = 0 Then
-            ' When no FONE was found behind, the backward loop has ended with k = 0. When none
+            ' When no PHON was found behind, the backward loop has ended with k = 0. When none
             ' lies ahead either, this loop ends with k one past the upper bound, which the next
             ' test checks.
             For k = i + 1 To recsin.GetUpperBound(0)
-                If recsin(k).tag = gedtags.fone Then Exit For
+                If recsin(k).tag = gedtags.TPHON Then Exit For
             Next
             If k > recsin.GetUpperBound(0) Then
                 recsout(j).level = 1
-                recsout(j).tag = gedtags.note
+                recsout(j).tag = gedtags.TNOTE
                 recsout(j).data = upfirst(varinlitteral(gedouttext(103), recsin(i).data))
                 j += 1
             Else
-                ' A FONE still to come in the input gets the number as a level-1 note right after
+                ' A PHON still to come in the input gets the number as a level-1 note right after
                 ' it, so the main loop emits it when it reaches that point. Nothing is written
                 ' now, so j stays unchanged. The insert lies past i, so the current position stays
                 ' valid.
                 insertgedcomrec(recsin, k + 1, -1, 1)
                 recsin(k + 1).level = 1
-                recsin(k + 1).tag = gedtags.note
+                recsin(k + 1).tag = gedtags.TNOTE
                 recsin(k + 1).data = recsin(i).data
             End If
         Else
-            ' An earlier FONE in the output gets the number as a QUAY one level below it. Every
+            ' An earlier PHON in the output gets the number as a QUAY one level below it. Every
             ' output record after it moves up one slot, hence j += 1.
             insertgedcomrec(recsout, k + 1, -1, 1)
             recsout(k + 1).level = recsout(k).level + 1
-            recsout(k + 1).tag = gedtags.quay
+            recsout(k + 1).tag = gedtags.TQUAY
             recsout(k + 1).data = recsin(i).data
             j += 1
         End If
@@ -423,29 +421,29 @@ Module conv_in_progen
     Private Sub proc_indiaddr(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         Dim k As Integer = j - 1
         For k = j - 1 To 1 Step -1
-            If recsout(k).tag = gedtags.addr Then Exit For
+            If recsout(k).tag = gedtags.TADDR Then Exit For
         Next
         ' Same three-way placement as for PHON, but the address goes in as a NOTE under the
         ' nearest earlier ADDR.
         If k = 0 Then
             For k = i + 1 To recsin.GetUpperBound(0)
-                If recsin(k).tag = gedtags.addr Then Exit For
+                If recsin(k).tag = gedtags.TADDR Then Exit For
             Next
             If k > recsin.GetUpperBound(0) Then
                 recsout(j).level = 1
-                recsout(j).tag = gedtags.note
+                recsout(j).tag = gedtags.TNOTE
                 recsout(j).data = upfirst(varinlitteral(gedouttext(103), recsin(i).data))
                 j += 1
             Else
                 insertgedcomrec(recsin, k + 1, -1, 1)
                 recsin(k + 1).level = 1
-                recsin(k + 1).tag = gedtags.note
+                recsin(k + 1).tag = gedtags.TNOTE
                 recsin(k + 1).data = recsin(i).data
             End If
         Else
             insertgedcomrec(recsout, k + 1, -1, 1)
             recsout(k + 1).level = recsout(k).level + 1
-            recsout(k + 1).tag = gedtags.note
+            recsout(k + 1).tag = gedtags.TNOTE
             recsout(k + 1).data = recsin(i).data
             j += 1
         End If

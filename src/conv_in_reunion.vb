@@ -88,9 +88,9 @@ Friend Module conv_in_reunion
 
                 ' A STAT record directly after FAMC is skipped together with it, and neither goes
                 ' through the Select.
-                If recsin(i).tag = gedtags.GDCM_FAMC Then
+                If recsin(i).tag = gedtags.TFAMC Then
                     If i < recsin.GetUpperBound(0) Then
-                        If recsin(i + 1).tag = gedtags.GDCM_STAT Then
+                        If recsin(i + 1).tag = gedtags.TSTAT Then
                             i = i + 1
                         End If
                     End If
@@ -156,7 +156,7 @@ Friend Module conv_in_reunion
                         ' be retagged.
                         Case "FAM DIVF"
                             recnochange(i, j, recsin, recsout)
-                            recsout(j - 1).tag = gedtags.GDCM_DIV
+                            recsout(j - 1).tag = gedtags.TDIV
 
                             'SOURCE
 
@@ -164,28 +164,28 @@ Friend Module conv_in_reunion
                              "SOUR PERI",
                              "SOUR EDTN"
                             recnochange(i, j, recsin, recsout)
-                            recsout(j - 1).tag = gedtags.GDCM_TITL
+                            recsout(j - 1).tag = gedtags.TTITL
 
                         Case "SOUR URL"
-                            ' The URL moves to a CAUS record with a prefix, so "abc" becomes "URL:
+                            ' The URL moves to a NOTE record with a prefix, so "abc" becomes "URL:
                             ' abc".
                             recnochange(i, j, recsin, recsout)
-                            recsout(j - 1).tag = gedtags.GDCM_CAUS
+                            recsout(j - 1).tag = gedtags.TNOTE
                             recsout(j - 1).data = "URL:  " & recsout(j - 1).data
 
                         Case "SOUR REPO",
                              "SOUR LOCA"
                             recnochange(i, j, recsin, recsout)
-                            recsout(j - 1).tag = gedtags.GDCM_TEMP
+                            recsout(j - 1).tag = gedtags.TTEMP
 
                         Case "SOUR REGI"
                             recnochange(i, j, recsin, recsout)
-                            recsout(j - 1).tag = gedtags.GDCM_TEMP
+                            recsout(j - 1).tag = gedtags.TTEMP
 
                         ' This record is written here directly, so j is advanced here as well.
                         Case "SOUR REPO MEDI"
                             recsout(j).level = recsin(i).level
-                            recsout(j).tag = gedtags.GDCM_CAUS
+                            recsout(j).tag = gedtags.TNOTE
                             recsout(j).data = "Opslagmedium: " & recsin(i).data
                             j += 1
 
@@ -221,7 +221,7 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' Copies a RESI with every deeper record, then adds a level-2 CAUS right after the RESI that
+    ''' Copies a RESI with every deeper record, then adds a level-2 NOTE right after the RESI that
     ''' repeats the RESI data.
     ''' </summary>
     Private Sub indiresi(ByRef i As Integer,
@@ -242,7 +242,7 @@ Friend Module conv_in_reunion
 
         insertgedcomrec(recsout, savej + 1, , 1)
         recsout(savej + 1).level = 2
-        recsout(savej + 1).tag = gedtags.GDCM_CAUS
+        recsout(savej + 1).tag = gedtags.TNOTE
         recsout(savej + 1).data = recsout(savej).data
 
         ' Steps back so the main loop's increment lands on the first record after the residence.
@@ -251,7 +251,7 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' Turns a parent relation into a RELA record; "natural" writes nothing, and a relation in the
+    ''' Turns a parent relation into a PEDI record; "natural" writes nothing, and a relation in the
     ''' last position is dropped.
     ''' </summary>
     Private Sub procmfrel(ByRef i As Integer,
@@ -266,20 +266,20 @@ Friend Module conv_in_reunion
 
             Case Else
                 If i < recsin.GetUpperBound(0) Then
-                    ' When the next record has the same value, ignoring case, one unprefixed RELA
+                    ' When the next record has the same value, ignoring case, one unprefixed PEDI
                     ' is written from it and it is skipped.
                     If recsin(i + 1).data.ToLower = recsin(i).data.ToLower Then
                         i = i + 1
                         recsout(j).level = recsin(i).level
-                        recsout(j).tag = gedtags.GDCM_TAG_EXT_RELA
+                        recsout(j).tag = gedtags.TPEDI
                         recsout(j).data = recsin(i).data
                         j = j + 1
                     Else
                         recsout(j).level = recsin(i).level
-                        recsout(j).tag = gedtags.GDCM_TAG_EXT_RELA
-                        ' Otherwise the value is marked "(M) " for a MOTH tag and "(F) " for any
+                        recsout(j).tag = gedtags.TPEDI
+                        ' Otherwise the value is marked "(M) " for a _MREL tag and "(F) " for any
                         ' other tag.
-                        If recsin(i).tag = gedtags.GDCM_MOTH Then
+                        If recsin(i).tag = gedtags.T_MREL Then
                             recsout(j).data = "(M) " & recsin(i).data
                         Else
                             recsout(j).data = "(F) " & recsin(i).data
@@ -294,7 +294,7 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' Builds an ADDR, ADR1, CONT chain at j, j + 1 and j + 2 and folds every deeper record into
+    ''' Builds a RESI, ADDR, CONT chain at j, j + 1 and j + 2 and folds every deeper record into
     ''' the CONT data.
     ''' </summary>
     Sub procindiaddr(ByRef i As Integer,
@@ -303,15 +303,15 @@ Friend Module conv_in_reunion
                        ByRef recsout() As gedcomrec)
 
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.GDCM_ADDR
+        recsout(j).tag = gedtags.TRESI
         recsout(j).data = ""
 
         recsout(j + 1).level = recsin(i).level + 1
-        recsout(j + 1).tag = gedtags.GDCM_ADR1
+        recsout(j + 1).tag = gedtags.TADDR
         recsout(j + 1).data = ""
 
         recsout(j + 2).level = recsin(i).level + 2
-        recsout(j + 2).tag = gedtags.GDCM_CONT
+        recsout(j + 2).tag = gedtags.TCONT
         recsout(j + 2).data = ""
 
         While (i + 1) <= recsin.GetUpperBound(0)
@@ -333,8 +333,8 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' A medical record becomes a level-1 FACT with a level-2 TYPE from gedouttext(151) and a
-    ''' level-2 CAUS holding the text, whatever the input level.
+    ''' A medical record becomes a level-1 EVEN with a level-2 TYPE from gedouttext(151) and a
+    ''' level-2 NOTE holding the text, whatever the input level.
     ''' </summary>
     Sub procmedical(ByRef i As Integer,
                        ByRef j As Integer,
@@ -342,15 +342,15 @@ Friend Module conv_in_reunion
                        ByRef recsout() As gedcomrec)
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.GDCM_FACT
+        recsout(j).tag = gedtags.TEVEN
         recsout(j).data = ""
 
         recsout(j + 1).level = 2
-        recsout(j + 1).tag = gedtags.GDCM_TYPE
+        recsout(j + 1).tag = gedtags.TTYPE
         recsout(j + 1).data = gedouttext(151)
 
         recsout(j + 2).level = 2
-        recsout(j + 2).tag = gedtags.GDCM_CAUS
+        recsout(j + 2).tag = gedtags.TNOTE
         recsout(j + 2).data = recsin(i).data
 
         j = j + 3
@@ -396,22 +396,22 @@ Friend Module conv_in_reunion
 
             Select Case recsin(i).tag
 
-                Case gedtags.GDCM_CAUS, gedtags.GDCM_REFN
+                Case gedtags.TNOTE, gedtags.TREFN
                     recnochange(i, j, recsin, recsout)
                     i = i + 1
 
-                Case gedtags.GDCM_CONT
+                Case gedtags.TCONT
                     recnochange(i, j, recsin, recsout)
                     ' CONT lines take the tag of the note record.
                     recsout(j - 1).tag = recsin(nadres).tag
                     i = i + 1
 
-                Case gedtags.GDCM_CONC
+                Case gedtags.TCONC
                     ' CONC text is joined onto the last written output record.
                     recsout(j - 1).data &= recsin(i).data
                     i = i + 1
 
-                Case gedtags.GDCM_SOUR
+                Case gedtags.TSOUR
                     If recsin(i).data = "" Then
                         ' An empty SOUR gets an id from the note name and the index, so i = 40
                         ' gives "@N1NOTESOURCE40@".
@@ -471,7 +471,7 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' A title prefix or suffix becomes a FACT, TYPE, CAUS group placed at output positions 2 to 4
+    ''' A title prefix or suffix becomes an EVEN, TYPE, NOTE group placed at output positions 2 to 4
     ''' rather than at j.
     ''' </summary>
     Private Sub procnspfx(ByRef i As Integer,
@@ -484,18 +484,18 @@ Friend Module conv_in_reunion
         j = j + 3
 
         recsout(2).level = 1
-        recsout(2).tag = gedtags.GDCM_FACT
+        recsout(2).tag = gedtags.TEVEN
         recsout(2).data = ""
         recsout(3).level = 2
-        recsout(3).tag = gedtags.GDCM_TYPE
+        recsout(3).tag = gedtags.TTYPE
         ' NPFX gives "Titel voor de naam", and any other tag gives "Titel achter de naam".
-        If recsin(i).tag = gedtags.GDCM_National_Title_Prefix Then
+        If recsin(i).tag = gedtags.TNPFX Then
             recsout(3).data = "Titel voor de naam"
         Else
             recsout(3).data = "Titel achter de naam"
         End If
         recsout(4).level = 2
-        recsout(4).tag = gedtags.GDCM_CAUS
+        recsout(4).tag = gedtags.TNOTE
         recsout(4).data = recsin(i).data
 
     End Sub
@@ -512,7 +512,7 @@ Friend Module conv_in_reunion
 
         ' Walks back from the last written record to the nearest NAME, so an earlier NAME must be
         ' in the output.
-        While recsout(namestart).tag <> gedtags.GDCM_NAME
+        While recsout(namestart).tag <> gedtags.TNAME
             namestart -= 1
         End While
 
@@ -535,32 +535,32 @@ Friend Module conv_in_reunion
 
         'eerst de [bron en] het adres naar 2 verhogen
         Dim x As Integer = i + 1
-        ' CORP and CAUS records below the fact are raised to level 2.
+        ' CORP and NOTE records below the fact are raised to level 2.
         While x <= recsin.GetUpperBound(0) And recsin(x).level > 1
-            If recsin(x).tag = gedtags.GDCM_CORP Then
+            If recsin(x).tag = gedtags.TCORP Then
                 recsin(x).level = 2
             End If
-            If recsin(x).tag = gedtags.GDCM_CAUS Then
+            If recsin(x).tag = gedtags.TNOTE Then
                 recsin(x).level = 2
             End If
             x = x + 1
         End While
 
-        If recsin(i).tag <> gedtags.GDCM_OCCU Then
+        If recsin(i).tag <> gedtags.TOCCU Then
             recnochange(i, j, recsin, recsout)
         Else
             'verander het in een facts die ingelezen moet worden en voeg de NOTE toe
             recsin(i).level = 1
-            recsin(i).tag = gedtags.GDCM_FACT
+            recsin(i).tag = gedtags.TEVEN
             ' The record after the OCCU is overwritten by the TYPE line, and a NOTE with the
-            ' occupation is inserted after it; "1 OCCU Baker" becomes "1 FACT", "2 TYPE
+            ' occupation is inserted after it; "1 OCCU Baker" becomes "1 EVEN", "2 TYPE
             ' Opleiding", "2 NOTE Baker".
             fillrec("2 TYPE Opleiding", recsin(i + 1))
             insertgedcomrec(recsin, i + 2, , 1)
             fillrec("2 NOTE " & recsin(i).data, recsin(i + 2))
             recsin(i).data = ""
-            ' Steps back so the main loop reads the rewritten FACT next, which then falls through
-            ' to the default copy.
+            ' Steps back so the main loop reads the rewritten EVEN next, which procindioccu (Case
+            ' "INDI EVEN") then copies unchanged.
             i = i - 1
 
         End If

@@ -101,9 +101,9 @@ Module conv_out_kstableau
                         marfound = True
                         If typset = 0 Then typset = -j
                         recsout(j).level = 1
-                        recsout(j).tag = gedtags.FAMILY_EVENT
+                        recsout(j).tag = gedtags.TMARR
                         recsout(j + 1).level = 2
-                        recsout(j + 1).tag = gedtags.EVENT_TYPE
+                        recsout(j + 1).tag = gedtags.TTYPE
                     Case "FAM"
                         ' Each new level-0 record first flushes the individual or family still
                         ' open, so its pending notes and missing events are written in the right
@@ -203,7 +203,7 @@ Module conv_out_kstableau
     Private Sub proc_alia(ByRef fsname As String, ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.ALIAS_RECORD
+        recsout(j).tag = gedtags.TALIA
         recsout(j).data = recsin(i).data
         j += 1
     End Sub
@@ -248,9 +248,9 @@ Module conv_out_kstableau
                         Case 1
                             If numfamnotes <= 0 Then Exit Select
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.FAMILY_EVENT
+                            recsout(j).tag = gedtags.TMARR
                             recsout(j + 1).level = 2
-                            recsout(j + 1).tag = gedtags.EVENT_TYPE
+                            recsout(j + 1).tag = gedtags.TTYPE
                             recsout(j + 1).data = "Unknown"
                             j += 2
 
@@ -260,9 +260,9 @@ Module conv_out_kstableau
                             Next
                         Case 2
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.FAMILY_EVENT
+                            recsout(j).tag = gedtags.TMARR
                             recsout(j + 1).level = 2
-                            recsout(j + 1).tag = gedtags.EVENT_TYPE
+                            recsout(j + 1).tag = gedtags.TTYPE
                             recsout(j + 1).data = "Civil"
                             j += 2
 
@@ -274,9 +274,9 @@ Module conv_out_kstableau
                             Next
                         Case 3
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.FAMILY_EVENT
+                            recsout(j).tag = gedtags.TMARR
                             recsout(j + 1).level = 2
-                            recsout(j + 1).tag = gedtags.EVENT_TYPE
+                            recsout(j + 1).tag = gedtags.TTYPE
                             recsout(j + 1).data = "Unknown"
                             j += 2
 
@@ -295,9 +295,9 @@ Module conv_out_kstableau
                 Case Else
 
                     recsout(j).level = 1
-                    recsout(j).tag = gedtags.FAMILY_EVENT
+                    recsout(j).tag = gedtags.TMARR
                     recsout(j + 1).level = 2
-                    recsout(j + 1).tag = gedtags.EVENT_TYPE
+                    recsout(j + 1).tag = gedtags.TTYPE
                     recsout(j + 1).data = marrtype
                     j += 2
 
@@ -327,7 +327,7 @@ Module conv_out_kstableau
 
                             j += 1
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.FAMILY_EVENT
+                            recsout(j).tag = gedtags.TMARR
 
                             j += 1
 
@@ -342,11 +342,11 @@ Module conv_out_kstableau
                     ' The TYPE is "Civil" when the family gave no type value.
                     If marrtype = "" Then
                         recsout(j2 + 1).level = 2
-                        recsout(j2 + 1).tag = gedtags.EVENT_TYPE
+                        recsout(j2 + 1).tag = gedtags.TTYPE
                         recsout(j2 + 1).data = "Civil"
                     Else
                         recsout(j2 + 1).level = 2
-                        recsout(j2 + 1).tag = gedtags.EVENT_TYPE
+                        recsout(j2 + 1).tag = gedtags.TTYPE
                         recsout(j2 + 1).data = marrtype
                     End If
 
@@ -408,7 +408,7 @@ Module conv_out_kstableau
             Next
 
             For i2 = b To recsout.GetUpperBound(0)
-                If recsout(i2).tag = gedtags.FAMILY_EVENT Then
+                If recsout(i2).tag = gedtags.TMARR Then
                     alternfamcountr += 1
                     ' Only two family events fit (indices 1 and 2). The date, place and type of
                     ' each are taken from its level-2 lines up to the next level-1 line.
@@ -454,20 +454,20 @@ Module conv_out_kstableau
                                 ' that already contains ABT is left as it is.
                                 If InStr(husbandmotherdate(alt2), "ABT") = 0 Then husbandmotherdate(alt2) = "ABT " & husbandmotherdate(alt2)
                                 recsout(alternfamsover(alt1) + 1).level = 2
-                                recsout(alternfamsover(alt1) + 1).tag = gedtags.EVENT_DATE
+                                recsout(alternfamsover(alt1) + 1).tag = gedtags.TDATE
                                 recsout(alternfamsover(alt1) + 1).data = husbandmotherdate(alt2)
                                 recsout(alternfamsover(alt1) + 2).level = 2
-                                recsout(alternfamsover(alt1) + 2).tag = gedtags.EVENT_NOTE
+                                recsout(alternfamsover(alt1) + 2).tag = gedtags.TNOTE
                                 recsout(alternfamsover(alt1) + 2).data = gedouttext(57)
                                 Exit For
                             ElseIf husbandmotherplace(alt2) Is Nothing = False Then
                                 insertgedcomrec(recsout, alternfamsover(alt1) + 1, -1, 2)
                                 j += 2
                                 recsout(alternfamsover(alt1) + 1).level = 2
-                                recsout(alternfamsover(alt1) + 1).tag = gedtags.EVENT_PLACE
+                                recsout(alternfamsover(alt1) + 1).tag = gedtags.TPLAC
                                 recsout(alternfamsover(alt1) + 1).data = husbandmotherplace(alt2)
                                 recsout(alternfamsover(alt1) + 2).level = 2
-                                recsout(alternfamsover(alt1) + 2).tag = gedtags.EVENT_NOTE
+                                recsout(alternfamsover(alt1) + 2).tag = gedtags.TNOTE
                                 recsout(alternfamsover(alt1) + 2).data = gedouttext(58)
                                 Exit For
 
@@ -477,7 +477,7 @@ Module conv_out_kstableau
 
                                 j += 1
                                 recsout(alternfamsover(alt2) + 1).level = 2
-                                recsout(alternfamsover(alt2) + 1).tag = gedtags.EVENT_PLACE
+                                recsout(alternfamsover(alt2) + 1).tag = gedtags.TPLAC
                                 recsout(alternfamsover(alt2) + 1).data = gedouttext(84)
 
                                 insertgedcomrec(recsout, alternfamsover(alt1) + 1, -1, 1)
@@ -485,7 +485,7 @@ Module conv_out_kstableau
                                 j += 1
 
                                 recsout(alternfamsover(alt1) + 1).level = 2
-                                recsout(alternfamsover(alt1) + 1).tag = gedtags.EVENT_PLACE
+                                recsout(alternfamsover(alt1) + 1).tag = gedtags.TPLAC
                                 recsout(alternfamsover(alt1) + 1).data = gedouttext(84)
 
                                 Exit For
@@ -503,7 +503,7 @@ Module conv_out_kstableau
                     j += 1
 
                     recsout(alternfamsover(1) + 1).level = 2
-                    recsout(alternfamsover(1) + 1).tag = gedtags.EVENT_PLACE
+                    recsout(alternfamsover(1) + 1).tag = gedtags.TPLAC
                     recsout(alternfamsover(1) + 1).data = gedouttext(84)
 
                 End If
@@ -526,12 +526,12 @@ Module conv_out_kstableau
         'BIRT record first
         If birtfound = False Then
             recsout(j).level = 1
-            recsout(j).tag = gedtags.BIRTH_EVENT
+            recsout(j).tag = gedtags.TBIRT
             If numbirtnotes > 0 Then
                 insertgedcomrec(recsout, j + 1, -1, birtnotes.GetUpperBound(0))
                 For nn = 1 To numbirtnotes
                     recsout(j + nn).level = 2
-                    recsout(j + nn).tag = gedtags.EVENT_NOTE
+                    recsout(j + nn).tag = gedtags.TNOTE
                     recsout(j + nn).data = birtnotes(nn).data
                 Next
             End If
@@ -555,7 +555,7 @@ Module conv_out_kstableau
             insertgedcomrec(recsout, mypat, -1, numbirtnotes)
             For nn = 1 To numbirtnotes
                 recsout(mypat + nn - 1).level = 2
-                recsout(mypat + nn - 1).tag = gedtags.EVENT_NOTE
+                recsout(mypat + nn - 1).tag = gedtags.TNOTE
                 recsout(mypat + nn - 1).data = birtnotes(nn).data
             Next
             ' j moves by the number of inserted notes, because everything after the insertion
@@ -569,11 +569,11 @@ Module conv_out_kstableau
             ' No death event is made up for an individual without death notes.
             If numdeatnotes > 0 Then
                 recsout(j).level = 1
-                recsout(j).tag = gedtags.DEATH_EVENT
+                recsout(j).tag = gedtags.TDEAT
                 insertgedcomrec(recsout, j + 1, -1, deatnotes.GetUpperBound(0))
                 For nn = 1 To numdeatnotes
                     recsout(j + nn).level = 2
-                    recsout(j + nn).tag = gedtags.EVENT_NOTE
+                    recsout(j + nn).tag = gedtags.TNOTE
                     recsout(j + nn).data = deatnotes(nn).data
                 Next
                 j += 1 + numdeatnotes
@@ -597,7 +597,7 @@ Module conv_out_kstableau
                 insertgedcomrec(recsout, j3, -1, numdeatnotes)
                 For nn = 1 To numdeatnotes
                     recsout(j3 + nn - 1).level = 2
-                    recsout(j3 + nn - 1).tag = gedtags.EVENT_NOTE
+                    recsout(j3 + nn - 1).tag = gedtags.TNOTE
                     recsout(j3 + nn - 1).data = deatnotes(nn).data
                 Next
                 j += numdeatnotes
@@ -612,7 +612,7 @@ Module conv_out_kstableau
 
         Dim ij As Integer
         ij = j - 1
-        Do Until recsout(ij).level = 0 Or recsout(ij).tag = gedtags.INDI_CHR
+        Do Until recsout(ij).level = 0 Or recsout(ij).tag = gedtags.TCHR
             ij -= 1
         Loop
 
@@ -652,8 +652,8 @@ Module conv_out_kstableau
         t += 1
 
         Do Until t > recsin.GetUpperBound(0) OrElse recsin(t).level = 0
-            If recsin(t).tag = gedtags.MARRIAGE_LICENCE Then margrsam = True
-            If (recsin(t).tag = gedtags.EVENT_DETAIL) Then margrkircl = True
+            If recsin(t).tag = gedtags.TMARL Then margrsam = True
+            If (recsin(t).tag = gedtags.TMARB) Then margrkircl = True
 
             If ((Mid([Enum].GetName(GetType(gedtags), recsin(t).tag), 2) & " " & recsin(t).data).ToUpper = "TYPE REGISTERED") Then margrreg = True
             If ((Mid([Enum].GetName(GetType(gedtags), recsin(t).tag), 2) & " " & recsin(t).data).ToUpper = "TYPE RELIGIOUS") Then margrrel = True
@@ -792,18 +792,18 @@ Module conv_out_kstableau
             Case 1
 
                 recsout(j).level = 1
-                recsout(j).tag = gedtags.MARRIAGE_LICENCE
+                recsout(j).tag = gedtags.TMARL
                 j += 1
                 i += 1
 
 
                 Do Until i > recsin.GetUpperBound(0) OrElse recsin(i).level < 2
 
-                    If Not recsin(i).tag = gedtags.EVENT_NOTE Then
+                    If Not recsin(i).tag = gedtags.TNOTE Then
 
-                        If recsin(i).tag = gedtags.EVENT_DETAIL Then
+                        If recsin(i).tag = gedtags.TMARB Then
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.MARRIAGE_LICENCE
+                            recsout(j).tag = gedtags.TMARL
                             j += 1
                         Else
 
@@ -827,7 +827,7 @@ Module conv_out_kstableau
 
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 2
-                famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                famnotes(numfamnotes).tag = gedtags.TNOTE
                 famnotes(numfamnotes).data = (fammartext)
 
                 ' Mid(..., 2) drops the leading vbCr. The text up to the next vbCr becomes one
@@ -839,14 +839,14 @@ Module conv_out_kstableau
                     numfamnotes += 1
                     If InStr(fammardetajl, vbCr) > 0 Then
                         famnotes(numfamnotes).level = 2
-                        famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                        famnotes(numfamnotes).tag = gedtags.TNOTE
                         famnotes(numfamnotes).data = "(" & fammarbout & ") " & Left(fammardetajl, InStr(fammardetajl, vbCr) - 1)
                         fammardetajl = Mid(fammardetajl, InStr(fammardetajl, vbCr))
 
                     Else
 
                         famnotes(numfamnotes).level = 2
-                        famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                        famnotes(numfamnotes).tag = gedtags.TNOTE
                         famnotes(numfamnotes).data = ("(" & fammarbout & ") " & fammardetajl)
 
                         fammardetajl = "" 'to cause exit
@@ -865,7 +865,7 @@ Module conv_out_kstableau
                     'marriage event saved as one note in marriage event
                     numfamnotes += 1
                     famnotes(numfamnotes).level = 2
-                    famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                    famnotes(numfamnotes).tag = gedtags.TNOTE
                     famnotes(numfamnotes).data = (fammartext)
 
                     Do While Len(fammardetajl) > 0
@@ -874,14 +874,14 @@ Module conv_out_kstableau
                         numfamnotes += 1
                         If InStr(fammardetajl, vbCr) > 0 Then
                             famnotes(numfamnotes).level = 2
-                            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                            famnotes(numfamnotes).tag = gedtags.TNOTE
                             famnotes(numfamnotes).data = "(" & fammarbout & ") " & Left(fammardetajl, InStr(fammardetajl, vbCr) - 1)
                             fammardetajl = Mid(fammardetajl, InStr(fammardetajl, vbCr))
 
                         Else
 
                             famnotes(numfamnotes).level = 2
-                            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+                            famnotes(numfamnotes).tag = gedtags.TNOTE
                             famnotes(numfamnotes).data = ("(" & fammarbout & ") " & fammardetajl)
 
                             fammardetajl = "" ' to cause exit
@@ -893,17 +893,17 @@ Module conv_out_kstableau
                 Else
 
                     recsout(j).level = 1
-                    recsout(j).tag = gedtags.MARRIAGE_LICENCE
+                    recsout(j).tag = gedtags.TMARL
                     j += 1
                     i += 1
 
 
                     Do Until i > recsin.GetUpperBound(0) OrElse recsin(i).level < 2
-                        If Not recsin(i).tag = gedtags.EVENT_NOTE Then
+                        If Not recsin(i).tag = gedtags.TNOTE Then
 
-                            If recsin(i).tag = gedtags.EVENT_DETAIL Then
+                            If recsin(i).tag = gedtags.TMARB Then
                                 recsout(j).level = 1
-                                recsout(j).tag = gedtags.MARRIAGE_LICENCE
+                                recsout(j).tag = gedtags.TMARL
                                 j += 1
 
                             Else
@@ -957,7 +957,7 @@ Module conv_out_kstableau
     Private Sub proc_chr(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.INDI_CHR
+        recsout(j).tag = gedtags.TCHR
 
 
         j += 1
@@ -967,7 +967,7 @@ Module conv_out_kstableau
 
         numbirtnotes += 1
         birtnotes(numbirtnotes).level = 2
-        birtnotes(numbirtnotes).tag = gedtags.EVENT_NOTE
+        birtnotes(numbirtnotes).tag = gedtags.TNOTE
 
         birtnotes(numbirtnotes).data = ("(" & upfirst(gedouttext(7)) & ") " & recsin(i).data)
 
@@ -975,13 +975,13 @@ Module conv_out_kstableau
         ' continuations, and NOTE_TEXT lines are copied as they are.
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
-                birtnotes(numbirtnotes).tag = gedtags.NOTE_TEXT
+                birtnotes(numbirtnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes) = recsin(i)
 
@@ -998,19 +998,19 @@ Module conv_out_kstableau
 
         numbirtnotes += 1
         birtnotes(numbirtnotes).level = 2
-        birtnotes(numbirtnotes).tag = gedtags.EVENT_NOTE
+        birtnotes(numbirtnotes).tag = gedtags.TNOTE
 
         birtnotes(numbirtnotes).data = ("(" & upfirst(gedouttext(98)) & ") " & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
-                birtnotes(numbirtnotes).tag = gedtags.NOTE_TEXT
+                birtnotes(numbirtnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes) = recsin(i)
 
@@ -1027,19 +1027,19 @@ Module conv_out_kstableau
 
         numdeatnotes += 1
         deatnotes(numdeatnotes).level = 2
-        deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+        deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
         deatnotes(numdeatnotes).data = ("(" & upfirst(gedouttext(99)) & ") " & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
-                deatnotes(numdeatnotes).tag = gedtags.NOTE_TEXT
+                deatnotes(numdeatnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes) = recsin(i)
 
@@ -1054,19 +1054,19 @@ Module conv_out_kstableau
 
         numdeatnotes += 1
         deatnotes(numdeatnotes).level = 2
-        deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+        deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
         deatnotes(numdeatnotes).data = ("(" & upfirst(gedouttext(101)) & ") " & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
-                deatnotes(numdeatnotes).tag = gedtags.NOTE_TEXT
+                deatnotes(numdeatnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes) = recsin(i)
 
@@ -1081,19 +1081,19 @@ Module conv_out_kstableau
 
         numdeatnotes += 1
         deatnotes(numdeatnotes).level = 2
-        deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+        deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
         deatnotes(numdeatnotes).data = ("(" & upfirst(gedouttext(100)) & ") " & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
-                deatnotes(numdeatnotes).tag = gedtags.NOTE_TEXT
+                deatnotes(numdeatnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes) = recsin(i)
 
@@ -1136,19 +1136,19 @@ Module conv_out_kstableau
 
         numfamnotes += 1
         famnotes(numfamnotes).level = 2
-        famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+        famnotes(numfamnotes).tag = gedtags.TNOTE
 
         famnotes(numfamnotes).data = (recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 3
                 famnotes(numfamnotes).data = (recsin(i).data)
-                famnotes(numfamnotes).tag = gedtags.NOTE_TEXT
+                famnotes(numfamnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
 
@@ -1164,19 +1164,19 @@ Module conv_out_kstableau
 
         numdeatnotes += 1
         deatnotes(numdeatnotes).level = 2
-        deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+        deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
         deatnotes(numdeatnotes).data = ("(" & upfirst(gedouttext(101)) & ") " & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
-                deatnotes(numdeatnotes).tag = gedtags.NOTE_TEXT
+                deatnotes(numdeatnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes) = recsin(i)
 
@@ -1203,21 +1203,21 @@ Module conv_out_kstableau
 
             Select Case recsin(i + jind).tag
 
-                Case gedtags.EVENT_NOTE
+                Case gedtags.TNOTE
                     recsout(j).level = 2
-                    recsout(j).tag = gedtags.EVENT_NOTE
+                    recsout(j).tag = gedtags.TNOTE
                     recsout(j).data = ("(" & upfirst(gedouttext(104)) & ") " & recsin(i + jind).data)
                     j += 1
 
                     Do While i < recsin.GetUpperBound(0)
                         jind += 1
-                        If recsin(i + jind).tag = gedtags.EVENT_NOTE Then
+                        If recsin(i + jind).tag = gedtags.TNOTE Then
                             recsout(j).level = 3
 
                             recsout(j).data = (recsin(i + jind).data)
-                            recsout(j).tag = gedtags.NOTE_TEXT
+                            recsout(j).tag = gedtags.TCONT
                             j += 1
-                        ElseIf recsin(i + jind).tag = gedtags.NOTE_TEXT Then
+                        ElseIf recsin(i + jind).tag = gedtags.TCONT Then
                             recsout(j) = recsin(i + jind)
 
                             j += 1
@@ -1227,7 +1227,7 @@ Module conv_out_kstableau
                         End If
                     Loop
 
-                Case gedtags.NAME, gedtags.SURNAME
+                Case gedtags.TNAME, gedtags.TSURN
                     Try
 
 
@@ -1261,19 +1261,19 @@ Module conv_out_kstableau
 
         numfamnotes += 1
         famnotes(numfamnotes).level = 2
-        famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+        famnotes(numfamnotes).tag = gedtags.TNOTE
 
         famnotes(numfamnotes).data = ("(" & upfirst(gedouttext(107)) & ")" & recsin(i).data)
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 3
                 famnotes(numfamnotes).data = (recsin(i).data)
-                famnotes(numfamnotes).tag = gedtags.NOTE_TEXT
+                famnotes(numfamnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
 
@@ -1289,9 +1289,9 @@ Module conv_out_kstableau
 
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.INDIVIDUAL_EVENT_DETAIL
+        recsout(j).tag = gedtags.TEVEN
         recsout(j + 1).level = 2
-        recsout(j + 1).tag = gedtags.EVENT_TYPE
+        recsout(j + 1).tag = gedtags.TTYPE
         recsout(j + 1).data = upfirst(gedouttext(113))
         j += 2
 
@@ -1299,7 +1299,7 @@ Module conv_out_kstableau
     Private Sub proc_indiadoptype(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
         recsout(j).level = 2
-        recsout(j).tag = gedtags.EVENT_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = upfirst(gedouttext(114)) & ": " & recsin(i).data
 
         j += 1
@@ -1308,7 +1308,7 @@ Module conv_out_kstableau
     Private Sub proc_indiadopplac(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
         recsout(j).level = 2
-        recsout(j).tag = gedtags.EVENT_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = upfirst(gedouttext(42)) & ": " & recsin(i).data
 
         j += 1
@@ -1318,7 +1318,7 @@ Module conv_out_kstableau
     Private Sub proc_indifamcnotepedi(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.EVENT_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = "(" & upfirst(gedouttext(55)) & ") " & recsin(i).data
         j += 1
 
@@ -1344,7 +1344,7 @@ Module conv_out_kstableau
         End If
 
         recsout(j).level = 1
-        recsout(j).tag = gedtags.EVENT_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(56)), namex) & ") " & recsin(i).data
 
         j += 1
@@ -1358,7 +1358,7 @@ Module conv_out_kstableau
         Dim ref As Integer
 
         ref = i
-        Do Until recsin(ref).tag = gedtags.CHILD
+        Do Until recsin(ref).tag = gedtags.TCHIL
             ref -= 1
         Loop
         ref = CInt(Val(recsin(ref).data))
@@ -1367,13 +1367,13 @@ Module conv_out_kstableau
         ' is. Otherwise it is prefixed with a label holding the child's name and birth date.
         If InStr(recsin(i).data, unslash(gsets.dc(dsn).pers(ref).name)) > 0 Then
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = recsin(i).data
         Else
 
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = "(" & varinlitteral(varinlitteral(upfirst(gedouttext(112)), gsets.dc(dsn).pers(ref).name), gsets.dc(dsn).pers(ref).birtdate) & ") " & recsin(i).data
         End If
@@ -1382,13 +1382,13 @@ Module conv_out_kstableau
         Do While i < recsin.GetUpperBound(0)
 
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 3
                 famnotes(numfamnotes).data = (recsin(i).data)
-                famnotes(numfamnotes).tag = gedtags.NOTE_TEXT
+                famnotes(numfamnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
 
@@ -1405,20 +1405,20 @@ Module conv_out_kstableau
 
 
         ref = i
-        Do Until recsin(ref).tag = gedtags.FAMILY_HUSB_REFERENCE
+        Do Until recsin(ref).tag = gedtags.THUSB
             ref -= 1
         Loop
         ref = CInt(Val(recsin(ref).data))
         numfamnotes += 1
         If InStr(recsin(i).data, unslash(gsets.dc(dsn).pers(ref).name)) > 0 Then
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = recsin(i).data
         Else
 
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = "(" & varinlitteral(varinlitteral(upfirst(gedouttext(111)), gsets.dc(dsn).pers(ref).name), gsets.dc(dsn).pers(ref).birtdate) & ") " & recsin(i).data
         End If
@@ -1426,13 +1426,13 @@ Module conv_out_kstableau
         Do While i < recsin.GetUpperBound(0)
 
             i += 1
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 3
                 famnotes(numfamnotes).data = (recsin(i).data)
-                famnotes(numfamnotes).tag = gedtags.NOTE_TEXT
+                famnotes(numfamnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
 
@@ -1448,20 +1448,20 @@ Module conv_out_kstableau
 
 
         ref = i
-        Do Until recsin(ref).tag = gedtags.FAMILY_WIFE_REFERENCE
+        Do Until recsin(ref).tag = gedtags.TWIFE
             ref -= 1
         Loop
         ref = CInt(Val(recsin(ref).data))
         numfamnotes += 1
         If InStr(recsin(i).data, unslash(gsets.dc(dsn).pers(ref).name)) > 0 Then
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = recsin(i).data
         Else
 
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = "(" & varinlitteral(varinlitteral(upfirst(gedouttext(111)), gsets.dc(dsn).pers(ref).name), gsets.dc(dsn).pers(ref).birtdate) & ") " & recsin(i).data
         End If
@@ -1470,13 +1470,13 @@ Module conv_out_kstableau
 
             i += 1
 
-            If recsin(i).tag = gedtags.EVENT_NOTE Then
+            If recsin(i).tag = gedtags.TNOTE Then
                 numfamnotes += 1
                 famnotes(numfamnotes).level = 3
                 famnotes(numfamnotes).data = (recsin(i).data)
-                famnotes(numfamnotes).tag = gedtags.NOTE_TEXT
+                famnotes(numfamnotes).tag = gedtags.TCONT
 
-            ElseIf recsin(i).tag = gedtags.NOTE_TEXT Then
+            ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
 
@@ -1617,7 +1617,7 @@ Module conv_out_kstableau
 
             numfamnotes += 1
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = "(" & upfirst(gedouttext(107)) & ") " & datanotetext
         End If
@@ -1635,7 +1635,7 @@ Module conv_out_kstableau
 
             numfamnotes += 1
             famnotes(numfamnotes).level = 2
-            famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+            famnotes(numfamnotes).tag = gedtags.TNOTE
 
             famnotes(numfamnotes).data = "(" & upfirst(gedouttext(106)) & ") " & datanotetext
         End If
@@ -1655,7 +1655,7 @@ Module conv_out_kstableau
         If Not datanotetext = "" Then
 
             recsout(j).level = 2
-            recsout(j).tag = gedtags.EVENT_NOTE
+            recsout(j).tag = gedtags.TNOTE
 
             recsout(j).data = "(" & upfirst(gedouttext(98)) & ") " & datanotetext
             j += 1
@@ -1672,7 +1672,7 @@ Module conv_out_kstableau
 
             numbirtnotes += 1
             birtnotes(numbirtnotes).level = 2
-            birtnotes(numbirtnotes).tag = gedtags.EVENT_NOTE
+            birtnotes(numbirtnotes).tag = gedtags.TNOTE
 
             birtnotes(numbirtnotes).data = "(" & upfirst(gedouttext(97)) & ") " & datanotetext
         End If
@@ -1691,7 +1691,7 @@ Module conv_out_kstableau
 
             numdeatnotes += 1
             deatnotes(numdeatnotes).level = 2
-            deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+            deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
             deatnotes(numdeatnotes).data = "(" & upfirst(gedouttext(101)) & ") " & datanotetext
         End If
@@ -1709,7 +1709,7 @@ Module conv_out_kstableau
 
             numdeatnotes += 1
             deatnotes(numdeatnotes).level = 2
-            deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+            deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
             deatnotes(numdeatnotes).data = "(" & upfirst(gedouttext(99)) & ") " & datanotetext
         End If
@@ -1726,7 +1726,7 @@ Module conv_out_kstableau
 
             numdeatnotes += 1
             deatnotes(numdeatnotes).level = 2
-            deatnotes(numdeatnotes).tag = gedtags.EVENT_NOTE
+            deatnotes(numdeatnotes).tag = gedtags.TNOTE
 
             deatnotes(numdeatnotes).data = "(" & upfirst(gedouttext(100)) & ") " & datanotetext
         End If
@@ -1744,7 +1744,7 @@ Module conv_out_kstableau
         If Not datanotetext = "" Then
 
             recsout(j).level = 2
-            recsout(j).tag = gedtags.EVENT_NOTE
+            recsout(j).tag = gedtags.TNOTE
 
             recsout(j).data = "" & datanotetext
             j += 1
@@ -1761,7 +1761,7 @@ Module conv_out_kstableau
         If Not datanotetext = "" Then
 
             recsout(j).level = 2
-            recsout(j).tag = gedtags.EVENT_NOTE
+            recsout(j).tag = gedtags.TNOTE
 
             recsout(j).data = "" & datanotetext
             j += 1
@@ -1778,7 +1778,7 @@ Module conv_out_kstableau
 
         numfamnotes += 1
         famnotes(numfamnotes).level = 2
-        famnotes(numfamnotes).tag = gedtags.EVENT_NOTE
+        famnotes(numfamnotes).tag = gedtags.TNOTE
 
         famnotes(numfamnotes).data = varinlitteral(upfirst(gedouttext(86)), recsin(i).data)
 
@@ -1791,7 +1791,7 @@ Module conv_out_kstableau
 
         recsout(j) = recsin(i)
 
-        recsout(j).tag = gedtags.EVENT_TIME
+        recsout(j).tag = gedtags.T_MELVILIN_TIME
 
 
 
@@ -1802,7 +1802,7 @@ Module conv_out_kstableau
 
         recsout(j) = recsin(i)
 
-        recsout(j).tag = gedtags.OCCUPATION_TITLE
+        recsout(j).tag = gedtags.TTITL
 
 
         j += 1
@@ -1816,16 +1816,16 @@ Module conv_out_kstableau
     Private Sub proc_occuNote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         Dim b As Integer
         b = j
-        Do Until recsout(b).tag = gedtags.OCCUPATION
+        Do Until recsout(b).tag = gedtags.TOCCU
             b -= 1
         Loop
 
-        Do Until (recsout(b).tag = gedtags.EVENT_NOTE Or b > j)
+        Do Until (recsout(b).tag = gedtags.TNOTE Or b > j)
 
             b += 1
         Loop
 
-        If recsout(b).tag = gedtags.EVENT_NOTE Then
+        If recsout(b).tag = gedtags.TNOTE Then
 
             recsout(b).data = recsout(b).data & " " & recsin(i).data
         Else
@@ -1859,7 +1859,7 @@ Module conv_out_kstableau
 
             j += 1
             recsout(j).level = recsout(j - 1).level + 1
-            recsout(j).tag = gedtags.EVENT_NOTE
+            recsout(j).tag = gedtags.TNOTE
             recsout(j).data = kk
         End If
 

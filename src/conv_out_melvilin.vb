@@ -1129,7 +1129,7 @@ Module conv_out_melvilin
         isindi = False
         For k = 1 To numsources
             k3 = j
-            recs = gsets.dc(dsn).get_refsrecs(k)
+            recs = gsets.dc(dsn).refsrecs(k, True, dialect_out)
             j = k3
             For k1 = 1 To recs.GetUpperBound(0)
                 recsout(j) = recs(k1)
@@ -2453,7 +2453,7 @@ Module conv_out_melvilin
         Dim adate As String = ""
         Dim recsin3(0) As gedcomrec
         If refnum > 0 Then
-            recsin3 = gsets.dc(dsn).get_refsrecs(refnum)
+            recsin3 = gsets.dc(dsn).refsrecs(refnum, False, "")
             refnum = recsin3.GetUpperBound(0)
         Else : refnum = 0
         End If
@@ -3042,7 +3042,7 @@ Module conv_out_melvilin
                 recs = CType(gsets.dc(og).decoderefsnum(key), Int32)
             End If
             recsin(i).data = ""
-            Dim recsin3() As gedcomrec = gsets.dc(og).get_refsrecs(recs, True, dialect_out)
+            Dim recsin3() As gedcomrec = gsets.dc(og).refsrecs(recs, True, dialect_out)
             ' Inserted lines keep their depth relative to this line. A level-1 FILE line under a
             ' level-1 OBJE becomes level 2.
             For m = 2 To recsin3.GetUpperBound(0)

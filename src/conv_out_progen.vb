@@ -131,15 +131,16 @@ Module conv_out_progen
                     Case Is = "FAM MARL WITN"
                     Case Is = "FAM ORDI"
                         ' ORDI is rewritten in place as MARR. Record i+1 is then filled as a
-                        ' level-2 RELI child with the fixed text "Religous".
-                        recsin(i).tag = commonconstandstrucs.gedtags.ge_marr
+                        ' level-2 TYPE child with the fixed text "Religous".
+                        recsin(i).tag = commonconstandstrucs.gedtags.TMARR
                         Call insertgedcomrec(recsin, i + 1, -1, 1)
                         recsin(i + 1).level = 2
-                        recsin(i + 1).tag = commonconstandstrucs.gedtags.ge_reli
+                        recsin(i + 1).tag = commonconstandstrucs.gedtags.TTYPE
                         recsin(i + 1).data = "Religous"
                         ' Stepping i back makes the loop increment land on the same index again.
-                        ' The record, now tagged MARR, goes through proc_marr, which sees the RELI
-                        ' child as a level-2 record and adds its text to the note lines.
+                        ' The record, now tagged MARR, goes through proc_marr, which reads the TYPE
+                        ' child as its label; "RELIGOUS" matches neither CIVIL nor RELIGIOUS, so MARC
+                        ' is written.
                         i = i - 1
                     Case Is = "FAM MARR"
                         Call proc_marr(i, j, recsin, recsout)
@@ -461,14 +462,14 @@ Module conv_out_progen
         Loop
         Do Until indi > recsin.GetUpperBound(0)
             Select Case recsin(indi).tag
-                Case commonconstandstrucs.gedtags.ge_givn, commonconstandstrucs.gedtags.ge_name
+                Case commonconstandstrucs.gedtags.TGIVN, commonconstandstrucs.gedtags.TNAME
                     recsout(j).level = recsin(i).level + CByte(1)
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_givn
+                    recsout(j).tag = commonconstandstrucs.gedtags.TGIVN
                     recsout(j).data = recsin(indi).data
                     j = j + 1
-                Case commonconstandstrucs.gedtags.ge_surn
+                Case commonconstandstrucs.gedtags.TSURN
                     recsout(j).level = recsin(i).level + CByte(1)
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_surn
+                    recsout(j).tag = commonconstandstrucs.gedtags.TSURN
                     recsout(j).data = recsin(indi).data
                     j = j + 1
             End Select
@@ -482,9 +483,9 @@ Module conv_out_progen
                 i = i - 1
                 Exit Do
             End If
-            If recsin(i).tag = commonconstandstrucs.gedtags.ge_note Then
+            If recsin(i).tag = commonconstandstrucs.gedtags.TNOTE Then
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                 recsout(j).data = "(naam) " & recsin(i).data
                 j = j + 1
             End If
@@ -498,7 +499,7 @@ Module conv_out_progen
                           ByRef recsin() As commonconstandstrucs.gedcomrec, _
                           ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j) = recsin(i)
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_occu
+        recsout(j).tag = commonconstandstrucs.gedtags.TOCCU
         j = j + 1
     End Sub
     ''' <summary>
@@ -512,8 +513,8 @@ Module conv_out_progen
         j = j + 1
     End Sub
     ''' <summary>
-    ''' Expands a pointer OBJE in place, then writes one level-1 _TYPENAME record. Its text is a
-    ''' fixed label followed by FORM, FILE and TITL phrases and any _TYPENAME child text, so the
+    ''' Expands a pointer OBJE in place, then writes one level-1 _TYPE record. Its text is a
+    ''' fixed label followed by FORM, FILE and TITL phrases and any _TYPE child text, so the
     ''' OBJE children themselves are not written.
     ''' </summary>
     Private Sub proc_indiobje(ByRef i As Integer, ByRef j As Integer, _
@@ -523,18 +524,18 @@ Module conv_out_progen
         Dim idrefs As String
         Dim multimedrecs() As commonconstandstrucs.gedcomrec
         ' Only data ending in "@" is treated as a pointer. The key starts at the first "@" and
-        ' gets " OBJE" appended; only a ge__photo record retries with " PHOTO" when nothing is
+        ' gets " OBJE" appended; an OBJE record retries with " PHOTO" when nothing is
         ' found.
         If Right(recsin(i).data, 1) = "@" Then
             idrefs = Mid(recsin(i).data, InStr(recsin(i).data, "@")) & " OBJE"
             Dim k As Integer
             With gsets.dc(dsn)
                 Dim recnum As Object = .decoderefsnum(idrefs, False)
-                If recnum = 0 And recsin(i).tag = commonconstandstrucs.gedtags.ge__photo Then
+                If recnum = 0 And recsin(i).tag = commonconstandstrucs.gedtags.TOBJE Then
                     idrefs = recsin(i).data & " PHOTO"
                     recnum = .decoderefsnum(idrefs, False)
                 End If
-                multimedrecs = .get_refsrecs(CInt(recnum), True, dialect_out)
+                multimedrecs = .refsrecs(CInt(recnum), True, dialect_out)
                 recsin(i).data = ""
                 ' As in proc_sour, entries from index 2 are inserted after i with their levels
                 ' raised by the pointer's level.
@@ -547,18 +548,18 @@ Module conv_out_progen
         End If
         recnos = i + 1
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge__typename
+        recsout(j).tag = commonconstandstrucs.gedtags.T_TYPE
         recsout(j).data = upfirst(gedouttext(115))
         Do Until recnos > recsin.GetUpperBound(0)
             If recsin(recnos).level <= recsin(i).level Then Exit Do
             Select Case recsin(recnos).tag
-                Case commonconstandstrucs.gedtags.ge_form
+                Case commonconstandstrucs.gedtags.TFORM
                     recsout(j).data = recsout(j).data & varinlitteral(upfirst(gedouttext(116)), recsin(recnos).data)
-                Case commonconstandstrucs.gedtags.ge_file
+                Case commonconstandstrucs.gedtags.TFILE
                     recsout(j).data = recsout(j).data & varinlitteral(upfirst(gedouttext(117)), recsin(recnos).data)
-                Case commonconstandstrucs.gedtags.ge_titl
+                Case commonconstandstrucs.gedtags.TTITL
                     recsout(j).data = recsout(j).data & varinlitteral(upfirst(gedouttext(118)), recsin(recnos).data)
-                Case commonconstandstrucs.gedtags.ge__typename
+                Case commonconstandstrucs.gedtags.T_TYPE
                     recsout(j).data = recsout(j).data & recsin(recnos).data & " "
             End Select
             recnos = recnos + 1
@@ -594,11 +595,11 @@ Module conv_out_progen
         Do Until eve > recsin.GetUpperBound(0)
             If recsin(eve).level = recsin(i).level Then Exit Do
             Select Case recsin(eve).tag
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(eve).data
-                Case commonconstandstrucs.gedtags.ge_plac
+                Case commonconstandstrucs.gedtags.TPLAC
                     plactext = recsin(eve).data
-                Case commonconstandstrucs.gedtags.ge_sour
+                Case commonconstandstrucs.gedtags.TSOUR
                     recstart = j
                     ' Source records are produced only to read their text. Each output record
                     ' proc_sour wrote becomes one entry of sour with ", " appended. j is then put
@@ -611,7 +612,7 @@ Module conv_out_progen
                                                       ", "
                     Next sou1
                     j = recstart
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     sou = sou + 1
                     note_t(sou) = recsin(eve).data
             End Select
@@ -627,20 +628,20 @@ Module conv_out_progen
             tekstout = tekstout & varinlitteral(gedouttext(77), plactext)
         End If
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_even
+        recsout(j).tag = commonconstandstrucs.gedtags.TEVEN
         recsout(j).data = tekstout
         j = j + 1
         If sou > 0 Then
             For sou1 = 1 To sou
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 recsout(j).data = note_t(sou1)
                 j = j + 1
             Next sou1
         End If
         For sou1 = 1 To sour.GetUpperBound(0)
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+            recsout(j).tag = commonconstandstrucs.gedtags.TCONT
             recsout(j).data = upfirst(gedouttext(72)) & ": " & sour(sou1)
             j = j + 1
         Next sou1
@@ -674,11 +675,11 @@ Module conv_out_progen
         Do Until occ > recsin.GetUpperBound(0)
             If recsin(occ).level = recsin(i).level Then Exit Do
             Select Case recsin(occ).tag
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(occ).data
-                Case commonconstandstrucs.gedtags.ge_plac
+                Case commonconstandstrucs.gedtags.TPLAC
                     plactext = recsin(occ).data
-                Case commonconstandstrucs.gedtags.ge_sour
+                Case commonconstandstrucs.gedtags.TSOUR
                     recstart = j
                     Call proc_sour(occ, j, recsin, recsout, False)
                     For sou1 = recstart To j - 1
@@ -688,7 +689,7 @@ Module conv_out_progen
                                                       ", "
                     Next sou1
                     j = recstart
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     sou = sou + 1
                     note_t(sou) = recsin(occ).data
             End Select
@@ -701,20 +702,20 @@ Module conv_out_progen
         End If
         If tekstout <> "" Or sou > 0 Or sour.GetUpperBound(0) > 1 Then
             recsout(j).level = 1
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = "Aantekening bij het beroep " & occu & ": " & tekstout
             j = j + 1
             If sou > 0 Then
                 For sou1 = 1 To sou
                     recsout(j).level = 2
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                    recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                     recsout(j).data = note_t(sou1)
                     j = j + 1
                 Next sou1
             End If
             For sou1 = 1 To sour.GetUpperBound(0)
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 recsout(j).data = "Bron: " & sour(sou1)
                 j = j + 1
             Next sou1
@@ -749,9 +750,9 @@ Module conv_out_progen
         Do Until reli1 > recsin.GetUpperBound(0)
             If recsin(reli1).level <= recsin(i).level Then Exit Do
             Select Case recsin(reli1).tag
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(reli1).data
-                Case commonconstandstrucs.gedtags.ge_sour
+                Case commonconstandstrucs.gedtags.TSOUR
                     recstart = j
                     Call proc_sour(reli1, j, recsin, recsout, False)
                     For sou1 = recstart To j - 1
@@ -761,7 +762,7 @@ Module conv_out_progen
                                                       ", "
                     Next sou1
                     j = recstart
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     sou = sou + 1
                     note_t(sou) = recsin(reli1).data
             End Select
@@ -771,21 +772,21 @@ Module conv_out_progen
         If datatext <> "" Then tekstout = tekstout & " datum: " & datatext & ", "
         If tekstout <> "" Or sou > 0 Or sour.GetUpperBound(0) > 1 Then
             recsout(j).level = 1
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = varinlitteral(varinlitteral(upfirst(gedouttext(122)), reli) _
                             , tekstout)
             j = j + 1
             If sou > 0 Then
                 For sou1 = 1 To sou
                     recsout(j).level = 2
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                    recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                     recsout(j).data = note_t(sou1)
                     j = j + 1
                 Next sou1
             End If
             For sou1 = 1 To sour.GetUpperBound(0)
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 recsout(j).data = sour(sou1)
                 j = j + 1
             Next sou1
@@ -819,11 +820,11 @@ Module conv_out_progen
         Do Until eve > recsin.GetUpperBound(0)
             If recsin(eve).level = recsin(i).level Then Exit Do
             Select Case recsin(eve).tag
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(eve).data
-                Case commonconstandstrucs.gedtags.ge_plac
+                Case commonconstandstrucs.gedtags.TPLAC
                     plactext = recsin(eve).data
-                Case commonconstandstrucs.gedtags.ge_sour
+                Case commonconstandstrucs.gedtags.TSOUR
                     recstart = j
                     Call proc_sour(eve, j, recsin, recsout, False)
                     For sou1 = recstart To j - 1
@@ -833,7 +834,7 @@ Module conv_out_progen
                                                       ", "
                     Next sou1
                     j = recstart
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     sou = sou + 1
                     note_t(sou) = recsin(eve).data
             End Select
@@ -850,20 +851,20 @@ Module conv_out_progen
             tekstout = tekstout & varinlitteral(gedouttext(77), plactext)
         End If
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = tekstout
         j = j + 1
         If sou > 0 Then
             For sou1 = 1 To sou
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 recsout(j).data = note_t(sou1)
                 j = j + 1
             Next sou1
         End If
         For sou1 = 1 To sour.GetUpperBound(0)
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+            recsout(j).tag = commonconstandstrucs.gedtags.TCONT
             recsout(j).data = "Bron: " & sour(sou1)
             j = j + 1
         Next sou1
@@ -991,7 +992,7 @@ Module conv_out_progen
             ElseIf (recsin(indi).level.ToString & " " & _
                 Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(indi).tag), 2)) = "2 PLAC" Then
                 plactext = recsin(indi).data
-            ElseIf recsin(indi).tag = commonconstandstrucs.gedtags.ge_note Then
+            ElseIf recsin(indi).tag = commonconstandstrucs.gedtags.TNOTE Then
                 ' A NOTE pointer, with data ending in "@", is copied through as a record. Its data
                 ' is also added to the CONT text.
                 If Right(recsin(indi).data, 1) = "@" Then Call recnochange(indi, j, recsin, recsout)
@@ -1011,13 +1012,13 @@ Module conv_out_progen
             Case Is = "", Is = "UNKNOWN"
                 If typeregis = True Then
                     recsout(j).level = 1
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_marc
+                    recsout(j).tag = commonconstandstrucs.gedtags.TMARC
                 ElseIf relig = True Then
                     recsout(j).level = 1
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_marb
+                    recsout(j).tag = commonconstandstrucs.gedtags.TMARB
                 ElseIf typeinlitteral = True Then
                     recsout(j).level = 1
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_marr
+                    recsout(j).tag = commonconstandstrucs.gedtags.TMARR
                 Else
                     If nomarroutprocopt_prg = -1 Then getparameter("nomarroutprocopt_prg", _
                                       nomarroutprocopt_prg, nomarroutprocopt_prg_question, _
@@ -1027,61 +1028,61 @@ Module conv_out_progen
                     Select Case nomarroutprocopt_prg
                         Case 1
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_marr
+                            recsout(j).tag = commonconstandstrucs.gedtags.TMARR
                         Case 2
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_marb
+                            recsout(j).tag = commonconstandstrucs.gedtags.TMARB
                         Case 3
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_marc
+                            recsout(j).tag = commonconstandstrucs.gedtags.TMARC
                     End Select
                 End If
             Case Is = "CIVIL"
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_marr
+                recsout(j).tag = commonconstandstrucs.gedtags.TMARR
             Case Is = "RELIGIOUS"
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_marb
+                recsout(j).tag = commonconstandstrucs.gedtags.TMARB
             Case Else
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_marc
+                recsout(j).tag = commonconstandstrucs.gedtags.TMARC
         End Select
 
         j = j + 1
         If datanote <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_date
+            recsout(j).tag = commonconstandstrucs.gedtags.TDATE
             recsout(j).data = datanote
 
             j = j + 1
         End If
         If plactext <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_plac
+            recsout(j).tag = commonconstandstrucs.gedtags.TPLAC
             recsout(j).data = plactext
             j = j + 1
         End If
 
         If witn <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_witn
+            recsout(j).tag = commonconstandstrucs.gedtags.TWITN
             recsout(j).data = witn
             j = j + 1
         End If
         If addtext <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = ""
             j = j + 1
             ' Same split as in proc_fammarl_prg: each vbCr-prefixed piece of addtext becomes one
             ' level-2 CONT under the empty NOTE above. For vbCr & "x" this gives one CONT "x".
             Do Until Len(addtext) <= 0
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 addtext = Mid(addtext, 2)
                 If InStr(addtext, vbCr) > 0 Then
                     recsout(j).level = 2
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                    recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                     recsout(j).data = Left(addtext, InStr(addtext, vbCr) - 1)
                     j = j + 1
                     addtext = Mid(addtext, InStr(addtext, vbCr))
@@ -1137,8 +1138,8 @@ Module conv_out_progen
         indi = indi + 1
         Do Until indi > recsin.GetUpperBound(0)
             If recsin(indi).level = 0 Then Exit Do
-            If recsin(indi).tag = commonconstandstrucs.gedtags.ge_rvroma Then rvromareligious = True
-            If recsin(indi).tag = commonconstandstrucs.gedtags.ge_rvromg Then runninglev0numb = True
+            If recsin(indi).tag = commonconstandstrucs.gedtags.TMARB Then rvromareligious = True
+            If recsin(indi).tag = commonconstandstrucs.gedtags.TMARL Then runninglev0numb = True
             If (Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(indi).tag), 2) & " " & _
                      recsin(indi).data).ToUpper = "TYPE REGISTERED" Then
                 rvromareginiregis = True
@@ -1276,7 +1277,7 @@ Module conv_out_progen
         Select Case optvalue
             Case 1
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_rvromg
+                recsout(j).tag = commonconstandstrucs.gedtags.TMARL
                 j = j + 1
                 i = i + 1
                 ' Copy loop for option 1. NOTE becomes a level-2 NOTE prefixed "(label) ". A
@@ -1284,19 +1285,19 @@ Module conv_out_progen
                 ' with the translated type text. Anything else is copied unchanged.
                 Do Until i > recsin.GetUpperBound(0)
                     If recsin(i).level < 2 Then Exit Do
-                    If recsin(i).tag = commonconstandstrucs.gedtags.ge_note Then
+                    If recsin(i).tag = commonconstandstrucs.gedtags.TNOTE Then
                         recsout(j).level = 2
-                        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                         recsout(j).data = "(" & marldefaulttxt & ") " & recsin(i).data
                         j = j + 1
-                    ElseIf recsin(i).tag = commonconstandstrucs.gedtags.ge_rvroma Then
+                    ElseIf recsin(i).tag = commonconstandstrucs.gedtags.TMARB Then
                         recsout(j).level = 1
-                        recsout(j).tag = commonconstandstrucs.gedtags.ge_rvromg
+                        recsout(j).tag = commonconstandstrucs.gedtags.TMARL
                         j = j + 1
                     ElseIf recsin(i).level.ToString & " " & _
                 Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(i).tag), 2) = "2 TYPE" Then
                         recsout(j).level = 2
-                        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                         Select Case recsin(i).data.ToUpper
                             Case "CIVIL"
                                 recsout(j).data = upfirst(varinlitteral(gedouttext(80), gedouttext(65)))
@@ -1315,7 +1316,7 @@ Module conv_out_progen
                 i = i - 1
             Case 2
                 recsout(j).level = 1
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                 recsout(j).data = summarytext
                 j = j + 1
                 ' addtext holds every extra line with a leading vbCr, e.g. vbCr & "a" & vbCr &
@@ -1325,14 +1326,14 @@ Module conv_out_progen
                     addtext = Mid(addtext, 2)
                     If InStr(addtext, vbCr) > 0 Then
                         recsout(j).level = 1
-                        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                         recsout(j).data = "(" & marldefaulttxt & ") " & _
                                        Left(addtext, InStr(addtext, vbCr) - 1)
                         j = j + 1
                         addtext = Mid(addtext, InStr(addtext, vbCr))
                     Else
                         recsout(j).level = 1
-                        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                         recsout(j).data = "(" & marldefaulttxt & ") " & _
                                        addtext
                         j = j + 1
@@ -1346,21 +1347,21 @@ Module conv_out_progen
                     rvromareleligious = False And _
                     rvromareginiregis = False And rvromareginiparts = False) Then
                     recsout(j).level = 1
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                    recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                     recsout(j).data = summarytext
                     j = j + 1
                     Do Until Len(addtext) <= 0
                         addtext = Mid(addtext, 2)
                         If InStr(addtext, vbCr) > 0 Then
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                             recsout(j).data = "(" & marldefaulttxt & ") " & _
                                            Left(addtext, InStr(addtext, vbCr) - 1)
                             j = j + 1
                             addtext = Mid(addtext, InStr(addtext, vbCr))
                         Else
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                             recsout(j).data = "(" & marldefaulttxt & ") " & _
                                            addtext
                             j = j + 1
@@ -1370,23 +1371,23 @@ Module conv_out_progen
                     i = indi - 1
                 Else
                     recsout(j).level = 1
-                    recsout(j).tag = commonconstandstrucs.gedtags.ge_rvromg
+                    recsout(j).tag = commonconstandstrucs.gedtags.TMARL
                     j = j + 1
                     i = i + 1
                     Do Until i > recsin.GetUpperBound(0)
                         If recsin(i).level < 2 Then Exit Do
-                        If recsin(i).tag = commonconstandstrucs.gedtags.ge_note Then
+                        If recsin(i).tag = commonconstandstrucs.gedtags.TNOTE Then
                             recsout(j) = recsin(i)
                             recsout(j).data = "(" & marldefaulttxt & ") " & recsin(i).data
                             j = j + 1
-                        ElseIf recsin(i).tag = commonconstandstrucs.gedtags.ge_rvroma Then
+                        ElseIf recsin(i).tag = commonconstandstrucs.gedtags.TMARB Then
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_rvromg
+                            recsout(j).tag = commonconstandstrucs.gedtags.TMARL
                             j = j + 1
                         ElseIf recsin(i).level.ToString & " " & _
         Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(i).tag), 2) = "2 TYPE" Then
                             recsout(j).level = 2
-                            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                             Select Case recsin(i).data.ToUpper
                                 Case "CIVIL"
                                     recsout(j).data = upfirst(varinlitteral(gedouttext(80), gedouttext(65)))
@@ -1437,12 +1438,12 @@ Module conv_out_progen
                      ByRef recsin() As commonconstandstrucs.gedcomrec, _
                      ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_chr
+        recsout(j).tag = commonconstandstrucs.gedtags.TCHR
         j = j + 1
     End Sub
     ''' <summary>
     ''' Writes a SOUR record at the input level, or a NOTE when levindi is True. Below it come an
-    ''' optional _HTMLTAG record, one CONT per note or date qualifier, and one summary NOTE built
+    ''' optional _URL record, one CONT per note or date qualifier, and one summary NOTE built
     ''' from the collected fields. On return i is on the last child of the source.
     ''' </summary>
     Private Sub proc_sour(ByRef i As Integer, ByRef j As Integer, _
@@ -1467,7 +1468,7 @@ Module conv_out_progen
             If Len(idrefs) > 7 Then
                 With gsets.dc(dsn)
                     Dim recnum As Integer = .decoderefsnum(idrefs, False)
-                    multimedrecs = .get_refsrecs(recnum, False, "")
+                    multimedrecs = .refsrecs(recnum, False, "")
                     recsin(i).data = ""
 
                     ' Entries from index 2 of the looked-up records are spliced in after i. Their
@@ -1509,45 +1510,43 @@ Module conv_out_progen
         Do Until recnos > recsin.GetUpperBound(0)
             If recsin(recnos).level <= recsin(i).level Then Exit Do
             Select Case recsin(recnos).tag
-                Case commonconstandstrucs.gedtags.ge__htmltag
+                Case commonconstandstrucs.gedtags.T_URL
                     htmltext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     Call procdate(recsin(recnos).data)
                     datentext = recsin(recnos).data
                     If datanotetext <> "" Then
                         note = note + 1
                         notes(note) = datanotetext
                     End If
-                Case commonconstandstrucs.gedtags.ge_auth
+                Case commonconstandstrucs.gedtags.TAUTH
                     authortext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_text
+                Case commonconstandstrucs.gedtags.TTEXT
                     textntext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_even
+                Case commonconstandstrucs.gedtags.TEVEN
                     pagetext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge__photo
+                Case commonconstandstrucs.gedtags.TOBJE
                     photntext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_agnc
+                Case commonconstandstrucs.gedtags.TAGNC
                     aggrtext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_titl
+                Case commonconstandstrucs.gedtags.TTITL
                     titletext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     note = note + 1
                     notes(note) = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_publ
+                Case commonconstandstrucs.gedtags.TPUBL
                     pubtext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_plac
+                Case commonconstandstrucs.gedtags.TPLAC
                     plactext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge__mediumtag
+                Case commonconstandstrucs.gedtags.T_MEDI
                     medtext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_repo
+                Case commonconstandstrucs.gedtags.TREPO
                     repotext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge__kind
+                Case commonconstandstrucs.gedtags.TKIND
                     kindtext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_refn
+                Case commonconstandstrucs.gedtags.TREFN
                     reftext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge__gedntag
-                    gedntext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.ge_abbr
+                Case commonconstandstrucs.gedtags.TABBR
                     callnotext = recsin(recnos).data
             End Select
 
@@ -1556,20 +1555,20 @@ Module conv_out_progen
         ' The SOUR line keeps the input level, so under a level-1 event it is level 1 and its
         ' children are level 2.
         recsout(j).level = recsin(i).level
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_sour
-        If levindi = True Then recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TSOUR
+        If levindi = True Then recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         j = j + 1
         If Not htmltext Is Nothing Then
             recsout(j).level = recsin(i).level + CByte(1)
-            recsout(j).tag = commonconstandstrucs.gedtags.ge__htmltag
+            recsout(j).tag = commonconstandstrucs.gedtags.T_URL
             recsout(j).data = htmltext
-            If levindi = True Then recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+            If levindi = True Then recsout(j).tag = commonconstandstrucs.gedtags.TCONT
             j = j + 1
         End If
         If note > 0 Then
             For notengr = 1 To note
                 recsout(j).level = recsin(i).level + CByte(1)
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_cont
+                recsout(j).tag = commonconstandstrucs.gedtags.TCONT
                 recsout(j).data = notes(notengr)
                 j = j + 1
             Next notengr
@@ -1594,7 +1593,7 @@ Module conv_out_progen
             ' in ", " ends in ". ".
             Mid(chartext, Len(chartext) - 1, 2) = ". "
             recsout(j).level = recsin(i).level + CByte(1)
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = chartext
             j = j + 1
         End If
@@ -1629,7 +1628,7 @@ Module conv_out_progen
             idre = Mid(recsin(i).data, InStr(recsin(i).data, "@")) & " RESI"
             With gsets.dc(dsn)
                 recnu = .decoderefsnum(idre, False)
-                resirecs = .get_refsrecs(recnu, True, dialect_out)
+                resirecs = .refsrecs(recnu, True, dialect_out)
                 recsin(i).data = ""
                 For k = 2 To resirecs.GetUpperBound(0)
                     Call insertgedcomrec(recsin, i + k - 1, -1, 1)
@@ -1658,13 +1657,13 @@ Module conv_out_progen
         Do Until indistart > recsin.GetUpperBound(0)
             If recsin(indistart).level <= recsin(i).level Then Exit Do
             Select Case recsin(indistart).tag
-                Case commonconstandstrucs.gedtags.ge_note
+                Case commonconstandstrucs.gedtags.TNOTE
                     reptext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_role
+                Case commonconstandstrucs.gedtags.TROLE
                     postext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_rela
+                Case commonconstandstrucs.gedtags.TRELA
                     zipntext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_sour
+                Case commonconstandstrucs.gedtags.TSOUR
                     ' Same buffering as in proc_even. Source text is captured per output record
                     ' and j is reset; the text returns later as level-2 "Bron: " NOTEs.
                     recstart = j
@@ -1676,30 +1675,30 @@ Module conv_out_progen
                                                ", "
                     Next sou_nos
                     j = recstart
-                Case commonconstandstrucs.gedtags.ge_date
+                Case commonconstandstrucs.gedtags.TDATE
                     Call procdate(recsin(indistart).data)
                     datent = recsin(indistart).data
                     If datanotetext <> "" Then
                         eve = eve + 1
                         cont_t(eve) = datanotetext
                     End If
-                Case commonconstandstrucs.gedtags.ge_plac
+                Case commonconstandstrucs.gedtags.TPLAC
                     plactext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_city
+                Case commonconstandstrucs.gedtags.TCITY
                     citytext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_addr
+                Case commonconstandstrucs.gedtags.TADDR
                     addrtext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_post
+                Case commonconstandstrucs.gedtags.TPOST
                     roletext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge_ctry
+                Case commonconstandstrucs.gedtags.TCTRY
                     roletext = recsin(indistart).data
-                Case commonconstandstrucs.gedtags.ge__typename
+                Case commonconstandstrucs.gedtags.T_TYPE
                     typent = recsin(indistart).data
             End Select
             indistart = indistart + 1
         Loop
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_resi
+        recsout(j).tag = commonconstandstrucs.gedtags.TRESI
         j = j + 1
 
         ' A level-2 RELA carrying sitetext is written whenever any collected field is non-empty.
@@ -1710,57 +1709,57 @@ Module conv_out_progen
                             datent <> "" Or zipntext <> "" Or _
                             reptext <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_rela
+            recsout(j).tag = commonconstandstrucs.gedtags.TRELA
             recsout(j).data = sitetext
             j = j + 1
         End If
         If roletext <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = commonconstandstrucs.gedtags.ge__rela
+            recsout(j).tag = commonconstandstrucs.gedtags.T_RELA
             recsout(j).data = roletext
             j = j + 1
         End If
         ' A ROLE child takes priority over a NOTE child for the level-3 NODE record.
         If postext <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_node
+            recsout(j).tag = commonconstandstrucs.gedtags.TNODE
             recsout(j).data = postext
             j = j + 1
         ElseIf reptext <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_node
+            recsout(j).tag = commonconstandstrucs.gedtags.TNODE
             recsout(j).data = reptext
             j = j + 1
         End If
         If zipntext <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_snot
+            recsout(j).tag = commonconstandstrucs.gedtags.TSNOT
             recsout(j).data = zipntext
             j = j + 1
         End If
         If datent <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_date
+            recsout(j).tag = commonconstandstrucs.gedtags.TDATE
             recsout(j).data = datent
             j = j + 1
         End If
         If eve > 0 Then
             For per = 1 To eve
                 recsout(j).level = 2
-                recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+                recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
                 recsout(j).data = cont_t(per)
                 j = j + 1
             Next per
         End If
         If sitetext <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_repl
+            recsout(j).tag = commonconstandstrucs.gedtags.TREPL
             recsout(j).data = sitetext
             j = j + 1
         End If
         For sou_nos = 1 To sou.GetUpperBound(0)
             recsout(j).level = 2
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = "Bron: " & sou(sou_nos)
             j = j + 1
         Next sou_nos
@@ -1817,7 +1816,7 @@ Module conv_out_progen
                         datenoteprocopt_prg_options, 0, "*##*", "*##*")
         If datanotetext <> "" And datenoteprocopt_prg = 1 Then
             recsout(j).level = recsout(j - 1).level
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = datanotetext
             j = j + 1
         End If
@@ -1829,7 +1828,7 @@ Module conv_out_progen
                           ByRef recsin() As commonconstandstrucs.gedcomrec, _
                           ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = upfirst(varinlitteral(gedouttext(86), recsin(i).data))
         j = j + 1
     End Sub
@@ -1840,7 +1839,7 @@ Module conv_out_progen
                           ByRef recsin() As commonconstandstrucs.gedcomrec, _
                           ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = upfirst(varinlitteral(gedouttext(136), recsin(i).data))
         j = j + 1
     End Sub
@@ -1851,7 +1850,7 @@ Module conv_out_progen
                           ByRef recsin() As commonconstandstrucs.gedcomrec, _
                           ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = upfirst(varinlitteral(gedouttext(137), recsin(i).data))
         j = j + 1
     End Sub
@@ -1862,7 +1861,7 @@ Module conv_out_progen
                         ByRef recsin() As commonconstandstrucs.gedcomrec, _
                         ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = upfirst(varinlitteral(gedouttext(138), recsin(i).data))
         j = j + 1
     End Sub
@@ -1874,7 +1873,7 @@ Module conv_out_progen
                   ByRef recsin() As commonconstandstrucs.gedcomrec, _
                   ByRef recsout() As commonconstandstrucs.gedcomrec)
         recsout(j).level = 2
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         If recsin(i).data.ToUpper = "STILLBORN" Then recsout(j).data = ": " & gedouttext(139)
         j = j + 1
     End Sub
@@ -1929,11 +1928,11 @@ Module conv_out_progen
              ByRef recsout() As commonconstandstrucs.gedcomrec)
         If recsin(i).data.ToUpper = "ADOPTED" Then
             recsout(j).level = 1
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = "(" & gedouttext(55) & ") " & upfirst(gedouttext(140))
         Else
             recsout(j).level = 1
-            recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+            recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
             recsout(j).data = "(" & gedouttext(55) & ") " & recsin(i).data
         End If
         j = j + 1
@@ -1962,7 +1961,7 @@ Module conv_out_progen
 
         End With
         recsout(j).level = 1
-        recsout(j).tag = commonconstandstrucs.gedtags.ge_note
+        recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = "(" & upfirst(varinlitteral(gedouttext(81), recsin(i).data)) & ") "
         j = j + 1
     End Sub

@@ -77,10 +77,10 @@ Module conv_phpgedview
                 If i > UBound(recsin) Then Exit Do
                 Select Case totallevel(currentlevel).ToUpper
                     Case "FAM ORDI"
-                        recsin(i).tag = gedtags.gedtag_MARR
+                        recsin(i).tag = gedtags.TMARR
                         insertgedcomrec(recsin, i + 1)
                         recsin(i + 1).level = 2
-                        recsin(i + 1).tag = gedtags.gedtag_TYPE
+                        recsin(i + 1).tag = gedtags.TTYPE
                         recsin(i + 1).data = "Religous"
 
                         ' The record now carries the MARR tag; stepping i back cancels the
@@ -152,9 +152,9 @@ Module conv_phpgedview
                         Case 1
                             If numfamnotes > 0 Then
                                 recsout(j).level = 1
-                                recsout(j).tag = gedtags.gedtag_MARR
+                                recsout(j).tag = gedtags.TMARR
                                 recsout(j + 1).level = 2
-                                recsout(j + 1).tag = gedtags.gedtag_TYPE
+                                recsout(j + 1).tag = gedtags.TTYPE
                                 recsout(j + 1).data = "Unknown"
                                 j = j + 2
                                 For x = 1 To numfamnotes
@@ -164,9 +164,9 @@ Module conv_phpgedview
                             End If
                         Case 2 'default to civil and a note
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.gedtag_MARR
+                            recsout(j).tag = gedtags.TMARR
                             recsout(j + 1).level = 2
-                            recsout(j + 1).tag = gedtags.gedtag_TYPE
+                            recsout(j + 1).tag = gedtags.TTYPE
                             recsout(j + 1).data = "Civil"
                             j = j + 2
                             If numfamnotes > 0 Then
@@ -177,9 +177,9 @@ Module conv_phpgedview
                             End If
                         Case 3
                             recsout(j).level = 1
-                            recsout(j).tag = gedtags.gedtag_MARR
+                            recsout(j).tag = gedtags.TMARR
                             recsout(j + 1).level = 2
-                            recsout(j + 1).tag = gedtags.gedtag_TYPE
+                            recsout(j + 1).tag = gedtags.TTYPE
                             recsout(j + 1).data = "Unknown"
                             j = j + 2
                             If numfamnotes > 0 Then
@@ -192,9 +192,9 @@ Module conv_phpgedview
 
                 Case Else
                     recsout(j).level = 1
-                    recsout(j).tag = gedtags.gedtag_MARR
+                    recsout(j).tag = gedtags.TMARR
                     recsout(j + 1).level = 2
-                    recsout(j + 1).tag = gedtags.gedtag_TYPE
+                    recsout(j + 1).tag = gedtags.TTYPE
                     recsout(j + 1).data = marrtype
                     j = j + 2
                     If numfamnotes > 0 Then
@@ -211,13 +211,13 @@ Module conv_phpgedview
                 ' starts; the TYPE record goes right after position k.
                 k = -typset
                 Do While k >= 1
-                    If recsout(k).level = 0 Or (recsout(k).level = 1 And recsout(k).tag = gedtags.gedtag_MARR) Then
+                    If recsout(k).level = 0 Or (recsout(k).level = 1 And recsout(k).tag = gedtags.TMARR) Then
                         Select Case recsin(k).level
                             Case Is = 0
                                 k = -typset
                                 insertgedcomrec(recsout, k + 1)
                                 recsout(k).level = 1
-                                recsout(k).tag = gedtags.gedtag_MARR
+                                recsout(k).tag = gedtags.TMARR
                                 j = j + 1
                             Case Is = "1"
                                 k = -typset
@@ -227,11 +227,11 @@ Module conv_phpgedview
                         End Select
                         If marrtype = "" Then
                             recsout(k + 1).level = 2
-                            recsout(k + 1).tag = gedtags.gedtag_TYPE
+                            recsout(k + 1).tag = gedtags.TTYPE
                             recsout(k + 1).data = "Civil"
                         Else
                             recsout(k + 1).level = 2
-                            recsout(k + 1).tag = gedtags.gedtag_TYPE
+                            recsout(k + 1).tag = gedtags.TTYPE
                             recsout(k + 1).data = marrtype
 
                         End If
@@ -286,7 +286,7 @@ Module conv_phpgedview
             ' At most two MARR records are collected, in slots 1 and 2 of the three-element
             ' arrays; a third would make tmptypnum 3 and index past them.
             For x = x To UBound(recsout)
-                If recsout(x).tag = gedtags.gedtag_MARR Then
+                If recsout(x).tag = gedtags.TMARR Then
                     tmptypnum += 1
                     tmptypl(tmptypnum) = x
                     For y = x + 1 To UBound(recsout)
@@ -326,30 +326,30 @@ Module conv_phpgedview
                                 j = j + 2
                                 If InStr(tmpdat(y), "ABT") = 0 Then tmpdat(y) = "ABT " & tmpdat(y)
                                 recsout(tmptypl(x) + 1).level = 2
-                                recsout(tmptypl(x) + 1).tag = gedtags.gedtag_DATE
+                                recsout(tmptypl(x) + 1).tag = gedtags.TDATE
                                 recsout(tmptypl(x) + 1).data = tmpdat(y)
                                 recsout(tmptypl(x) + 2).level = 2
-                                recsout(tmptypl(x) + 2).tag = gedtags.gedtag_NOTE
+                                recsout(tmptypl(x) + 2).tag = gedtags.TNOTE
                                 recsout(tmptypl(x) + 2).data = gedouttext(57)
 
                             ElseIf Not tmpplac(y) Is Nothing Then
                                 insertgedcomrec(recsout, tmptypl(x) + 1, , 2)
                                 j = j + 2
                                 recsout(tmptypl(x) + 1).level = 2
-                                recsout(tmptypl(x) + 1).tag = gedtags.gedtag_PLAC
+                                recsout(tmptypl(x) + 1).tag = gedtags.TPLAC
                                 recsout(tmptypl(x) + 1).data = tmpplac(y)
                                 recsout(tmptypl(x) + 2).level = 2
-                                recsout(tmptypl(x) + 2).tag = gedtags.gedtag_NOTE
+                                recsout(tmptypl(x) + 2).tag = gedtags.TNOTE
                                 recsout(tmptypl(x) + 2).data = gedouttext(58)
                             Else
                                 insertgedcomrec(recsout, tmptypl(y) + 1)
                                 j = j + 1
                                 recsout(tmptypl(y) + 1).level = 2
-                                recsout(tmptypl(y) + 1).tag = gedtags.gedtag_PLAC
+                                recsout(tmptypl(y) + 1).tag = gedtags.TPLAC
                                 recsout(tmptypl(y) + 1).data = gedouttext(84)
                                 insertgedcomrec(recsout, tmptypl(x) + 1)
                                 recsout(tmptypl(x) + 1).level = 2
-                                recsout(tmptypl(x) + 1).tag = gedtags.gedtag_PLAC
+                                recsout(tmptypl(x) + 1).tag = gedtags.TPLAC
                                 recsout(tmptypl(x) + 1).data = gedouttext(84)
                                 j = j + 1
                             End If
@@ -364,7 +364,7 @@ Module conv_phpgedview
                     insertgedcomrec(recsout, tmptypl(1) + 1)
                     j = j + 1
                     recsout(tmptypl(1) + 1).level = 2
-                    recsout(tmptypl(1) + 1).tag = gedtags.gedtag_PLAC
+                    recsout(tmptypl(1) + 1).tag = gedtags.TPLAC
                     recsout(tmptypl(1) + 1).data = gedouttext(84)
                 End If
 
@@ -379,12 +379,12 @@ Module conv_phpgedview
         Dim k, x As Integer
         If Not birtfound Then
             recsout(j).level = 1
-            recsout(j).tag = gedtags.gedtag_BIRT
+            recsout(j).tag = gedtags.TBIRT
             If numbirtnotes > 0 Then
                 insertgedcomrec(recsout, j + 1, , UBound(birtnotes))
                 For x = 1 To numbirtnotes
                     recsout(j + x).level = 2
-                    recsout(j + x).tag = gedtags.gedtag_NOTE
+                    recsout(j + x).tag = gedtags.TNOTE
                     ' Stored notes are written from the 8th character on; their first seven
                     ' characters are not output.
                     recsout(j + x).data = Mid(birtnotes(x), 8)
@@ -404,19 +404,19 @@ Module conv_phpgedview
             insertgedcomrec(recsout, k, , numbirtnotes)
             For x = 1 To numbirtnotes
                 recsout(k + x - 1).level = 2
-                recsout(k + x - 1).tag = gedtags.gedtag_NOTE
+                recsout(k + x - 1).tag = gedtags.TNOTE
                 recsout(k + x - 1).data = Mid(birtnotes(x), 8)
             Next
             j = j + numbirtnotes
         End If
         If Not deatfound Then
             recsout(j).level = 1
-            recsout(j).tag = gedtags.gedtag_DEAT
+            recsout(j).tag = gedtags.TDEAT
             If numdeatnotes > 0 Then
                 insertgedcomrec(recsout, j + 1, , UBound(deatnotes))
                 For x = 1 To numdeatnotes
                     recsout(j + x).level = 2
-                    recsout(j + x).tag = gedtags.gedtag_NOTE
+                    recsout(j + x).tag = gedtags.TNOTE
                     recsout(j + x).data = Mid(deatnotes(x), 8)
                 Next
             End If
@@ -434,7 +434,7 @@ Module conv_phpgedview
             insertgedcomrec(recsout, k, , numdeatnotes)
             For x = 1 To numdeatnotes
                 recsout(k + x - 1).level = 2
-                recsout(k + x - 1).tag = gedtags.gedtag_NOTE
+                recsout(k + x - 1).tag = gedtags.TNOTE
                 recsout(k + x - 1).data = Mid(deatnotes(x), 8)
             Next
             j = j + numdeatnotes
@@ -448,10 +448,10 @@ Module conv_phpgedview
         numdeatnotes = 0
         'end individual data
         k = j - 1
-        Do Until recsout(k).level = 0 Or recsout(k).tag = gedtags.gedtag_FAM
+        Do Until recsout(k).level = 0 Or recsout(k).tag = gedtags.TCHR
             k = k - 1
         Loop
-        ' A FAM-tagged record that ends the output, or is followed directly by another level-1
+        ' A CHR-tagged record that ends the output, or is followed directly by another level-1
         ' record, has no substructure and is dropped.
         If Not recsout(k).level = "0" Then
             If k = j - 1 Then
@@ -485,8 +485,8 @@ Module conv_phpgedview
         k = k + 1
         Do While k <= UBound(recsin)
             If recsin(k).level = 0 Then Exit Do
-            If recsin(k).tag = gedtags.gedtag_MARL Then haschur = True
-            If recsin(k).tag = gedtags.gedtag_MARB Then hasregis = True
+            If recsin(k).tag = gedtags.TMARL Then haschur = True
+            If recsin(k).tag = gedtags.TMARB Then hasregis = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE REGISTERED" Then isregistered = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE RELIGIOUS" Then isreligious = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE PARTNERS" Then isregistered = True
@@ -597,19 +597,19 @@ Module conv_phpgedview
 
         Select Case varopt
             Case 1
-                recsout(j).level = gedtags.gedtag_MARL
+                recsout(j).tag = gedtags.TMARL
                 j = j + 1
                 i = i + 1
                 Do Until i > UBound(recsin)
                     If recsin(i).level < "2" Then Exit Do
-                    If recsin(i).tag = gedtags.gedtag_NOTE Then
+                    If recsin(i).tag = gedtags.TNOTE Then
                         numfamnotes = numfamnotes + 1
                         famnotes(numfamnotes) = recsin(i)
                         famnotes(numfamnotes).data = "(" & notetext & ") " & recsin(i).data
                     Else
                         ' Within a kept event, MARB children are retagged MARL.
-                        If recsin(i).tag = gedtags.gedtag_MARB Then
-                            recsout(j).tag = gedtags.gedtag_MARL
+                        If recsin(i).tag = gedtags.TMARB Then
+                            recsout(j).tag = gedtags.TMARL
                             j = j + 1
                         Else
                             recnochange(i, j, recsin, recsout)
@@ -620,7 +620,7 @@ Module conv_phpgedview
             Case 2 'output text to a note
                 numfamnotes = numfamnotes + 1
                 famnotes(numfamnotes).level = 2
-                famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                famnotes(numfamnotes).tag = gedtags.TNOTE
                 famnotes(numfamnotes).data = marrtext
                 ' Each extra detail in tmptext starts with vbCr. For vbCr & "a" & vbCr & "b" this
                 ' writes "(notetext) a" and then "b"; here the last piece gets no prefix, while
@@ -630,12 +630,12 @@ Module conv_phpgedview
                     numfamnotes = numfamnotes + 1
                     If InStr(tmptext, vbCr) > 0 Then
                         famnotes(numfamnotes).level = 2
-                        famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                        famnotes(numfamnotes).tag = gedtags.TNOTE
                         famnotes(numfamnotes).data = "(" & notetext & ") " & Left(tmptext, InStr(tmptext, vbCr) - 1)
                         tmptext = Mid(tmptext, InStr(tmptext, vbCr))
                     Else
                         famnotes(numfamnotes).level = 2
-                        famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                        famnotes(numfamnotes).tag = gedtags.TNOTE
                         famnotes(numfamnotes).data = tmptext
                         tmptext = ""
                     End If
@@ -647,36 +647,36 @@ Module conv_phpgedview
                 If marrtypetxt <> "" Or (Not iscivil And Not isreligious And Not isregistered And Not ispartners) Then
                     numfamnotes = numfamnotes + 1
                     famnotes(numfamnotes).level = 2
-                    famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                    famnotes(numfamnotes).tag = gedtags.TNOTE
                     famnotes(numfamnotes).data = marrtext
                     Do Until Len(tmptext) <= 0
                         tmptext = Mid(tmptext, 2)
                         numfamnotes = numfamnotes + 1
                         If InStr(tmptext, vbCr) > 0 Then
                             famnotes(numfamnotes).level = 2
-                            famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                            famnotes(numfamnotes).tag = gedtags.TNOTE
                             famnotes(numfamnotes).data = "(" & notetext & ") " & Left(tmptext, InStr(tmptext, vbCr) - 1)
                             tmptext = Mid(tmptext, InStr(tmptext, vbCr))
                         Else
                             famnotes(numfamnotes).level = 2
-                            famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+                            famnotes(numfamnotes).tag = gedtags.TNOTE
                             famnotes(numfamnotes).data = "(" & notetext & ") " & tmptext
                             tmptext = ""
                         End If
                     Loop
                 Else
-                    recsout(j).tag = gedtags.gedtag_MARL
+                    recsout(j).tag = gedtags.TMARL
                     j = j + 1
                     i = i + 1
                     Do Until i > UBound(recsin)
                         If recsin(i).level < "2" Then Exit Do
-                        If recsin(i).tag = gedtags.gedtag_NOTE Then
+                        If recsin(i).tag = gedtags.TNOTE Then
                             numfamnotes = numfamnotes + 1
                             famnotes(numfamnotes) = recsin(i)
                             famnotes(numfamnotes).data = "(" & notetext & ") " & recsin(i).data
                         Else
-                            If recsin(i).tag = gedtags.gedtag_MARB Then
-                                recsout(j).tag = gedtags.gedtag_MARL
+                            If recsin(i).tag = gedtags.TMARB Then
+                                recsout(j).tag = gedtags.TMARL
                                 j = j + 1
                             Else
                                 recnochange(i, j, recsin, recsout)
@@ -747,36 +747,36 @@ Module conv_phpgedview
         Do Until k > UBound(recsin)
             If recsin(k).level <= recsin(i).level Then Exit Do
             Select Case recsin(k).tag
-                Case Is = gedtags.gedtag_TEXT
+                Case Is = gedtags.TTEXT
                     text = text & recsin(k).data
-                Case Is = gedtags.gedtag_DATE
+                Case Is = gedtags.TDATE
                     pubdat = recsin(k).data
-                Case Is = gedtags.gedtag_PLAC
+                Case Is = gedtags.TPLAC
                     plac = recsin(k).data
-                Case Is = gedtags.gedtag_REFN
+                Case Is = gedtags.TREFN
                     ref = recsin(k).data
-                Case Is = gedtags.gedtag_REPO
+                Case Is = gedtags.TREPO
                     repo = recsin(k).data
-                Case Is = gedtags.gedtag_SOUR
+                Case Is = gedtags.TSOUR
                     sour = recsin(k).data
-                Case Is = gedtags.gedtag_NOTE
+                Case Is = gedtags.TNOTE
                     numnotes = numnotes + 1
                     notes(numnotes) = recsin(k).data
-                Case Is = gedtags.gedtag_CALN
+                Case Is = gedtags.TCALN
                     caln = recsin(k).data
-                Case Is = gedtags.gedtag_EVEN
+                Case Is = gedtags.TEVEN
                     even = recsin(k).data
-                Case Is = gedtags.gedtag_OBJE
+                Case Is = gedtags.TOBJE
                     obje = recsin(k).data
-                Case Is = gedtags.gedtag_AGNC
+                Case Is = gedtags.TAGNC
                     agn = recsin(k).data
-                Case Is = gedtags.gedtag_MEDI
+                Case Is = gedtags.TMEDI
                     medi = recsin(k).data
-                Case Is = gedtags.gedtag_TITL
+                Case Is = gedtags.TTITL
                     title = recsin(k).data
-                Case Is = gedtags.gedtag_PUBL
+                Case Is = gedtags.TPUBL
                     publ = recsin(k).data
-                Case Is = gedtags.gedtag_ABBR
+                Case Is = gedtags.TABBR
                     abbr = recsin(k).data
             End Select
             k = k + 1
@@ -785,13 +785,13 @@ Module conv_phpgedview
         j = j + 1
         ' These are written at level 1 whatever the source record's level; notes go one level
         ' below it.
-        If title <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.gedtag_TITL : recsout(j).data = title : j = j + 1
-        If abbr <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.gedtag_ABBR : recsout(j).data = abbr : j = j + 1
-        If text <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.gedtag_TEXT : recsout(j).data = text : j = j + 1
-        If publ <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.gedtag_PUBL : recsout(j).data = publ : j = j + 1
+        If title <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.TTITL : recsout(j).data = title : j = j + 1
+        If abbr <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.TABBR : recsout(j).data = abbr : j = j + 1
+        If text <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.TTEXT : recsout(j).data = text : j = j + 1
+        If publ <> "" Then recsout(j).level = 1 : recsout(j).tag = gedtags.TPUBL : recsout(j).data = publ : j = j + 1
         If numnotes > 0 Then
             For x = 1 To numnotes
-                recsout(j).level = recsin(i).level + 1 : recsout(j).tag = gedtags.gedtag_NOTE : recsout(j).data = notes(x) : j = j + 1
+                recsout(j).level = recsin(i).level + 1 : recsout(j).tag = gedtags.TNOTE : recsout(j).data = notes(x) : j = j + 1
             Next
         End If
         text = gedouttext(73)
@@ -819,7 +819,7 @@ Module conv_phpgedview
         ' The Mid statement never lengthens a string, so only the last character is overwritten,
         ' with a period; the trailing space is not added. The note is written only if at least one
         ' detail was appended after text 73.
-        If text <> gedouttext(73) Then Mid(text, Len(text), 2) = ". " : recsout(j).level = recsin(i).level + 1 : recsout(j).tag = gedtags.gedtag_NOTE : recsout(j).data = text : j = j + 1
+        If text <> gedouttext(73) Then Mid(text, Len(text), 2) = ". " : recsout(j).level = recsin(i).level + 1 : recsout(j).tag = gedtags.TNOTE : recsout(j).data = text : j = j + 1
         ' i is left on the last child, so the caller's increment moves past the whole source.
         i = k - 1
     End Sub
@@ -842,7 +842,7 @@ Module conv_phpgedview
         ' A pointer value of the form @...@ fetches the linked records from the data set;
         ' otherwise the following level-2 and deeper records are copied into refs from index 1.
         If recsin(i).data Like "@*@" Then
-            refs = gsets.dc(dsn).get_refsrecs(recsin(i).data, True, dialect_out)
+            refs = gsets.dc(dsn).refsrecs(gsets.dc(dsn).decoderefsnum(recsin(i).data & " RESI", False), True, dialect_out)
         Else
             k = 0
             Do Until k + i >= UBound(recsin)
@@ -857,88 +857,86 @@ Module conv_phpgedview
         Do Until k > UBound(refs)
             If refs(k).level < 2 Then Exit Do
             Select Case refs(k).tag
-                Case Is = gedtags.gedtag_ROOM
-                    resnr = refs(k).data
-                Case Is = gedtags.gedtag_SITE
+                Case Is = gedtags.TSITE
                     chan = refs(k).data
-                Case Is = gedtags.gedtag_ADDR
+                Case Is = gedtags.TADDR
                     plac = refs(k).data
-                Case Is = gedtags.gedtag_PHON
+                Case Is = gedtags.TPHON
                     phon = refs(k).data
-                Case Is = gedtags.gedtag_EMAI
+                Case Is = gedtags.T_EMAI
                     email = refs(k).data
-                Case Is = gedtags.gedtag_NOTE
+                Case Is = gedtags.TNOTE
                     numnotes = numnotes + 1
                     notes(numnotes) = refs(k).data
                     If k < UBound(refs) Then
                         ' A TYPE right under a NOTE becomes a NOTE at the same level, so it is
                         ' read as a further note, not as the residence type.
-                        If refs(k + 1).tag = gedtags.gedtag_TYPE AndAlso refs(k + 1).level >= refs(k).level Then
+                        If refs(k + 1).tag = gedtags.TTYPE AndAlso refs(k + 1).level >= refs(k).level Then
                             refs(k + 1).level = refs(k).level
                             refs(k + 1).tag = refs(k).tag
                         End If
                     End If
-                Case Is = gedtags.gedtag_WWW
+                Case Is = gedtags.T_WWW
                     web = refs(k).data
-                Case Is = gedtags.gedtag_OBJE
+                Case Is = gedtags.TOBJE
                     notice = refs(k).data
-                Case Is = gedtags.gedtag_TYPE
+                Case Is = gedtags.TTYPE
                     reftyp = refs(k).data
-                Case Is = gedtags.gedtag_AGNC
+                Case Is = gedtags.TAGNC
                     text = refs(k).data
             End Select
             k = k + 1
         Loop
         recsout(j).level = 1
-        recsout(j).tag = gedtags.gedtag_RESI
+        recsout(j).tag = gedtags.TRESI
         j = j + 1
         ' The TYPE record is written, even with empty data, whenever any of these details exists.
         If reftyp <> "" Or chan <> "" Or plac <> "" Or phon <> "" Or email <> "" Or web <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = gedtags.gedtag_TYPE
+            recsout(j).tag = gedtags.TTYPE
             recsout(j).data = reftyp
             j = j + 1
         End If
         If chan <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = gedtags.gedtag_CITY
+            recsout(j).tag = gedtags.TCITY
             recsout(j).data = chan
             j = j + 1
         End If
         If plac <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = gedtags.gedtag_ADDR
+            recsout(j).tag = gedtags.TADDR
             recsout(j).data = plac
             j = j + 1
         ElseIf phon <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = gedtags.gedtag_ADDR
+            recsout(j).tag = gedtags.TADDR
             recsout(j).data = phon
             j = j + 1
         End If
         If web <> "" Then
             recsout(j).level = 3
-            recsout(j).tag = gedtags.gedtag_CTRY
+            recsout(j).tag = gedtags.TCTRY
             recsout(j).data = web
             j = j + 1
         End If
         If notice <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = gedtags.gedtag_SUBJ
+            recsout(j).tag = gedtags.TSUBJ
             recsout(j).data = notice
             j = j + 1
         End If
         If numnotes > 0 Then
             For k = 1 To numnotes
                 recsout(j).level = 2
-                recsout(j).tag = gedtags.gedtag_NOTE
+                recsout(j).tag = gedtags.TNOTE
                 recsout(j).data = "" & notes(k)
                 j = j + 1
             Next
         End If
         If text <> "" Then
             recsout(j).level = 2
-            recsout(j).tag = gedtags.gedtag_NOTE
+            recsout(j).tag = gedtags.TNOTE
             recsout(j).data = gedouttext(86) & ": " & text
             j = j + 1
         End If
@@ -949,7 +947,7 @@ Module conv_phpgedview
         ' unchanged.
         numfamnotes = numfamnotes + 1
         famnotes(numfamnotes).level = 2
-        famnotes(numfamnotes).tag = gedtags.gedtag_NOTE
+        famnotes(numfamnotes).tag = gedtags.TNOTE
         famnotes(numfamnotes).data = varinlitteral(upfirst(gedouttext(86)), recsin(i).data)
     End Sub
     Public Sub opts_phpgedview_out()
@@ -971,7 +969,7 @@ Module conv_phpgedview
     End Sub
     Private Sub proc_indifamcnotepedi(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         recsout(j).level = 1
-        recsout(j).tag = gedtags.gedtag_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = "(" & gedouttext(55) & ") " & recsin(i).data
         j = j + 1
     End Sub
@@ -994,7 +992,7 @@ Module conv_phpgedview
             partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(tmpstr, False)).name)
         End If
         recsout(j).level = 1
-        recsout(j).tag = gedtags.gedtag_NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = "(" & upfirst(varinlitteral(gedouttext(91), partnername)) & ") " & recsin(i).data
         j = j + 1
     End Sub

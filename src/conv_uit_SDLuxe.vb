@@ -73,7 +73,7 @@ Module conv_uit_SDLuxe
                 ' header-style tags listed next keep their data as is.
                 If Right(recsin(i).data.Trim, 1) = "@" And recsin(i).level > 0 Then
                     Select Case recsin(i).tag  ' excludes first standard directives 
-                        Case gedtags.SOUR, gedtags.SSHA, gedtags.BASE, gedtags.MAP, gedtags.FILE
+                        Case gedtags.TSOUR, gedtags.TMAP, gedtags.TFILE
                         Case Else
                             Dim lev As Integer, tmpstr As String
                             lev = recsin(i).level
@@ -82,9 +82,9 @@ Module conv_uit_SDLuxe
                             tmpstr = recsin(i).data & " " & Mid(System.Enum.GetName(GetType(gedtags), recsin(i).tag), 2)
                             With gsets.dc(dsn)
                                 hlp = .decoderefsnum(tmpstr, False)
-                                ' For IMAGE lines a second lookup tries the key with PHOTO in
+                                ' For OBJE lines a second lookup tries the key with PHOTO in
                                 ' place of the tag name.
-                                If hlp <= 0 And recsin(i).tag = gedtags.IMAGE Then ' then it is sdluxe type
+                                If hlp <= 0 And recsin(i).tag = gedtags.TOBJE Then ' then it is sdluxe type
                                     tmpstr = recsin(i).data & " PHOTO"
                                     hlp = .decoderefsnum(tmpstr, False)
                                 End If
@@ -95,7 +95,7 @@ Module conv_uit_SDLuxe
                                     ' Example: a reference on a level 1 line (lev = 1) whose
                                     ' second referenced line has level 1 becomes a level 2 line at
                                     ' i + 1. The line at i keeps its tag but loses its data.
-                                    Dim refrecs() As gedcomrec = .get_refsrecs(hlp, False, dialect_out)
+                                    Dim refrecs() As gedcomrec = .refsrecs(hlp, False, dialect_out)
                                     recsin(i).data = ""
                                     For n As Integer = 2 To refrecs.GetUpperBound(0)
                                         insertgedcomrec(recsin, i + n - 1, -1, 1)
@@ -167,15 +167,15 @@ Module conv_uit_SDLuxe
                         Case "FAM HUSB NOTE"
                             proc_note(totallevel(currentlevel), i, ntcnt, recsin, notetemp, recsout, j)
                         Case "FAM ORDI"
-                            recsin(i).tag = gedtags.RELI 'moved from Misc even in gedcom 5.5.1
+                            recsin(i).tag = gedtags.TMARR 'moved from Misc even in gedcom 5.5.1
                             insertgedcomrec(recsin, i + 1, -1, 1)
                             recsin(i + 1).level = 2
-                            recsin(i + 1).tag = gedtags.EVEN
+                            recsin(i + 1).tag = gedtags.TTYPE
                             recsin(i + 1).data = "Religous"
                             ' With i stepped back, the increment at the bottom of the loop leaves
                             ' i unchanged. When ORDI sits at level 1, the retagged line is handled
-                            ' again on the next pass as FAM RELI, then its new level 2 EVEN child,
-                            ' both through Case Else.
+                            ' again on the next pass as FAM MARR, then its new level 2 TYPE child,
+                            ' both copied unchanged.
                             i -= 1
                         Case "FAM MARB"
                             recnochange(i, j, recsin, recsout)
@@ -439,7 +439,7 @@ Module conv_uit_SDLuxe
             j = notetemp.GetUpperBound(0)
             j += 1
             ReDim Preserve notetemp(j)
-            notetemp(j).tag = gedtags.NOTE
+            notetemp(j).tag = gedtags.TNOTE
 
             notetemp(j).level = 1
 
@@ -473,9 +473,9 @@ Module conv_uit_SDLuxe
                     notetemp(j).data = " (" & upfirst(gedouttext(100)) & ")"
                 Case "DEAT"
                     notetemp(j).data = " (" & upfirst(gedouttext(99)) & ")"
-                Case gedtags.SSHA
+                Case "SSHA"
                     notetemp(j).data = " (" & upfirst(gedouttext(141)) & ")"
-                Case gedtags.SOUR
+                Case "SOUR"
                     notetemp(j).data = " (" & upfirst(gedouttext(55)) & ")"
                 Case "NAME"
                     notetemp(j).data = " (" & upfirst(gedouttext(102)) & ")"
@@ -492,13 +492,13 @@ Module conv_uit_SDLuxe
             'toevoeging ged file
             While i < recsin.GetUpperBound(0)
                 Select Case recsin(i + 1).tag
-                    Case gedtags.CONC
+                    Case gedtags.TCONC
                         i = i + 1
                         notetemp(j).data &= recsin(i).data
-                    Case gedtags.COMA
+                    Case gedtags.TCOMA
                         i = i + 1
                         notetemp(j).data &= " " & recsin(i).data
-                    Case gedtags.CONT
+                    Case gedtags.TCONT
                         GoTo ontsn 'SDLuxe files cannot contain CONTs, skip now
                     Case Else
                         GoTo ontsn
@@ -520,13 +520,13 @@ ontsn:
             recnochange(i, j, recsin, recsout)
             While i < recsin.GetUpperBound(0)
                 Select Case recsin(i + 1).tag
-                    Case gedtags.CONC
+                    Case gedtags.TCONC
                         i = i + 1
                         notetemp(j).data &= recsin(i).data
-                    Case gedtags.COMA
+                    Case gedtags.TCOMA
                         i = i + 1
                         notetemp(j).data &= " " & recsin(i).data
-                    Case gedtags.CONT
+                    Case gedtags.TCONT
                         GoTo ontsn_einde 'SDLuxe files cannot contain CONTs, skip now
                     Case Else
                         GoTo ontsn_einde
@@ -561,7 +561,7 @@ ontsn_einde:
                     ntcntstart = InStr(startnotelevel, " ")
                     If ntcntstart > 0 Then startnotelevel = Left(startnotelevel, ntcntstart - 1)
                     notetemptmp.level = 1
-                    notetemptmp.tag = gedtags.NOTE
+                    notetemptmp.tag = gedtags.TNOTE
                     Select Case startnotelevel
                         Case "CHIL"
                             ' The person number is read with Val from the text after the last
@@ -595,9 +595,9 @@ ontsn_einde:
                             notetemptmp.data = " (" & upfirst(gedouttext(144) & " " & gedouttext(100)) & ")"
                         Case "DEAT"
                             notetemptmp.data = " (" & upfirst(gedouttext(144) & " " & gedouttext(99)) & ")"
-                        Case gedtags.SSHA
+                        Case "SSHA"
                             notetemptmp.data = " (" & upfirst(gedouttext(144) & " " & gedouttext(141)) & ")"
-                        Case gedtags.SOUR
+                        Case "SOUR"
                             notetemptmp.data = " (" & upfirst(gedouttext(144) & " " & gedouttext(55)) & ")"
                         Case "NAME"
                             notetemptmp.data = " (" & upfirst(gedouttext(144) & " " & gedouttext(102)) & ")"
@@ -703,7 +703,7 @@ ontsn_einde:
     ''' </summary>
     Private Sub proc_indifamcnotepedi(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         recsout(j).level = 1
-        recsout(j).tag = gedtags.NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = " (" & upfirst(gedouttext(55)) & ") " & recsin(i).data
         j += 1
     End Sub
@@ -731,7 +731,7 @@ ontsn_einde:
             partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(wifeid, False)).name)
         End If
         recsout(j).level = 1
-        recsout(j).tag = gedtags.NOTE
+        recsout(j).tag = gedtags.TNOTE
         recsout(j).data = " (" & upfirst(varinlitteral(gedouttext(56), partnername)) & ")) " & recsin(i).data
         j += 1
     End Sub

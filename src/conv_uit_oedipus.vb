@@ -1572,14 +1572,14 @@ Module conv_uit_oedipus
 
         Try
 
-            ' Numeric data is taken as a reference number for get_refsrecs. Val gives 0 for
+            ' Numeric data is taken as a reference number for refsrecs. Val gives 0 for
             ' non-numeric text, and the subrecords are then gathered from recsin instead.
             rtin = CInt(Val(recsin(i).data))
         Catch
             rtin = 0
         End Try
         If rtin > 0 Then
-            reft = gsets.dc(dsn).get_refsrecs(rtin, True, dialect_out)
+            reft = gsets.dc(dsn).refsrecs(rtin, True, dialect_out)
         Else
             'missende referenties lijn voor lijn opduiken
             rtin = 0

@@ -81,7 +81,7 @@ Module enrich_GDWIN
                     logsconsolelog("Voegt relatie " + gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).id + " toe uit huweltab.")
                     gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).chilcnt = 0
                     gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).numrecords = 3
-                    gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).set_records(1, "0 " + gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).id + " FAM")
+                    gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).records(1) = "0 " + gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).id + " FAM"
                 End With
                 relnum = gsets.dc(dsn).numrelations
                 ' IndexOf is zero-based and Mid is one-based, so +2 starts just past the tab. For
@@ -138,9 +138,9 @@ Module enrich_GDWIN
                 End If
                 With gsets.dc(dsn).fams(gsets.dc(dsn).numrelations)
                     .chilcnt = 0
-                    .set_records(2, "1 WIFE " + .wifeid)
+                    .records(2) = "1 WIFE " + .wifeid
                     logsconsolelog("Bruid = " + gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).wifeid)).name)
-                    .set_records(3, "1 HUSB " + .husbid)
+                    .records(3) = "1 HUSB " + .husbid
                     logsconsolelog("Bruidegom = " + gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).husbid)).name)
                 End With
                 relnum = gsets.dc(dsn).numrelations
@@ -151,14 +151,14 @@ Module enrich_GDWIN
                     ' the citation.
                     If marr <> "" Or pref <> "" Or marb <> "" Then
                         .numrecords += 1
-                        .set_records(.numrecords, "1 MARB")
+                        .records(.numrecords) = "1 MARB"
                         If marr <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 DATE " + marr)
+                            .records(.numrecords) = "2 DATE " + marr
                         End If
                         If pref <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 PLAC " + pref)
+                            .records(.numrecords) = "2 PLAC " + pref
                         End If
                         If marb <> "" Then insertaknu(161, 9, marb, relnum, dsn)
                         ' This note is only written when one of the three fields tested above is
@@ -167,50 +167,50 @@ Module enrich_GDWIN
                     End If
                     If doopdtot <> "" Or doopptot <> "" Or doopptov <> "" Then
                         .numrecords += 1
-                        .set_records(.numrecords, "1 MARR")
+                        .records(.numrecords) = "1 MARR"
                         If doopdtot <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 DATE " + doopdtot)
+                            .records(.numrecords) = "2 DATE " + doopdtot
                         End If
                         If doopptot <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 PLAC " + doopptot)
+                            .records(.numrecords) = "2 PLAC " + doopptot
                         End If
                         If doopptov <> "" Then insertaknu(164, 10, doopptov, relnum, dsn)
                         If voorttot <> "" Then insertfnot(164, voorttot, relnum, dsn)
                     End If
                     If begrdtot <> "" Or begrtot <> "" Or begrptot <> "" Then
                         .numrecords += 1
-                        .set_records(.numrecords, "1 ORDI")
+                        .records(.numrecords) = "1 ORDI"
                         If begrdtot <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 DATE " + begrdtot)
+                            .records(.numrecords) = "2 DATE " + begrdtot
                         End If
                         If begrtot <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 PLAC " + begrtot)
+                            .records(.numrecords) = "2 PLAC " + begrtot
                         End If
                         ' Unlike the other two events, this one also gets a RELI line.
                         If begrpl <> "" Then
                             .numrecords += 1
-                            .set_records(.numrecords, "2 RELI " + begrpl)
+                            .records(.numrecords) = "2 RELI " + begrpl
                         End If
                         If begrptot <> "" Then insertaknu(174, 11, begrptot, relnum, dsn)
                         If toevtot <> "" Then insertfnot(174, toevtot, relnum, dsn)
                     End If
                     If divr <> "" Then
                         .numrecords += 1
-                        .set_records(.numrecords, "1 DIV " + divr)
+                        .records(.numrecords) = "1 DIV " + divr
                     End If
                     ' Both spouses must exist as persons. Each gets a FAMS link back to the new
                     ' family.
                     sub_key = gsets.dc(dsn).fams(relnum).id
                     epsnum2 = gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(relnum).husbid)
                     gsets.dc(dsn).pers(epsnum2).numrecords += 1
-                    gsets.dc(dsn).pers(epsnum2).set_records(gsets.dc(dsn).pers(epsnum2).numrecords, "1 FAMS " + sub_key)
+                    gsets.dc(dsn).pers(epsnum2).records(gsets.dc(dsn).pers(epsnum2).numrecords) = "1 FAMS " + sub_key
                     epsnum2 = gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(relnum).wifeid)
                     gsets.dc(dsn).pers(epsnum2).numrecords += 1
-                    gsets.dc(dsn).pers(epsnum2).set_records(gsets.dc(dsn).pers(epsnum2).numrecords, "1 FAMS " + sub_key)
+                    gsets.dc(dsn).pers(epsnum2).records(gsets.dc(dsn).pers(epsnum2).numrecords) = "1 FAMS " + sub_key
                 End With
             Else
                 ' For a family already in the dataset, only citations are inserted, after the
@@ -361,19 +361,19 @@ Module enrich_GDWIN
                     .chilcnt = 1
                     .chilid(1) = kindid
                     .numrecords = 3
-                    .set_records(1, "0 " + pind2 + " FAM")
-                    .set_records(2, "1 WIFE " + moederid)
-                    .set_records(3, "1 CHIL " + kindid)
+                    .records(1) = "0 " + pind2 + " FAM"
+                    .records(2) = "1 WIFE " + moederid
+                    .records(3) = "1 CHIL " + kindid
                 End With
                 ' The child is the person at the current row's position, as checked above.
                 With gsets.dc(dsn).pers(relnum)
                     .numrecords += 1
-                    .set_records(.numrecords, "1 FAMC " + pind2)
+                    .records(.numrecords) = "1 FAMC " + pind2
                 End With
                 ' The mother must already be in the dataset for decodepersnum to find her.
                 With gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(moederid))
                     .numrecords += 1
-                    .set_records(.numrecords, "1 FAMS " + pind2)
+                    .records(.numrecords) = "1 FAMS " + pind2
                 End With
             End If
             If Val(nog2) >= 0 And nog1 = "-1" Then
@@ -390,17 +390,17 @@ Module enrich_GDWIN
                     .chilcnt = 1
                     .chilid(1) = kindid
                     .numrecords = 3
-                    .set_records(1, "0 " + pind2 + " FAM")
-                    .set_records(2, "1 HUSB " + vaderid)
-                    .set_records(3, "1 CHIL " + kindid)
+                    .records(1) = "0 " + pind2 + " FAM"
+                    .records(2) = "1 HUSB " + vaderid
+                    .records(3) = "1 CHIL " + kindid
                 End With
                 With gsets.dc(dsn).pers(relnum)
                     .numrecords += 1
-                    .set_records(.numrecords, "1 FAMC " + pind2)
+                    .records(.numrecords) = "1 FAMC " + pind2
                 End With
                 With gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(vaderid))
                     .numrecords += 1
-                    .set_records(.numrecords, "1 FAMS " + pind2)
+                    .records(.numrecords) = "1 FAMS " + pind2
                 End With
             End If
         Next relnum
@@ -520,7 +520,7 @@ Module enrich_GDWIN
                 ' becomes level 2.
                 .numrecords += 1 : .recs(.numrecords).level = 1 : .recs(.numrecords).tag = 192 : .recs(.numrecords).data = ""
                 For i = 2 To gsets.dc(dsn).refs(argiftenr1).numrecords
-                    .numrecords += 1 : .set_records(.numrecords, gsets.dc(dsn).refs(argiftenr1)(i))
+                    .numrecords += 1 : .records(.numrecords) = gsets.dc(dsn).refs(argiftenr1)(i)
                     .recs(.numrecords).level += 1
                 Next
                 nog = ""
@@ -528,10 +528,10 @@ Module enrich_GDWIN
                 ' a space. A date that formatdate returns blank is left out.
                 If Not (nogg = "" And naambet = "") Then
                     snogg = ""
-                    If nogg <> "" Then snogg = formatdate(nogg, True, "Persoon: " + .get_expname)
+                    If nogg <> "" Then snogg = formatdate(nogg, True, "Persoon: " + .expname)
                     If snogg.Trim <> "" Then nog = "FROM " + snogg
                     snogg = ""
-                    If naambet <> "" Then snogg = formatdate(naambet, True, "Persoon: " + .get_expname)
+                    If naambet <> "" Then snogg = formatdate(naambet, True, "Persoon: " + .expname)
                     If snogg.Trim <> "" Then nog += " TO " + snogg
                 End If
                 If nog <> "" Then
@@ -636,7 +636,7 @@ Module enrich_GDWIN
                 'toelichtende tekst
                 If refnr = 2 Then
                     .numrecords += 1
-                    .set_records(.numrecords, "2 NOTE (Alleen secundaire informatie)")
+                    .records(.numrecords) = "2 NOTE (Alleen secundaire informatie)"
                 End If
                 pi = False
                 If gsets.dc(dsn).numrefblocks > 0 Then

@@ -463,6 +463,13 @@ Public Module commonconstandstrucs
         T_SCHEMASOLVE
         TSPFX
         TLANC
+        TCOMA
+        TSITE
+        T_RELA
+        TNODE
+        TSNOT
+        TREPL
+        TNCHI
     End Enum
     Public Structure insert
         Public personid As Integer

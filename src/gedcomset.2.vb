@@ -391,7 +391,7 @@ Partial Public Structure gedcomset
             Dim whofrom As String
             Dim pos2 As Integer, pos3 As Integer, lastlevel As Integer
             Select Case recs(usedi).tag
-                Case gedtags.gsfams
+                Case gedtags.TFAMC
                     startrecbeforefams = False
                     bridfam = decodefamsnum(recs(usedi).data, False)
                     If bridfam >= 0 Then
@@ -401,7 +401,7 @@ Partial Public Structure gedcomset
                         End If
 
                         reccopy(reccopylen).level = 1
-                        reccopy(reccopylen).tag = gedtags.gsfams
+                        reccopy(reccopylen).tag = gedtags.TFAMC
                         ' With noexpandfam only the raw family id is written and expansion stops.
                         ' With shownummers the raw id is kept, then the expansion below still
                         ' runs.
@@ -412,19 +412,19 @@ Partial Public Structure gedcomset
 
                         If usedi < recs.GetUpperBound(0) Then
                             ' In VB And binds tighter than Or. This reads as a level-2 note not
-                            ' starting with "@", or a level-2 fnote, or a level-2 source. Unlike
-                            ' the cgspfams branch, the matched record is not removed from recs, so
+                            ' starting with "@", or a level-2 PEDI, or a level-2 source. Unlike
+                            ' the FAMS branch, the matched record is not removed from recs, so
                             ' the next pass of the loop still handles it.
-                            If recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.gsnote _
+                            If recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.TNOTE _
                                 And Left(recs(usedi + 1).data, 1) <> "@" _
-                                Or (recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.gsfnote _
-                                Or recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.cgssour) Then 'xrefremove
+                                Or (recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.TPEDI _
+                                Or recs(usedi + 1).level = 2 And recs(usedi + 1).tag = gedtags.TSOUR) Then 'xrefremove
                                 reccopylen = reccopylen + 1
                                 If reccopylen > reccopy.GetUpperBound(0) Then
                                     ReDim Preserve reccopy(reccopylen + 100)
                                 End If
                                 reccopy(reccopylen).level = recs(usedi + 1).level + System.Convert.ToByte(1)
-                                reccopy(reccopylen).tag = gedtags.gsfams
+                                reccopy(reccopylen).tag = gedtags.TFAMC
                                 ' Mid(...,2) drops the first character of the enum name, and the
                                 ' result is used as a text prefix for the note data.
                                 reccopy(reccopylen).data = Mid([Enum].GetName(GetType(gedtags), recs(usedi + 1).tag), 2) + " " + recs(usedi + 1).data
@@ -440,7 +440,7 @@ Partial Public Structure gedcomset
 
                                 reccopy(reccopylen).level = recs(usedi).level + System.Convert.ToByte(1)
                                 reccopy(reccopylen).tag = recs(usedi).tag
-                                reccopy(reccopylen).data = "Vader: " + pers(Me.decodepersnum(fams(bridfam).husbid)).get_expname(False)
+                                reccopy(reccopylen).data = "Vader: " + pers(Me.decodepersnum(fams(bridfam).husbid)).expname(False)
                             End If
                         End If
                         If fams(bridfam).wifeid IsNot Nothing Then
@@ -452,7 +452,7 @@ Partial Public Structure gedcomset
 
                                 reccopy(reccopylen).level = recs(usedi).level + System.Convert.ToByte(1)
                                 reccopy(reccopylen).tag = recs(usedi).tag
-                                reccopy(reccopylen).data = "Moeder: " + pers(Me.decodepersnum(fams(bridfam).wifeid)).get_expname(False)
+                                reccopy(reccopylen).data = "Moeder: " + pers(Me.decodepersnum(fams(bridfam).wifeid)).expname(False)
                             End If
                         End If
                         ' chilid is read from index 1. The person themselves and any child whose
@@ -476,11 +476,11 @@ Partial Public Structure gedcomset
                                 reccopy(reccopylen).tag = recs(usedi).tag
                                 reccopy(reccopylen).data = whofrom
                                 reccopy(reccopylen).data = reccopy(reccopylen).data _
-                                     + pers(Me.decodepersnum(fams(bridfam).chilid(p))).get_expname(False)
+                                     + pers(Me.decodepersnum(fams(bridfam).chilid(p))).expname(False)
                             End If
                         Next
                     End If
-                Case gedtags.cgspfams '' relshipss of kids 144
+                Case gedtags.TFAMS '' relshipss of kids 144
 
                     startrecbeforechilfams = False
                     bridfam = Me.decodefamsnum(recs(usedi).data, False)
@@ -488,7 +488,7 @@ Partial Public Structure gedcomset
                         reccopylen = reccopylen + 1
                         If reccopylen > reccopy.GetUpperBound(0) Then ReDim Preserve reccopy(reccopylen + 100)
                         reccopy(reccopylen).level = 1
-                        reccopy(reccopylen).tag = gedtags.cgspfams  ''144tag relation with child af
+                        reccopy(reccopylen).tag = gedtags.TFAMS  ''144tag relation with child af
                         If noexpandfam Or shownummers Then  '' if noexpan then dont need any gf data so write gfams tagrec and quit
                             reccopy(reccopylen).data = recs(usedi).data
                             If noexpandfam Then GoTo nextusedi3
@@ -496,10 +496,10 @@ Partial Public Structure gedcomset
 
                         If usedi < recs.GetUpperBound(0) Then
                             ' And binds tighter than Or here too: a level-3 note not starting with
-                            ' "@", or a level-3 fnote.
-                            If recs(usedi + 1).level = 3 And recs(usedi + 1).tag = gedtags.gsnote _
+                            ' "@", or a level-3 PEDI.
+                            If recs(usedi + 1).level = 3 And recs(usedi + 1).tag = gedtags.TNOTE _
                                  And Left(recs(usedi + 1).data, 1) <> "@" _
-                               Or recs(usedi + 1).level = 3 And recs(usedi + 1).tag = gedtags.gsfnote Then 'xrefremove
+                               Or recs(usedi + 1).level = 3 And recs(usedi + 1).tag = gedtags.TPEDI Then 'xrefremove
                                 reccopylen = reccopylen + 1
                                 If reccopylen > reccopy.GetUpperBound(0) Then
                                     ReDim Preserve reccopy(reccopylen + 100)
@@ -520,17 +520,17 @@ Partial Public Structure gedcomset
                             reccopy(reccopylen).tag = famrecs(p).tag
                             reccopy(reccopylen).data = famrecs(p).data
                             Select Case reccopy(reccopylen).tag
-                                Case gedtags.gshusb
+                                Case gedtags.THUSB
                                     pos2 = Me.decodepersnum(fams(bridfam).husbid)
                                     If pos2 >= 1 Then reccopy(reccopylen).data = _
                                     "Mannelijke partner: " _
-                                    + pers(pos2).get_expname(False)
-                                Case gedtags.gswife
+                                    + pers(pos2).expname(False)
+                                Case gedtags.TWIFE
                                     pos2 = Me.decodepersnum(fams(bridfam).wifeid)
                                     If pos2 >= 1 Then reccopy(reccopylen).data = _
                                     "Vrouwelijke partner: " _
-                                    + pers(pos2).get_expname(False)
-                                Case gedtags.gschil
+                                    + pers(pos2).expname(False)
+                                Case gedtags.TCHIL
                                     pos2 = Me.decodepersnum(reccopy(reccopylen).data)
                                     If pos2 >= 1 Then
                                         Select Case pers(pos2).sex
@@ -543,7 +543,7 @@ Partial Public Structure gedcomset
                                         End Select
                                         pos3 = Me.decodepersnum(famrecs(p).data)
                                         If pos3 > 0 Then
-                                            reccopy(reccopylen).data = whofrom + pers(pos3).get_expname(False)
+                                            reccopy(reccopylen).data = whofrom + pers(pos3).expname(False)
                                         Else
                                             reccopy(reccopylen).data = reccopy(reccopylen).data + " " + famrecs(p).data '' should be name enclosed in /
                                         End If
@@ -556,7 +556,7 @@ Partial Public Structure gedcomset
                         Next
                     End If
 
-                Case gedtags.gsnote
+                Case gedtags.TNOTE
 
                     If Not recs(usedi).data Is Nothing Then
                         ' Only data of the form "@...@" is treated as a reference, and only when
@@ -570,7 +570,7 @@ Partial Public Structure gedcomset
                             If persnoter > 0 Then 'ie if a note record then we have an id @720@ as data
                                 ''value was residing in data field of recs(usedi).data, ie note
                                 Dim notesrecs() As gedcomrec
-                                notesrecs = Me.get_refsrecsfilled(persnoter, False, "")
+                                notesrecs = Me.refsrecsfilled(persnoter, False, "")
                                 If notesrecs.GetUpperBound(0) >= 2 Then
                                     Dim morelevels As Integer = recs(usedi).level
                                     recs(usedi).data = ""
@@ -584,11 +584,11 @@ Partial Public Structure gedcomset
                                     reccopy(reccopylen).data = notesrecs(2).data
                                     For p = 3 To notesrecs.GetUpperBound(0)
                                         Select Case notesrecs(p).tag
-                                            Case gedtags.gssour
+                                            Case gedtags.TSOUR
                                                 reccopylen = reccopylen + 1
                                                 reccopy(reccopylen) = notesrecs(p)
                                                 reccopy(reccopylen).level = morelevels
-                                            Case gedtags.gsccont ''+1 + = for concats as these dont increment level number
+                                            Case gedtags.TCONC ''+1 + = for concats as these dont increment level number
                                                 If concnoblank = 1 Then
                                                     reccopy(reccopylen).data = reccopy(reccopylen).data + " " + notesrecs(p).data
                                                 Else
@@ -612,7 +612,7 @@ Partial Public Structure gedcomset
                     End If
 
                 ''case dname
-                Case gedtags.cgnamedis ''permits ok
+                Case gedtags.T_NAME ''permits ok
                     reccopylen = reccopylen + 1
                     reccopy(reccopylen) = recs(usedi)
 
@@ -632,14 +632,14 @@ Partial Public Structure gedcomset
                             If persnoter > 0 Then 'ie if a note record then we have an id @720@ as data
                                 ''value was residing in data field of recs(usedi).data, ie note
                                 Dim notesrecs() As gedcomrec
-                                notesrecs = Me.get_refsrecsfilled(persnoter, False, "")
+                                notesrecs = Me.refsrecsfilled(persnoter, False, "")
                                 If notesrecs.GetUpperBound(0) >= 2 Then ''if occurs put in to a box list
                                     recs(usedi).data = ""
                                     reccopylen = reccopylen + 1
                                     reccopy(reccopylen) = recs(usedi)
                                     Dim morelevels As Integer = recs(usedi).level
                                     Dim addlevels As Integer = 0   ''** need to reset to 0 ofr each use
-                                    ' Unlike the gsnote branch, this loop starts at record 2, so
+                                    ' Unlike the NOTE branch, this loop starts at record 2, so
                                     ' that line becomes its own record. Levels are added to
                                     ' morelevels here rather than replaced by it.
                                     For p = 2 To notesrecs.GetUpperBound(0)
@@ -649,8 +649,8 @@ Partial Public Structure gedcomset
 
                                         Select Case notesrecs(p).tag
 
-                                            Case gedtags.gssour 'editing
-                                                If notesrecs(p - 1).tag = gedtags.gsdnamedat Or notesrecs(p - 1).tag = gedtags.cgsrin Then
+                                            Case gedtags.TSOUR 'editing
+                                                If notesrecs(p - 1).tag = gedtags.TDATE Or notesrecs(p - 1).tag = gedtags.TRIN Then
                                                     reccopylen = reccopylen + 1
                                                     reccopy(reccopylen) = notesrecs(p)
                                                     reccopy(reccopylen).level = reccopy(reccopylen).level + morelevels
@@ -663,7 +663,7 @@ Partial Public Structure gedcomset
 
                                             ' Continuation lines are joined onto the most recently
                                             ' written output record, not onto a new one.
-                                            Case gedtags.gsccont
+                                            Case gedtags.TCONC
                                                 If concnoblank = 1 Then
                                                     reccopy(reccopylen).data = reccopy(reccopylen).data + " " + notesrecs(p).data
                                                 Else

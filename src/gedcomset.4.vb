@@ -147,7 +147,7 @@ Partial Public Structure gedcomset
                 ' An id ending in "#" marks a removed record, and such a record is not copied.
                 If Not Right(gsets.dc(dssn).pers(z).id, 1) = "#" Then
 
-                    Dim tmpr As gedcomrec() = gsets.dc(dsnin).item(z, False)
+                    Dim tmpr As gedcomrec() = gsets.dc(dsnin).persrecs(z, False)
                     tmppers += 1
                     pers(tmppers) = gsets.dc(dssn).pers(z)
                     pers(tmppers).numrecords = tmpr.GetUpperBound(0)

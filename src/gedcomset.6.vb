@@ -43,7 +43,7 @@ Partial Public Structure gedcomset
                 For famcctr = 1 To .numrecords
                     ' A FAMC family is one where this person is a child, so marking its children
                     ' marks this person's siblings, this person included.
-                    If .recs(famcctr).tag = gedtags._famc Then
+                    If .recs(famcctr).tag = gedtags.TFAMC Then
                         famcnum = gsets.dc(dsn).decodefamsnum(recs(famcctr).data, False)
                         If (famcnum > 0) Then
                             With gsets.dc(dsn).fams(famcnum) : .filtered = True
@@ -60,7 +60,7 @@ Partial Public Structure gedcomset
                 Next famcctr
                 'the parents
                 For famcparctr = 1 To .numrecords
-                    If .recs(famcparctr).tag = gedtags._famc Then
+                    If .recs(famcparctr).tag = gedtags.TFAMC Then
                         famcparnum = gsets.dc(dsn).decodefamsnum(recs(famcparctr).data, False)
                         If (famcparnum > 0) Then
                             With gsets.dc(dsn).fams(famcparnum) : .filtered = True
@@ -81,7 +81,7 @@ Partial Public Structure gedcomset
                 ' A FAMS family is one where this person is a spouse, so its children are this
                 ' person's own children.
                 For famsctr = 1 To .numrecords
-                    If .recs(famsctr).tag = gedtags._fams Then
+                    If .recs(famsctr).tag = gedtags.TFAMS Then
                         famsnum = gsets.dc(dsn).decodefamsnum(recs(famsctr).data, False)
                         If (famsnum > 0) Then
                             With gsets.dc(dsn).fams(famsnum) : .filtered = True
@@ -98,7 +98,7 @@ Partial Public Structure gedcomset
                 Next famsctr
                 ' the spouses
                 For famsspousectr = 1 To .numrecords
-                    If .recs(famsspousectr).tag = gedtags._fams Then
+                    If .recs(famsspousectr).tag = gedtags.TFAMS Then
                         famsspousenum = gsets.dc(dsn).decodefamsnum(recs(famsspousectr).data, False)
                         If (famsspousenum > 0) Then
                             With gsets.dc(dsn).fams(famsspousenum) : .filtered = True
@@ -250,10 +250,10 @@ Partial Public Structure gedcomset
                     If marrdates Is Nothing Then
                         If .hasfams Then
                             For Each myrec As gedcomrec In .recs
-                                If myrec.tag = gedtags._fams Then
+                                If myrec.tag = gedtags.TFAMS Then
                                     For Each myrec2 As gedcomrec In gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(myrec.data, False)).recs
                                         With myrec2
-                                            If .tag = gedtags._marr_date Then
+                                            If .tag = gedtags.TDATE Then
                                                 If marrdates Is Nothing Then
                                                     ReDim marrdates(0)
                                                 Else
@@ -338,7 +338,7 @@ Partial Public Structure gedcomset
                     Select Case recs(ctr).tag
                         ' Titles, occupations and religion are added in record order, before any
                         ' birth or baptism part.
-                        Case gedtags._titl, gedtags._occu, gedtags._reli
+                        Case gedtags.TTITL, gedtags.TOCCU, gedtags.TRELI
                             outstr = outstr & recs(ctr).data & ", "
                     End Select
                 Next
@@ -474,8 +474,8 @@ Partial Public Structure gedcomset
                                 If .level = 0 Then
                                     ' Level-0 lines put data before the tag, in the form "0 @id@
                                     ' tag", while other levels put the tag first. Mid(...,2) drops
-                                    ' the first character of the enum name, so _titl is written as
-                                    ' titl.
+                                    ' the first character of the enum name, so TTITL is written as
+                                    ' TITL.
                                     alldata(ctr) = recs(ctr).level.ToString() & " " & .data & " " & Mid(System.Enum.GetName(GetType(gedtags), .tag), 2)
                                 Else
                                     alldata(ctr) = recs(ctr).level.ToString() & " " & Mid(System.Enum.GetName(GetType(gedtags), .tag), 2) & " " & .data

@@ -234,7 +234,7 @@ Partial Public Structure gedcomset
             If id.EndsWith("#") Then Exit Sub
 
             If Not recs Is Nothing Then
-                tempString = "Regel toegepast op persoon " & get_expname(False)
+                tempString = "Regel toegepast op persoon " & expname(False)
 
                 For lo1 = 1 To numrecords
                     ltag = recs(lo1).tag
@@ -361,29 +361,29 @@ Partial Public Structure gedcomset
                         If recs(lo1).level = 2 Then
                             Select Case taglevel
                                 Case 103
-                                    birtdate = formatdate(recs(lo1).data, calledbytestdata, get_expname(False))
+                                    birtdate = formatdate(recs(lo1).data, calledbytestdata, expname(False))
                                     recs(lo1).data = birtdate
 
                                     cbirtdate = calcdate(birtdate)
                                 Case 110
-                                    chrdate = formatdate(recs(lo1).data, calledbytestdata, get_expname(False))
+                                    chrdate = formatdate(recs(lo1).data, calledbytestdata, expname(False))
                                     recs(lo1).data = chrdate
                                     cchrdate = calcdate(chrdate)
 
                                 Case 126
-                                    deatdate = formatdate(recs(lo1).data, calledbytestdata, get_expname(False))
+                                    deatdate = formatdate(recs(lo1).data, calledbytestdata, expname(False))
                                     recs(lo1).data = deatdate
 
                                     cdeatdate = calcdate(deatdate)
 
                                 Case 104, 121
-                                    buridate = formatdate(recs(lo1).data, calledbytestdata, get_expname(False))
+                                    buridate = formatdate(recs(lo1).data, calledbytestdata, expname(False))
                                     recs(lo1).data = buridate
                                     cburidate = calcdate(buridate)
 
                                 Case Else
                                     ' Dates under any other event are still normalised in place.
-                                    recs(lo1).data = formatdate(recs(lo1).data, calledbytestdata, get_expname(False))
+                                    recs(lo1).data = formatdate(recs(lo1).data, calledbytestdata, expname(False))
 
                             End Select
 
@@ -539,7 +539,7 @@ Partial Public Structure gedcomset
             If Not tempA Then
                 lo1 += 1
                 Me.numrecords = lo1
-                set_records(lo1, "1 BIRT")
+                records(lo1) = "1 BIRT"
             End If
 
             ' Runs after the a* fields are chosen, so adeatdate and cadeatdate keep their death or

@@ -176,8 +176,8 @@ Partial Public Structure gedcomset
             origid = id
             For i = 1 To recs.GetUpperBound(0)
                 Select Case recs(i).tag
-                    Case commonconstandstrucs.gedtags._CHAN
-                        ' Change dates are only reformatted when the call stack contains
+                    Case commonconstandstrucs.gedtags.TDATE
+                        ' Dates are only reformatted when the call stack contains
                         ' gedcom_in. The block id goes to formatdate as context text.
                         If Environment.StackTrace.ToLower.IndexOf("gedcom_in") > 0 Then
                             recs(i).data = formatdate(recs(i).data, True, "Blok dat start met " + id)

@@ -291,11 +291,11 @@ Partial Public Structure gedcomset
                Dim virtloopfound As Boolean
                wantlevel = 99
                virtloopfound = False
-               ' A notimp record sets wantlevel to its own level, so the following lines are
-               ' skipped until one comes with a level number no greater than it. For a notimp at
+               ' A _PRIVATE record sets wantlevel to its own level, so the following lines are
+               ' skipped until one comes with a level number no greater than it. For a _PRIVATE at
                ' level 1, its level 2 and 3 lines are dropped and the next level 1 line is kept.
                For tt = 1 To virtrecs.GetUpperBound(0)
-                  If virtrecs(tt).tag = commonconstandstrucs.gedtags.notimp Then
+                  If virtrecs(tt).tag = commonconstandstrucs.gedtags.T_PRIVATE Then
                      wantlevel = virtrecs(tt).level
                   Else
                      If virtrecs(tt).level <= wantlevel Then
@@ -326,11 +326,11 @@ Partial Public Structure gedcomset
                      nperss(nperss2) = virtrecs(tt)
                   ElseIf virtrecs(tt).level = 1 Then
                      Select Case virtrecs(tt).tag
-                        Case commonconstandstrucs.gedtags.name
+                        Case commonconstandstrucs.gedtags.TNAME
                            virtloopfound = False
                            nperss2 += 1
                            nperss(nperss2) = virtrecs(tt)
-                        Case commonconstandstrucs.gedtags.note, commonconstandstrucs.gedtags.source, commonconstandstrucs.gedtags.refn, commonconstandstrucs.gedtags.nchi, commonconstandstrucs.gedtags.fams, commonconstandstrucs.gedtags.famc, commonconstandstrucs.gedtags.sex, commonconstandstrucs.gedtags.rin
+                        Case commonconstandstrucs.gedtags.TNOTE, commonconstandstrucs.gedtags.TSOUR, commonconstandstrucs.gedtags.TREFN, commonconstandstrucs.gedtags.TNCHI, commonconstandstrucs.gedtags.TFAMS, commonconstandstrucs.gedtags.TFAMC, commonconstandstrucs.gedtags.TSEX, commonconstandstrucs.gedtags.TRIN
                            virtloopfound = True
                            nperss2 += 1
                            nperss(nperss2) = virtrecs(tt)
@@ -359,11 +359,11 @@ Partial Public Structure gedcomset
                      nperss(nperss2) = virtrecs(tt)
                   ElseIf virtrecs(tt).level = 1 Then
                      Select Case virtrecs(tt).tag
-                        Case commonconstandstrucs.gedtags.name, commonconstandstrucs.gedtags.sex
+                        Case commonconstandstrucs.gedtags.TNAME, commonconstandstrucs.gedtags.TSEX
                            virtloopfound = False
                            nperss2 += 1
                            nperss(nperss2) = virtrecs(tt)
-                        Case commonconstandstrucs.gedtags.note, commonconstandstrucs.gedtags.source, commonconstandstrucs.gedtags.refn
+                        Case commonconstandstrucs.gedtags.TNOTE, commonconstandstrucs.gedtags.TSOUR, commonconstandstrucs.gedtags.TREFN
                            virtloopfound = True
                            nperss2 += 1
                            nperss(nperss2) = virtrecs(tt)
@@ -385,14 +385,14 @@ Partial Public Structure gedcomset
                ReDim persresultrecs(3)
                persresultrecs(1) = pers(i).recs(1)
                persresultrecs(2).level = 1
-               persresultrecs(2).tag = commonconstandstrucs.gedtags.name
+               persresultrecs(2).tag = commonconstandstrucs.gedtags.TNAME
                persresultrecs(2).data = pers(i).name
                persresultrecs(3).level = 1
-               persresultrecs(3).tag = commonconstandstrucs.gedtags.sex
+               persresultrecs(3).tag = commonconstandstrucs.gedtags.TSEX
                persresultrecs(3).data = pers(i).sex
                Dim tt As Integer
                For tt = 1 To pers(i).numrecords
-                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.refn Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.note Then
+                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Then
                      ReDim Preserve persresultrecs(persresultrecs.GetUpperBound(0) + 1)
                      persresultrecs(persresultrecs.GetUpperBound(0)) = pers(i).recs(tt)
                   End If
@@ -402,16 +402,16 @@ Partial Public Structure gedcomset
                ReDim persresultrecs(3)
                persresultrecs(1) = pers(i).recs(1)
                persresultrecs(2).level = 1
-               persresultrecs(2).tag = commonconstandstrucs.gedtags.name
+               persresultrecs(2).tag = commonconstandstrucs.gedtags.TNAME
                ' As level 4, but the name is masked; in GEDCOM the slashes mark "Filter" as the
                ' surname.
                persresultrecs(2).data = "Privacy/Filter/"
                persresultrecs(3).level = 1
-               persresultrecs(3).tag = commonconstandstrucs.gedtags.sex
+               persresultrecs(3).tag = commonconstandstrucs.gedtags.TSEX
                persresultrecs(3).data = pers(i).sex
                Dim tt As Integer
                For tt = 1 To pers(i).numrecords
-                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.refn Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.note Then
+                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Then
                      ReDim Preserve persresultrecs(persresultrecs.GetUpperBound(0) + 1)
                      persresultrecs(persresultrecs.GetUpperBound(0)) = pers(i).recs(tt)
                   End If
@@ -466,7 +466,7 @@ Partial Public Structure gedcomset
             If Not (fams(i).filtered And lookforfilter) Then Return CType(nfamss.Clone(), commonconstandstrucs.gedcomrec())
             ' A filter level not handled below ends the Get without a return, which gives Nothing.
             Select Case filterlevel
-               ' Levels 1 and 2 keep everything except notimp records and the deeper lines under
+               ' Levels 1 and 2 keep everything except _PRIVATE records and the deeper lines under
                ' them.
                Case 1, 2
                   Dim nfamss2(100) As commonconstandstrucs.gedcomrec
@@ -475,7 +475,7 @@ Partial Public Structure gedcomset
                   wantlevel = 99
                   virtloopfound = False
                   For tt = 1 To nfamss.GetUpperBound(0)
-                     If nfamss(tt).tag = commonconstandstrucs.gedtags.notimp Then
+                     If nfamss(tt).tag = commonconstandstrucs.gedtags.T_PRIVATE Then
                         wantlevel = nfamss(tt).level
                      Else
                         If nfamss(tt).level <= wantlevel Then
@@ -497,7 +497,7 @@ Partial Public Structure gedcomset
                         nfamss2(kk) = nfamss(tt)
                      Else
                         Select Case nfamss(tt).tag
-                           Case commonconstandstrucs.gedtags.chan, commonconstandstrucs.gedtags.asstag, commonconstandstrucs.gedtags.chil, commonconstandstrucs.gedtags.attr, commonconstandstrucs.gedtags.sour, commonconstandstrucs.gedtags.asso, commonconstandstrucs.gedtags.husb, commonconstandstrucs.gedtags.wife, commonconstandstrucs.gedtags.subm
+                           Case commonconstandstrucs.gedtags.THUSB, commonconstandstrucs.gedtags.TWIFE, commonconstandstrucs.gedtags.TCHIL, commonconstandstrucs.gedtags.TNCHI, commonconstandstrucs.gedtags.TSOUR, commonconstandstrucs.gedtags.TASSO, commonconstandstrucs.gedtags.THUSB, commonconstandstrucs.gedtags.TWIFE, commonconstandstrucs.gedtags.TSUBM
                               kk = kk + 1
                               nfamss2(kk) = nfamss(tt)
                         End Select
@@ -505,7 +505,7 @@ Partial Public Structure gedcomset
                   Next
                   ReDim Preserve nfamss2(kk)
                   Return CType(nfamss2.Clone, commonconstandstrucs.gedcomrec())
-               ' Levels 4 and 5 keep only the level 0 record and change, association and child
+               ' Levels 4 and 5 keep only the level 0 record and husband, wife and child
                ' lines.
                Case 4, 5
                   Dim nfamss2(100) As commonconstandstrucs.gedcomrec
@@ -516,7 +516,7 @@ Partial Public Structure gedcomset
                         nfamss2(kk) = nfamss(tt)
                      Else
                         Select Case nfamss(tt).tag
-                           Case commonconstandstrucs.gedtags.chan, commonconstandstrucs.gedtags.asstag, commonconstandstrucs.gedtags.chil
+                           Case commonconstandstrucs.gedtags.THUSB, commonconstandstrucs.gedtags.TWIFE, commonconstandstrucs.gedtags.TCHIL
                               kk = kk + 1
                               nfamss2(kk) = nfamss(tt)
                         End Select
@@ -541,8 +541,8 @@ Partial Public Structure gedcomset
                         nfamss2(kk) = nfamss(tt)
                      Else
                         Select Case nfamss(tt).tag
-                           Case commonconstandstrucs.gedtags.chan, commonconstandstrucs.gedtags.asstag, commonconstandstrucs.gedtags.chil
-                              ' Change, association and child lines survive only when the person
+                           Case commonconstandstrucs.gedtags.THUSB, commonconstandstrucs.gedtags.TWIFE, commonconstandstrucs.gedtags.TCHIL
+                              ' Husband, wife and child lines survive only when the person
                               ' numbered by their data is not filtered.
                               husb2 = CInt(Val(nfamss(tt).data))
                               If pers(husb2).filtered = False Then
@@ -653,9 +653,9 @@ Partial Public Structure gedcomset
          s = 2
          While s <= nfamss.GetUpperBound(0)
             If nfamss(s).data Is Nothing Then nfamss(s).data = ""
-            ' Change, association and child lines are never expanded; famsrecs reads the data of
+            ' Husband, wife and child lines are never expanded; famsrecs reads the data of
             ' these lines as person numbers.
-            If Not nfamss(s).tag = commonconstandstrucs.gedtags.chan And Not nfamss(s).tag = commonconstandstrucs.gedtags.asstag And Not nfamss(s).tag = commonconstandstrucs.gedtags.chil Then
+            If Not nfamss(s).tag = commonconstandstrucs.gedtags.THUSB And Not nfamss(s).tag = commonconstandstrucs.gedtags.TWIFE And Not nfamss(s).tag = commonconstandstrucs.gedtags.TCHIL Then
                If nfamss(s).data <> "" Then
                   If nfamss(s).data.StartsWith("@") And nfamss(s).data.EndsWith("@") Then
                      Dim refnrref As Integer = decoderefsnum(nfamss(s).data & " " & Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), nfamss(s).tag), 2), False)

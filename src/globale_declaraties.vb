@@ -164,7 +164,7 @@ Partial Structure famrecords
             ' to that event.
             If recs(i).level = 1 Then onderwerp = recs(i).tag
             Select Case recs(i).tag
-                Case gedtags.date
+                Case gedtags.TDATE
                     If recs(i).level = 2 Then
                         ' Dates are reformatted only when the call stack includes gedcom_in. Calls
                         ' from anywhere else leave the date text unchanged.
@@ -178,40 +178,40 @@ Partial Structure famrecords
                             ' only if none is set yet. So a MARR date wins whatever order the two
                             ' events appear in.
                             Select Case onderwerp
-                                Case gedtags.marr
+                                Case gedtags.TMARR
                                     startdate = recs(i).data
-                                Case gedtags.marb
+                                Case gedtags.TMARB
                                     If startdate = "" = True Then
                                         startdate = recs(i).data
                                     End If
                             End Select
                         End If
                     End If
-                Case gedtags.place
+                Case gedtags.TPLAC
                     'test is toegevoegd vanwege corrupte gedcomrecord
                     If recs(i).level = 2 Then
                         If recs(i).level = 1 Then
                             startplac = recs(i).data
                         Else
                             Select Case onderwerp
-                                Case gedtags.marr
+                                Case gedtags.TMARR
                                     startplac = recs(i).data
-                                Case gedtags.marb
+                                Case gedtags.TMARB
                                     If startplac = "" = True Then
                                         startplac = recs(i).data
                                     End If
                             End Select
                         End If
                     End If
-                Case gedtags.children
+                Case gedtags.TCHIL
                     chilcnt += 1
                     ReDim Preserve chilid(chilcnt)
                     chilid(chilcnt) = recs(i).data
-                Case gedtags.husb
+                Case gedtags.THUSB
                     husbid = recs(i).data
-                Case gedtags.wife
+                Case gedtags.TWIFE
                     wifeid = recs(i).data
-                Case gedtags._eventtype
+                Case gedtags.TTYPE
                     If recs(i).level = 2 Then
                         ' Only the first six characters are compared, so full words and their
                         ' abbreviations both match. A religious type turns the owning level 1 MARR
@@ -225,7 +225,7 @@ Partial Structure famrecords
                                     If t = 0 Then Exit Do
                                 Loop
                                 If t > 0 Then
-                                    If recs(t).tag = gedtags.marr Then recs(t).tag = gedtags.marb
+                                    If recs(t).tag = gedtags.TMARR Then recs(t).tag = gedtags.TMARB
                                 End If
                             Case "CIVIL", "BURGER", "UNKNOW", "PARTNE", "GEREGI", "REGIST", "UITGES"
                             Case Else
@@ -243,7 +243,7 @@ Partial Structure famrecords
         ' This runs backwards so that removing a line does not shift the lines still to be
         ' visited. It compares the whole value, not the six-character prefix used above.
         For t = i - 1 To 1 Step -1
-            If recs(t).level = 2 And recs(t).tag = gedtags._eventtype Then
+            If recs(t).level = 2 And recs(t).tag = gedtags.TTYPE Then
                 Select Case recs(t).data.ToUpper
                     Case "RELIGIOUS", "CHURCH", "ORDI", "KERKELIJK"
                         removegedcomrec(recs, t)
@@ -255,8 +255,8 @@ Partial Structure famrecords
         'Fam records in orde plaatsen
         Dim role_fam, role_me As Integer()
         '1e bepaal voorkomende tags
-        role_fam = New Integer() {gedtags.fam, gedtags.husb, gedtags.wife, gedtags.children, gedtags.note, gedtags.marr, gedtags.marb, gedtags.div, gedtags.sour, 0}
-        role_me = New Integer() {gedtags.date, gedtags.place, gedtags._eventtype, gedtags.note, gedtags.sour, 0}
+        role_fam = New Integer() {gedtags.TFAM, gedtags.THUSB, gedtags.TWIFE, gedtags.TCHIL, gedtags.TNOTE, gedtags.TMARR, gedtags.TMARB, gedtags.TDIV, gedtags.TSOUR, 0}
+        role_me = New Integer() {gedtags.TDATE, gedtags.TPLAC, gedtags.TTYPE, gedtags.TNOTE, gedtags.TSOUR, 0}
         '2e zet in aanvangslijst
         '3e houd obv ruletype waardes livel=0  en level=1 bij
         '4e check role statement per starting level 1 waardes

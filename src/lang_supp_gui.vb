@@ -5,7 +5,6 @@ Module lang_supp_gui
         If getvertaalactive Then Return deftext
         If deftext Is Nothing Then Return ""
         If deftext.Trim = "" Then Return "" 'It is better not to return a non-empty string for an empty definition
-        getvertaalactive = True
         Dim getvertaalactive_prev As Boolean
         getvertaalactive_prev = getvertaalactive
         Dim filenaamtaal As String

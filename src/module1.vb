@@ -79,6 +79,7 @@ Module Module1
         menu1 = New screen_menu
         files = New screen_files
         dups2 = New dupl2
+        multopt = New Screen_multopt
     End Sub
 
 End Module

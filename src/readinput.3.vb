@@ -104,7 +104,7 @@ eind:
         ' SOUR and NOTE lines are passed to procnote_general together with the counters and both
         ' arrays; all other lines are copied as they are.
         Do While i <= recsin.GetUpperBound(0)
-            If recsin(i).tag = gedtags._SOUR Or recsin(i).tag = gedtags._NOTE Then
+            If recsin(i).tag = gedtags.TSOUR Or recsin(i).tag = gedtags.TNOTE Then
                 procnote_general(i, ii, recsin, recs, dsn, False)  'False = eerste aanroep. Als een 2de keer aangeroepen, dan true
                 i += 1
             Else
@@ -171,7 +171,7 @@ eind:
             Dim i As Integer = 1
             Dim ii As Integer = 0
             Do While i <= .recs.GetUpperBound(0)
-                If .recs(i).tag = gedtags._SOUR Or .recs(i).tag = gedtags._NOTE Then
+                If .recs(i).tag = gedtags.TSOUR Or .recs(i).tag = gedtags.TNOTE Then
                     procnote_general(i, ii, .recs, recs, dsn, False)  'False = eerste aanroep. Als een 2de keer aangeroepen, dan true
                     i += 1
                 Else
@@ -233,7 +233,7 @@ eind:
         Dim i As Integer = 1
         Dim ii As Integer = 0
         Do While i <= recsin.GetUpperBound(0)
-            If recsin(i).tag = gedtags._SOUR Or recsin(i).tag = gedtags._NOTE Then
+            If recsin(i).tag = gedtags.TSOUR Or recsin(i).tag = gedtags.TNOTE Then
                 procnote_general(i, ii, recsin, recs, dsn, False)  'False = eerste aanroep. Als een 2de keer aangeroepen, dan true
                 i += 1
             Else
@@ -310,7 +310,7 @@ eind:
             Dim t As Integer = 2
             Do While t <= .pers(persno).numrecords
                 Select Case .pers(persno).recs(t).tag
-                    Case gedtags._FAMC, gedtags._FAMS
+                    Case gedtags.TFAMC, gedtags.TFAMS
                         resolvefamcs(dsn, persno, .pers(persno).recs(t))
                     Case Else
                         ' A pointer needs an "@" at the start and a second "@" from position 3 on,

@@ -43,7 +43,7 @@ Partial Public Class readinput
                     .fams(famsno).recs(linenum).data = Left(.fams(famsno).recs(linenum).data, (.fams(famsno).recs(linenum).data.LastIndexOf("@") + 1))
                 End If
                 Select Case .fams(famsno).recs(linenum).tag
-                    Case gedtags._CHIL
+                    Case gedtags.TCHIL
                         .fams(famsno).recs(linenum).data = Left(.fams(famsno).recs(linenum).data, (.fams(famsno).recs(linenum).data.LastIndexOf("@") + 1))
                         persreffedto.add(.fams(famsno).recs(linenum).data & " CHIL " & .fams(famsno).recs(1).data, (100 * famsno + linenum))
 
@@ -51,13 +51,13 @@ Partial Public Class readinput
                         ' back-link.
                         resolveperchb(dsn, famsno, .fams(famsno).recs(linenum))
 
-                    Case gedtags._WIFE
+                    Case gedtags.TWIFE
                         .fams(famsno).recs(linenum).data = Left(.fams(famsno).recs(linenum).data, (.fams(famsno).recs(linenum).data.LastIndexOf("@") + 1))
                         persreffedto.add(.fams(famsno).recs(linenum).data & " WIFE " & .fams(famsno).recs(1).data, (100 * famsno + linenum))
 
                         resolveperchb(dsn, famsno, .fams(famsno).recs(linenum))
 
-                    Case gedtags._HUSB
+                    Case gedtags.THUSB
                         .fams(famsno).recs(linenum).data = Left(.fams(famsno).recs(linenum).data, (.fams(famsno).recs(linenum).data.LastIndexOf("@") + 1))
                         ' The HUSB and WIFE cases do the same as CHIL. Only the role word in the
                         ' key differs.
@@ -193,19 +193,19 @@ Partial Public Class readinput
             For linenum = 1 To .fams(famnum).numrecords ' check records of fam
                 ' This records in which role, if any, the family already lists this person.
                 If .fams(famnum).recs(linenum).data = .pers(persnum).id Then  'found id of parent or offspring
-                    If .fams(famnum).recs(linenum).tag = gedtags._HUSB Then 'husband record
+                    If .fams(famnum).recs(linenum).tag = gedtags.THUSB Then 'husband record
                         foundhusbinfams = True 'found husband rec
                     End If
-                    If .fams(famnum).recs(linenum).tag = gedtags._WIFE Then
+                    If .fams(famnum).recs(linenum).tag = gedtags.TWIFE Then
                         foundwifeinfams = True 'found wife rec
                     End If
-                    If .fams(famnum).recs(linenum).tag = gedtags._CHIL Then ' inconsistency noted  ' see below
+                    If .fams(famnum).recs(linenum).tag = gedtags.TCHIL Then ' inconsistency noted  ' see below
                         inchi = True
                     End If
                 End If
             Next 'records of fam
             Select Case line.tag
-                Case gedtags._FAMC
+                Case gedtags.TFAMC
                     ' The person points to this family as a child, but the family has no CHIL line
                     ' for them, so one is added.
                     If inchi = False Then
@@ -215,7 +215,7 @@ Partial Public Class readinput
                         numofchil = gsets.dc(dsn).fams(famnum).chilcnt
                     End If 'family decode
 
-                Case gedtags._FAMS
+                Case gedtags.TFAMS
                     Select Case gsets.dc(dsn).pers(persnum).sex
                         Case "M" 'husbands allright
                             If foundhusbinfams = False Then 'couldnt have expected HUSB-record
@@ -320,14 +320,14 @@ Partial Public Class readinput
             End Try
 
             Select Case line.tag
-                Case gedtags._CHIL
+                Case gedtags.TCHIL
                     issamelines = False
 
                     'check consistency of pers-- family with CHIL-record
                     For j = 1 To .pers(personnum).numrecords
                         ' The comparison uses the family id, but the line added below carries
                         ' origid.
-                        If .pers(personnum).recs(j).tag = gedtags._FAMC And .pers(personnum).recs(j).data = .fams(famsnum).id Then
+                        If .pers(personnum).recs(j).tag = gedtags.TFAMC And .pers(personnum).recs(j).data = .fams(famsnum).id Then
                             issamelines = True
                             Exit For
                         End If
@@ -343,13 +343,13 @@ Partial Public Class readinput
                     End If
 
 
-                Case gedtags._HUSB, gedtags._WIFE
+                Case gedtags.THUSB, gedtags.TWIFE
                     issamelines = False
                     'check consistency of pers-- family with HUSB/WIFE-record
                     For j = 1 To .pers(personnum).numrecords
                         ' The family lists this person as HUSB or WIFE, but the person has no FAMS
                         ' back to it, so one is added.
-                        If .pers(personnum).recs(j).tag = gedtags._FAMS And .pers(personnum).recs(j).data = .fams(famsnum).id Then
+                        If .pers(personnum).recs(j).tag = gedtags.TFAMS And .pers(personnum).recs(j).data = .fams(famsnum).id Then
                             issamelines = True
                             Exit For
                         End If

@@ -300,7 +300,7 @@ Partial Public Class readinput
                     For j = 1 To numpers
                         If gsets.dc(dsn).pers(j).recs(1).data = id Then
 
-                            gsets.dc(dsn).pers(j).set_records(gsets.dc(dsn).pers(j).numrecords + 1, (records(i + 1)))
+                            gsets.dc(dsn).pers(j).records(gsets.dc(dsn).pers(j).numrecords + 1) = (records(i + 1))
                             gsets.dc(dsn).pers(j).recs(gsets.dc(dsn).pers(j).numrecords).level = 1
 
                             removestring(records, i + 1)

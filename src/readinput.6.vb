@@ -452,7 +452,7 @@ Partial Public Class readinput
                                                 If rangesoverlap(.fams(famnum1).startdate, .fams(famnum2).startdate, dstr) Then
                                                     If Not listonly Then
                                                         ' only alter if not in list mode
-                                                        alloc = askjoin(taalfile.getvalue("_identicalpartners"), "fams", values(vali), values(valj), dsn)
+                                                        alloc = askjoin(taalfile.getvalue("_identicalpartners"), "fams", values(vali), values(valj), dsn, False, False)
                                                         If alloc Then
                                                             bb += 1
                                                             ' The status is refreshed every 50 joins.

@@ -402,4 +402,41 @@ Public Class screen_files
         f4closing = False
         Me.Close()
     End Sub
+    ''' <summary>
+    ''' Locks the fields, opens log and report, and reads and processes the files of the chosen
+    ''' menu option on a worker thread; finished() closes the screen when that thread is done.
+    ''' </summary>
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        processing = True
+        screen_open_activated2()
+        logsopenfiles(CheckBox4.Checked, CheckBox3.Checked)
+        cDeclares.procopt_enrich = Module1.menu1.procopt_enrich.Checked
+        If cDeclares.filenamekeuzes <> "" Then
+            Module1.keuzes = New updatekeuzes
+            dodialog(Module1.keuzes)
+        End If
+        Select Case Module1.menu1.activeoption
+            Case 0, 1 : commondsntoread = 1
+            Case 2, 3, 4 : commondsntoread = 2
+            Case Else : commondsntoread = 0
+        End Select
+        AddHandler Module1.fread.finished, AddressOf fread_finished
+        dothread = New Threading.Thread(AddressOf doprocess)
+        dothread.SetApartmentState(Threading.ApartmentState.STA)
+        dothread.Start()
+    End Sub
+    ''' <summary>
+    ''' Option 5 repairs the data already read in set 1 before the usual processing.
+    ''' </summary>
+    Private Sub doprocess()
+        If Module1.menu1.activeoption = 5 Then
+            commondsn = 1
+            Module1.fread.postread_stub()
+        End If
+        Module1.fread.proces_gedcom_in_stub()
+    End Sub
+    Private Sub fread_finished()
+        RemoveHandler Module1.fread.finished, AddressOf fread_finished
+        Me.BeginInvoke(New MethodInvoker(AddressOf finished))
+    End Sub
 End Class

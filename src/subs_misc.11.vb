@@ -28,15 +28,15 @@ Partial Friend Module subs_misc
 
         If fampers.ToLower = "fams" Then
             header = "Bij het samenvoegen van de relaties tussen " + vbCrLf + vbCrLf +
-              gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(id1)).get_expid(dsn) + vbCrLf +
+              gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(id1)).expid(dsn) + vbCrLf +
               "en " + vbCrLf +
-              gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(id2)).get_expid(dsn) + vbCrLf + " " + vbCrLf + "is niet " +
+              gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(id2)).expid(dsn) + vbCrLf + " " + vbCrLf + "is niet " +
               "duidelijk welke keuze moet worden gemaakt. Geef daarom hieronder op welke waarde u wilt gebruiken"
         ElseIf fampers.ToLower = "pers" Then
             header = "Bij het samenvoegen van de personen " + vbCrLf + vbCrLf +
-                gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(id1)).get_expname + vbCrLf +
+                gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(id1)).expname + vbCrLf +
                 "en " + vbCrLf +
-                gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(id2)).get_expname + vbCrLf + " " + vbCrLf + "is niet " +
+                gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(id2)).expname + vbCrLf + " " + vbCrLf + "is niet " +
                 "duidelijk welke keuze moet worden gemaakt. Geef daarom hieronder op welke waarde u wilt gebruiken"
 
         Else
@@ -250,6 +250,7 @@ Partial Friend Module subs_misc
 
         ' Index 0 is never examined.
         For a = 1 To recsarray.GetUpperBound(0)
+            If a > recsarray.GetUpperBound(0) Then Exit For
             If recsarray(a).level = 1 And scanresult(a) = 99 Then
 
                 Dim b As Int32

@@ -288,7 +288,7 @@ Partial Module subs_misc
             recsin(i + 1).tag = recsin(1).tag
             While i < recsin.GetUpperBound(0)
                 If recsin(i + 1).level = 0 Then Exit Sub
-                If recsin(i + 1).tag = gedtags.rnote Then 'if 119 (ref) don't want to lose it
+                If recsin(i + 1).tag = gedtags.TCONT Then 'if 119 (ref) don't want to lose it
                     recsin(i + 1).level = 1
                     j = j + 1
                     recsout(j) = recsin(i + 1)
@@ -312,15 +312,15 @@ Partial Module subs_misc
                     i = i + 1
                     While i <= recsin.GetUpperBound(0)
 
-                        ' Following lines at the note's level or deeper are kept: TM and note
+                        ' Following lines at the note's level or deeper are kept: CONT and NOTE
                         ' lines are copied at the note's level, CONC text is joined to the last
                         ' output line.
                         Select Case recsin(i).tag
-                            Case gedtags.tm, gedtags.rnote, gedtags.note
+                            Case gedtags.TCONT, gedtags.TNOTE
                                 recsin(i).level = lev1val
                                 j = j + 1
                                 recsout(j) = recsin(i)
-                            Case gedtags.conc
+                            Case gedtags.TCONC
                                 If concnoblank = 1 Then
                                     recsout(j).data = recsout(j).data & " "
                                 End If
@@ -354,7 +354,7 @@ Partial Module subs_misc
     Sub rectonote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec, ByVal text As String, Optional ByVal lowerlevs As Boolean = False)
         recsout(j).data = text
         recsout(j).level = recsin(i).level
-        recsout(j).tag = gedtags.note
+        recsout(j).tag = gedtags.TNOTE
         j = j + 1
         If lowerlevs Then
             While i < recsin.GetUpperBound(0)
@@ -389,15 +389,15 @@ Partial Module subs_misc
         For dummy = 0 To rec.level
             spaces = spaces & "   "
         Next
-        If rec.level = 1 And rec.tag = gedtags.fams Then
+        If rec.level = 1 And rec.tag = gedtags.TFAMS Then
             ' The first character of the enum member name is dropped; level 1 FAMS and FAMC lines
             ' show a translated label in place of their data.
             logsschrijfregel(fileno, spaces & "         " & rec.level.ToString & " " & Mid$(System.Enum.GetName(GetType(gedtags), rec.tag), 2) & "  " & upfirst(taalfile.getvalue("_Fampar", Nothing)))
-        ElseIf rec.level = 2 And rec.tag = gedtags.fams Then
+        ElseIf rec.level = 2 And rec.tag = gedtags.TFAMS Then
             logsschrijfregel(fileno, spaces & "         " & rec.level.ToString & " " & rec.data)
-        ElseIf rec.level = 1 And rec.tag = gedtags.famc Then
+        ElseIf rec.level = 1 And rec.tag = gedtags.TFAMC Then
             logsschrijfregel(fileno, spaces & "         " & rec.level.ToString & " " & Mid$(System.Enum.GetName(GetType(gedtags), rec.tag), 2) & "  " & upfirst(taalfile.getvalue("_Famself", Nothing)))
-        ElseIf rec.level = 2 And rec.tag = gedtags.famc Then
+        ElseIf rec.level = 2 And rec.tag = gedtags.TFAMC Then
             logsschrijfregel(fileno, spaces & "         " & rec.level.ToString & " " & rec.data)
         Else
             logsschrijfregel(fileno, spaces & "         " & rec.level.ToString & " " & Mid$(System.Enum.GetName(GetType(gedtags), rec.tag), 2) & " " & rec.data)

@@ -61,14 +61,14 @@ Partial Module subs_misc
                     logsstatusbarupd("Schrijft lijst met beste matches. Bezig met relatie " + i.ToString + " van " + gsets.dc(dsn3).numrelations.ToString + " relaties")
                 End If
 
-                gsets.dc(dsn3).getfamrecs(i, fams1)
+                gsets.dc(dsn3).getfamrecs(i, fams1, False, False, False)
                 For m = 1 To gsets.dc(dsn3).fams(i).maybesameas.valuesgetupperbound
                     s = gsets.dc(dsn3).fams(i).maybesameas.getvalues(m)
                     ' Candidates at or below dsn1's relation count come from the first file itself
                     ' and are not scored.
                     If gsets.dc(dsn3).decodefamsnum(s) > gsets.dc(dsn1).numrelations Then
                         thisone = gsets.dc(dsn3).decodefamsnum(s)
-                        gsets.dc(dsn3).getfamrecs(thisone, fams2)
+                        gsets.dc(dsn3).getfamrecs(thisone, fams2, False, False, False)
                         ' Clones are scored so that fams1 and fams2 are unchanged for the next
                         ' candidate.
                         fams3 = fams1.Clone
@@ -183,7 +183,7 @@ Partial Module subs_misc
             logsstatusbarupd("Zoekt mogelijke dubbelen. doorgang " + ipresent.ToString + " van " + work1.GetUpperBound(0).ToString)
 
 
-            gsets.dc(dsn3).persbuildsearchsl(commonequls)
+            gsets.dc(dsn3).persbuildsearchsl(commonequls, Nothing)
 
             ib = 0
             id = 0

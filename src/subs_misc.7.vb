@@ -357,8 +357,23 @@ Partial Module subs_misc
         Return valuetoset
     End Function
     Public Sub activatelanguage(ByRef targetscreen As Form, ByRef taalnaam As String)
+        ' The captions of the labels, buttons and group boxes on the form, also those inside panels
+        ' and group boxes, come from the language file under "<form name>.<control name>".
+        Dim ctls As New List(Of Control)
+        ctls.Add(targetscreen)
+        Dim i As Integer = 0
+        Do While i < ctls.Count
+            For Each ctl As Control In ctls(i).Controls
+                ctls.Add(ctl)
+                If TypeOf ctl Is Label Or TypeOf ctl Is ButtonBase Or TypeOf ctl Is GroupBox Then getlanvalue(ctl, targetscreen.Name & "." & ctl.Name, filenametaal)
+            Next
+            i += 1
+        Loop
     End Sub
     Public Sub activategedcomlan(ByRef taalnaam As String)
+        ' The texts written into GEDCOM output.
+        gedouttext = getarraylanvalue(gedouttext, "_gedouttext", filenametaal)
+        lm = getarraylanvalue(lm, "lmlitterals", filenametaal)
     End Sub
     Public Sub updatescreen()
         Try
@@ -381,7 +396,7 @@ Partial Module subs_misc
             ' Only FAMC records start a comparison, and the last record is never the first of a
             ' pair.
             For i = 1 To hulppers.numrecords - 1
-                If hulppers.recs(i).tag = cFAMC Then
+                If hulppers.recs(i).tag = gedtags.TFAMC Then
                     famsnum = gsets.dc(dsn).decodefamsnum(hulppers.recs(i).data)
                     If famsnum > 0 Then
                         For k = i + 1 To hulppers.numrecords
@@ -392,7 +407,7 @@ Partial Module subs_misc
                                 oudepaarherhaal = True
                                 Exit For
                             Else
-                                bresult = askjoin(taaldb.gettext("zelfdeouders", taalnaam, filenametaal, Nothing) & hulppers.get_expname(False) & ": " & hulppers.recs(i).data & vbLf & hulppers.recs(k).data & " ?", _
+                                bresult = askjoin(taalfile.getvalue("zelfdeouders", Nothing) & hulppers.expname(False) & ": " & hulppers.recs(i).data & vbLf & hulppers.recs(k).data & " ?", _
                                                   "pers", hulppers.recs(i).data, hulppers.recs(k).data, dsn, True, True)
 
                             End If

@@ -48,8 +48,8 @@ Partial Module subs_misc
             Exit Sub
         End Try
 
-        gsets.dc(dsn).getfamrecs(gsets.dc(dsn).fams1, sgedcomrec, False)
-        gsets.dc(dsn).getfamrecs(gsets.dc(dsn).fams2, sgedcomrec2, False)
+        gsets.dc(dsn).getfamrecs(gsets.dc(dsn).fams1, sgedcomrec, False, False, False)
+        gsets.dc(dsn).getfamrecs(gsets.dc(dsn).fams2, sgedcomrec2, False, False, False)
         Dim mergehusb1id As String = gsets.dc(dsn).fams(gsets.dc(dsn).fams1).husbid
         Dim mergehusb2id As String = gsets.dc(dsn).fams(gsets.dc(dsn).fams2).husbid
         Dim mergewife1id As String = gsets.dc(dsn).fams(gsets.dc(dsn).fams1).wifeid

@@ -98,7 +98,7 @@ Class writegedcomout
                             ' Nothing data becomes "" so the IndexOf calls below cannot fail.
                             If oldrecs(onerec).data Is Nothing Then oldrecs(onerec).data = ""
                             Select Case oldrecs(onerec).tag
-                                Case gedtags.famc, gedtags.fams
+                                Case gedtags.TFAMC, gedtags.TFAMS
                                 Case Else
 
 
@@ -111,7 +111,7 @@ Class writegedcomout
 
                                                 If refnum >= 0 Then
 
-                                                    If oldrecs(onerec).tag = gedtags.note Then
+                                                    If oldrecs(onerec).tag = gedtags.TNOTE Then
                                                         Dim maxaantal As Integer = gsets.dc(sourceset).refs(refnum).numrecords
                                                         Dim oorlevel = oldrecs(onerec).level
                                                         oldrecs(onerec).data = gsets.dc(sourceset).refs(refnum).recs(2).data
@@ -166,15 +166,15 @@ Class writegedcomout
                             If decdeat = True Then
                                 Dim mindeat As Integer
                                 For mindeat = 1 To oldrecs.GetUpperBound(0)
-                                    If oldrecs(mindeat).tag = DEAT Then Exit For
+                                    If oldrecs(mindeat).tag = gedtags.TDEAT Then Exit For
                                 Next mindeat
                                 If mindeat > oldrecs.GetUpperBound(0) Then
-                                    If gsets.dc(sourceset).pers(newntok).get_wouldbeage(d) >= 120 Then
+                                    If gsets.dc(sourceset).pers(newntok).wouldbeage(d) >= 120 Then
                                         ' Only when no DEAT record exists and the would-be age is
                                         ' 120 or over. Then "1 DEAT Y" becomes the second record.
                                         insertgedcomrec(oldrecs, 2, -1, 1)
                                         oldrecs(2).level = 1
-                                        oldrecs(2).tag = DEAT
+                                        oldrecs(2).tag = gedtags.TDEAT
                                         oldrecs(2).data = "Y"
                                     End If
                                 End If
@@ -185,9 +185,9 @@ Class writegedcomout
 
                                 Dim minyear As Integer
                                 For minyear = 1 To oldrecs.GetUpperBound(0) - 1
-                                    If oldrecs(minyear).tag = gedtags.fams Then
+                                    If oldrecs(minyear).tag = gedtags.TFAMS Then
                                         For minrec = minyear + 1 To oldrecs.GetUpperBound(0)
-                                            If oldrecs(minrec).tag = gedtags.fams Then
+                                            If oldrecs(minrec).tag = gedtags.TFAMS Then
                                                 If gsets.dc(sourceset).decodefamsnum(oldrecs(minyear).data, False) > 0 And gsets.dc(sourceset).decodefamsnum(oldrecs(minrec).data, False) > 0 Then
                                                     ' An exchange sort on the family's calcminage puts
                                                     ' the larger value first, e.g. 50 before 30. FAMS
@@ -234,20 +234,21 @@ Class writegedcomout
                             ' person is not merged with the last NOTE of the previous one.
                             prevrec = New gedcomrec
                             Dim startindi As Integer = 1
-                            ' When record 1 carries the changed tag, output starts at record 2.
-                            If oldrecs(1).tag = gedtags.changed Then startindi = 2
+                            ' When record 1 is the INDI line, already printed as idstring, output
+                            ' starts at record 2.
+                            If oldrecs(1).tag = gedtags.TINDI Then startindi = 2
                             ' Deduplicates again, since the expansion and DEAT steps may have
                             ' inserted records.
                             verwijderdubbelerecords(oldrecs)
                             For onerec = startindi To oldrecs.GetUpperBound(0)
-                                If oldrecs(onerec).tag = gedtags.note Then
+                                If oldrecs(onerec).tag = gedtags.TNOTE Then
 
                                     ' The note is dropped only when it holds that phrase and
                                     ' calcminage is below 100. Every other note is written.
                                     If (InStr(oldrecs(onerec).data, "met de vermelding levend") > 0 And gsets.dc(sourceset).pers(newntok).calcminage < 100) = False Then
                                         procrec(d, oldrecs(onerec))
                                     End If
-                                ElseIf oldrecs(onerec).tag = gedtags.famc Or oldrecs(onerec).tag = gedtags.fams Then
+                                ElseIf oldrecs(onerec).tag = gedtags.TFAMC Or oldrecs(onerec).tag = gedtags.TFAMS Then
                                     ' FAMC/FAMS lines whose family number does not decode above 0
                                     ' are not written. The others get the output id.
                                     If gsets.dc(sourceset).decodefamsnum(oldrecs(onerec).data, False) > 0 Then
@@ -286,7 +287,7 @@ Class writegedcomout
                 ' numargs restarts per family, so only 1 to numargs are written.
                 ReDim Preserve newrecs(numargs)
 
-                oldrecs = gsets.dc(sourceset).get_famsrecs(still, True, dialect_out, menuopt_procopt_privfilter)
+                oldrecs = gsets.dc(sourceset).famsrecs(still, True, dialect_out, menuopt_procopt_privfilter)
                 If oldrecs IsNot Nothing Then
 
                     If oldrecs.Length <> 1 Then
@@ -295,15 +296,15 @@ Class writegedcomout
 
                             If oldrecs(onerec).data Is Nothing Then oldrecs(onerec).data = ""
                             Select Case oldrecs(onerec).tag
-                                Case gedtags.husb
-                                Case gedtags.wife
-                                Case gedtags.chil
+                                Case gedtags.THUSB
+                                Case gedtags.TWIFE
+                                Case gedtags.TCHIL
                                 Case Else
                                     If oldrecs(onerec).data.IndexOf("@") <> -1 Then
                                         If oldrecs(onerec).data.LastIndexOf("@") >= 2 Then
                                             Dim refnum As Integer = gsets.dc(sourceset).decoderefsnum(oldrecs(onerec).data & " " & Mid(System.Enum.GetName(GetType(gedtags), oldrecs(onerec).tag), 2), False)
                                             If refnum >= 0 Then
-                                                If oldrecs(onerec).tag = gedtags.note Then
+                                                If oldrecs(onerec).tag = gedtags.TNOTE Then
                                                     Dim maxaantal As Integer = gsets.dc(sourceset).refs(refnum).numrecords
                                                     Dim oorlevel = oldrecs(onerec).level
                                                     oldrecs(onerec).data = gsets.dc(sourceset).refs(refnum).recs(2).data
@@ -362,7 +363,7 @@ Class writegedcomout
                                 ' needs HUSB data equal to the decoded person number as text.
                                 If husfiltered And gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).husbid, False) <> 0 And filterlevel = 6 Then
                                     For minrec = 1 To oldrecs.GetUpperBound(0)
-                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.husb And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).husbid, False).ToString Then
+                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.THUSB And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).husbid, False).ToString Then
                                             removegedcomrec(oldrecs, minrec)
                                             While minrec <= oldrecs.GetUpperBound(0)
                                                 If oldrecs(minrec).level <= 1 Then
@@ -378,7 +379,7 @@ Class writegedcomout
                                 End If
                                 If wiffiltered And gsets.dc(sourceset).decodefamsnum(gsets.dc(sourceset).fams(still).wifeid, False) <> 0 And filterlevel = 6 Then
                                     For minrec = 1 To oldrecs.GetUpperBound(0)
-                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.wife And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).wifeid, False).ToString Then
+                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.TWIFE And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).wifeid, False).ToString Then
                                             removegedcomrec(oldrecs, minrec)
                                             While minrec <= oldrecs.GetUpperBound(0)
                                                 If oldrecs(minrec).level <= 1 Then
@@ -397,7 +398,7 @@ Class writegedcomout
                                         If gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).chilid(minrec), False) > 0 Then
                                             If gsets.dc(sourceset).pers(gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).chilid(minrec), False)).filtered Then
                                                 For minyear = 1 To oldrecs.GetUpperBound(0)
-                                                    If oldrecs(minyear).level = 1 And oldrecs(minyear).tag = gedtags.chil And oldrecs(minyear).data = gsets.dc(sourceset).fams(still).chilid(minrec).ToString Then
+                                                    If oldrecs(minyear).level = 1 And oldrecs(minyear).tag = gedtags.TCHIL And oldrecs(minyear).data = gsets.dc(sourceset).fams(still).chilid(minrec).ToString Then
                                                         removegedcomrec(oldrecs, minyear)
                                                         While minyear <= oldrecs.GetUpperBound(0)
                                                             If oldrecs(minyear).level <= 1 Then
@@ -423,9 +424,9 @@ Class writegedcomout
                                 verwijderdubbelerecords(oldrecs)
                                 For minrec = 1 To oldrecs.GetUpperBound(0)
                                     Select Case oldrecs(minrec).tag
-                                        Case gedtags.husb
-                                        Case gedtags.wife
-                                        Case gedtags.chil
+                                        Case gedtags.THUSB
+                                        Case gedtags.TWIFE
+                                        Case gedtags.TCHIL
                                         Case Else
                                             Continue For
                                     End Select
@@ -437,7 +438,7 @@ Class writegedcomout
                                 If amnt >= 1 Then
                                     newrecs(numargs).level = 0
                                     newrecs(numargs).data = famsnumtoidstring(still, d)
-                                    newrecs(numargs).tag = gedtags.fam
+                                    newrecs(numargs).tag = gedtags.TFAM
                                     ' Sorting
                                     arglevel = 0
                                     ReDim datevalues(arglevel)
@@ -450,19 +451,19 @@ Class writegedcomout
                                     seqno(0) = 0
                                     For onerec = 2 To oldrecs.GetUpperBound(0)
                                         Select Case oldrecs(onerec).tag
-                                            Case gedtags.husb
+                                            Case gedtags.THUSB
                                                 numargs += 1
                                                 ReDim Preserve newrecs(numargs)
                                                 newrecs(numargs).level = oldrecs(onerec).level
                                                 newrecs(numargs).tag = oldrecs(onerec).tag
                                                 newrecs(numargs).data = persnumtoidstring(gsets.dc(d).decodepersnum(oldrecs(onerec).data, False), d)
-                                            Case gedtags.wife
+                                            Case gedtags.TWIFE
                                                 numargs += 1
                                                 ReDim Preserve newrecs(numargs)
                                                 newrecs(numargs).level = oldrecs(onerec).level
                                                 newrecs(numargs).tag = oldrecs(onerec).tag
                                                 newrecs(numargs).data = persnumtoidstring(gsets.dc(d).decodepersnum(oldrecs(onerec).data, False), d)
-                                            Case gedtags.chil
+                                            Case gedtags.TCHIL
                                                 If gsets.dc(d).decodepersnum(oldrecs(onerec).data, False) >= 1 Then
                                                     arglevel += 1
                                                     ReDim Preserve datevalues(arglevel)
@@ -550,7 +551,7 @@ Class writegedcomout
                     If gsets.dc(sourceset).refs(still).filtered Then
                         ' refsets worden niet opgenomen
                     Else
-                        oldrecs = gsets.dc(sourceset).get_refsrecs(still, True, dialect_out)
+                        oldrecs = gsets.dc(sourceset).refsrecs(still, True, dialect_out)
                         If oldrecs IsNot Nothing Then
                             verwijderdubbelerecords(oldrecs)
                             For onerec = 2 To oldrecs.GetUpperBound(0)
@@ -672,13 +673,13 @@ Class writegedcomout
         ' note's level, with a minimum of 1. rec is ByRef, so the caller's record changes too.
         If levelcheck >= prevrec.level Then
 
-            If prevrec.tag = gedtags.note Then
-                If rec.tag = gedtags.note Then
+            If prevrec.tag = gedtags.TNOTE Then
+                If rec.tag = gedtags.TNOTE Then
                     levelnote = prevrec.level
                     rec.level = levelnote
                     levelcheck = levelnote
                     If rec.level = 0 Then rec.level = 1
-                    rec.tag = gedtags.note
+                    rec.tag = gedtags.TNOTE
                 End If
             End If
         End If
@@ -698,7 +699,7 @@ Class writegedcomout
             newrec(t1 + 1).data = Mid(newrec(t1).data, strlen - 1)
             newrec(t1).data = Left(newrec(t1).data, strlen - 2)
             t1 += 1
-            newrec(t1).tag = gedtags.conc
+            newrec(t1).tag = gedtags.TCONC
             newrec(t1).level = levelcheck + 1
         Loop
         For s = 1 To t1
@@ -718,7 +719,7 @@ Class writegedcomout
                     aux2 = aux & " " & Mid(System.Enum.GetName(GetType(gedtags), rec.tag), 2)
 
                     Dim refsnum As Integer
-                    If rec.tag <> gedtags.fams And rec.tag <> gedtags.famc Then
+                    If rec.tag <> gedtags.TFAMS And rec.tag <> gedtags.TFAMC Then
                         refsnum = gsets.dc(dsn).decoderefsnum(aux2, False)
                         If refsnum < 0 Then
                             ' A negative result is complemented into an index. That index, or the

@@ -1,0 +1,26 @@
+''' <summary>
+''' The option dialog of getparameter and the conversion questions: the question in Problem and up
+''' to seven options. OK hands the number of the checked option back in conv_procopt.
+''' </summary>
+Public Class screen_opts_conv
+    Public languageactivated As Boolean = False
+
+    Public Sub New()
+        MyBase.New()
+        InitializeComponent()
+    End Sub
+
+    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+        ' The callers read the answer from conv_procopt after the dialog; 0 when no option is checked.
+        conv_procopt = 0
+        If option1.Checked Then conv_procopt = 1
+        If option2.Checked Then conv_procopt = 2
+        If option3.Checked Then conv_procopt = 3
+        If option4.Checked Then conv_procopt = 4
+        If option5.Checked Then conv_procopt = 5
+        If option6.Checked Then conv_procopt = 6
+        If Option7.Checked Then conv_procopt = 7
+        Me.Close()
+    End Sub
+
+End Class

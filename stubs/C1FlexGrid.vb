@@ -1,0 +1,123 @@
+' Stand-in for the outside grid control C1.Win.C1FlexGrid.C1FlexGrid (used by updatekeuzes).
+' It is not that control: a DataGridView that shows and edits its DataSource/DataMember table,
+' with only the members this program calls.
+Namespace Global.C1.Win.C1FlexGrid
+
+    Public Enum AllowDraggingEnum
+        Both
+    End Enum
+
+    Public Enum AllowFreezingEnum
+        Both
+    End Enum
+
+    Public Enum AllowResizingEnum
+        Both
+    End Enum
+
+    Public Enum AllowSortingEnum
+        MultiColumn
+    End Enum
+
+    Public Enum AutoSearchEnum
+        FromTop
+    End Enum
+
+    ''' <summary>
+    ''' The cell styles, kept as the definition string they are built from.
+    ''' </summary>
+    Public Class CellStyleCollection
+        Public ReadOnly Definition As String
+
+        Public Sub New(ByVal styledef As String)
+            Definition = styledef
+        End Sub
+    End Class
+
+    Public Class C1FlexGrid
+        Inherits System.Windows.Forms.DataGridView
+
+        Public Property AllowDragging As AllowDraggingEnum
+        Public Property AllowFreezing As AllowFreezingEnum
+        Public Property AllowResizing As AllowResizingEnum
+        Public Property AllowSorting As AllowSortingEnum
+        Public Property AutoSearch As AutoSearchEnum
+        Public Property AutoSearchDelay As Integer
+        Public Property ColumnInfo As String
+        Public Property ExtendLastCol As Boolean
+        Public Property Styles As CellStyleCollection
+
+        Public Property AllowAddNew() As Boolean
+            Get
+                Return AllowUserToAddRows
+            End Get
+            Set(ByVal Value As Boolean)
+                AllowUserToAddRows = Value
+            End Set
+        End Property
+
+        Public Property AllowDelete() As Boolean
+            Get
+                Return AllowUserToDeleteRows
+            End Get
+            Set(ByVal Value As Boolean)
+                AllowUserToDeleteRows = Value
+            End Set
+        End Property
+
+        Private ReadOnly rowsinfo As New RowCollection(Me)
+
+        Public Shadows ReadOnly Property Rows() As RowCollection
+            Get
+                Return rowsinfo
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Rows.Count reads the rows of the grid. The bound table decides the rows, so a count
+        ''' that is set is not used.
+        ''' </summary>
+        Public Class RowCollection
+            Private ReadOnly grid As C1FlexGrid
+
+            Public Sub New(ByVal owner As C1FlexGrid)
+                grid = owner
+            End Sub
+
+            Public Property Count() As Integer
+                Get
+                    Return grid.RowCount
+                End Get
+                Set(ByVal Value As Integer)
+                End Set
+            End Property
+        End Class
+
+        Public Sub AutoSizeCols()
+            showtablerows()
+            AutoResizeColumns()
+        End Sub
+
+        Public Sub AutoSizeRows()
+            AutoResizeRows()
+        End Sub
+
+        Public Overrides Sub Refresh()
+            showtablerows()
+            MyBase.Refresh()
+        End Sub
+
+        ''' <summary>
+        ''' Under Mono the DataGridView takes a row that the code adds to the bound table while the
+        ''' new-row line shows for that new-row line, so one row is missing; switching the new-row
+        ''' line off and on again shows the rows of the table.
+        ''' </summary>
+        Private Sub showtablerows()
+            If AllowUserToAddRows Then
+                AllowUserToAddRows = False
+                AllowUserToAddRows = True
+            End If
+        End Sub
+    End Class
+
+End Namespace
