@@ -70,6 +70,7 @@ Public Class screen_famslist
         DataGridView1.DataSource = table.DefaultView
         DataGridView1.ReadOnly = True
         DataGridView1.Columns("nr").Visible = False
+        DataGridView1.AutoResizeColumns()
         Label2.Text = "Sortering: " & sortCondition
     End Sub
 

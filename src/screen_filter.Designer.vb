@@ -209,7 +209,6 @@ Partial Class screen_filter
         Me.MnuAbout.Text = "Over GEDCOMpare"
         Me.HelpProvider1.HelpNamespace = "gedcompare7.chm"
         Me.AcceptButton = Me.Button1
-        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 13)
         Me.BackColor = System.Drawing.SystemColors.ControlLight
         Me.ClientSize = New System.Drawing.Size(792, 526)
         Me.Controls.Add(Me.Label1)

@@ -107,6 +107,7 @@ Public Class screen_perslist
         DataGridView1.DataSource = table.DefaultView
         DataGridView1.Columns("nr").Visible = False
         DataGridView1.Columns("gemarkeerd").Visible = marking
+        DataGridView1.AutoResizeColumns()
         Label2.Text = "Sortering: " & sortCondition
     End Sub
 

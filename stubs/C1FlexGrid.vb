@@ -94,7 +94,6 @@ Namespace Global.C1.Win.C1FlexGrid
         End Class
 
         Public Sub AutoSizeCols()
-            showtablerows()
             AutoResizeColumns()
         End Sub
 
@@ -102,21 +101,30 @@ Namespace Global.C1.Win.C1FlexGrid
             AutoResizeRows()
         End Sub
 
-        Public Overrides Sub Refresh()
-            showtablerows()
-            MyBase.Refresh()
+        Protected Overrides Sub OnUserAddedRow(ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
+            If Focused Then MyBase.OnUserAddedRow(e)
         End Sub
 
-        ''' <summary>
-        ''' Under Mono the DataGridView takes a row that the code adds to the bound table while the
-        ''' new-row line shows for that new-row line, so one row is missing; switching the new-row
-        ''' line off and on again shows the rows of the table.
-        ''' </summary>
-        Private Sub showtablerows()
-            If AllowUserToAddRows Then
-                AllowUserToAddRows = False
-                AllowUserToAddRows = True
-            End If
+        Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
+            If CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex = NewRowIndex Then CurrentCell = Nothing
+            MyBase.OnEnter(e)
+        End Sub
+
+        Protected Overrides Sub OnLeave(ByVal e As System.EventArgs)
+            EndEdit()
+            BindingContext(DataSource, DataMember).EndCurrentEdit()
+            dropemptyrows()
+            MyBase.OnLeave(e)
+        End Sub
+
+        Private Sub dropemptyrows()
+            Dim lijst As IList = CType(BindingContext(DataSource, DataMember), System.Windows.Forms.CurrencyManager).List
+            For i As Integer = lijst.Count - 1 To 0 Step -1
+                Dim drv As System.Data.DataRowView = lijst(i)
+                If Array.TrueForAll(drv.Row.ItemArray, Function(v) IsDBNull(v)) Then
+                    If drv.IsNew Then drv.CancelEdit() Else drv.Row.Table.Rows.Remove(drv.Row)
+                End If
+            Next
         End Sub
     End Class
 
