@@ -529,7 +529,7 @@ Partial Public Structure gedcomset
                 vnwimdex = ""
             End Try
             Try
-                anwimdex = calcwimdex(Mid(name, name.IndexOf("/") + 2, Len(name) - name.IndexOf("/") - 3))
+                anwimdex = calcwimdex(Mid(name, name.IndexOf("/") + 2, Len(name) - name.IndexOf("/") - 2))
             Catch
                 anwimdex = ""
             End Try

@@ -235,6 +235,7 @@ Partial Public Structure gedcomset
 
    Sub New(ByVal dsnin As Integer)
       dataset33 = New Dataset3
+      ReDim searchbuild(8)
       ' Only data set 1 clears the sort condition and label of the shared person and family lists;
       ' any error while doing so is ignored.
       If dsnin = 1 Then
