@@ -30,7 +30,7 @@ Namespace Global.AxSHDocVw
             html = Regex.Replace(html, "</tr>", vbCrLf, RegexOptions.IgnoreCase)
             html = Regex.Replace(html, "(<br ?/?>|<li>)+", "; ", RegexOptions.IgnoreCase)
             html = Regex.Replace(html, "<[^>]*>", "")
-            Text = System.Net.WebUtility.HtmlDecode(html)
+            Text = System.Net.WebUtility.HtmlDecode(html).Trim()
         End Sub
     End Class
 

@@ -94,6 +94,7 @@ Namespace Global.C1.Win.C1FlexGrid
         End Class
 
         Public Sub AutoSizeCols()
+            showtablerows()
             AutoResizeColumns()
         End Sub
 
@@ -101,15 +102,30 @@ Namespace Global.C1.Win.C1FlexGrid
             AutoResizeRows()
         End Sub
 
-        Protected Overrides Sub OnUserAddedRow(ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
-            If Focused Then MyBase.OnUserAddedRow(e)
+        Public Overrides Sub Refresh()
+            showtablerows()
+            MyBase.Refresh()
         End Sub
 
-        Protected Overrides Sub OnEnter(ByVal e As System.EventArgs)
-            If CurrentCell IsNot Nothing AndAlso CurrentCell.RowIndex = NewRowIndex Then CurrentCell = Nothing
-            MyBase.OnEnter(e)
+        ''' <summary>
+        ''' Under Mono the DataGridView takes a row that the code adds to the bound table while the
+        ''' new-row line shows for that new-row line, so one row is missing; switching the new-row
+        ''' line off and on again shows the rows of the table. The caller calls AutoSizeCols and
+        ''' Refresh after it has filled the table.
+        ''' </summary>
+        Private Sub showtablerows()
+            If AllowUserToAddRows Then
+                AllowUserToAddRows = False
+                AllowUserToAddRows = True
+            End If
         End Sub
 
+        ''' <summary>
+        ''' When the user leaves the grid (for example for a button that saves the table), the edit of
+        ''' the current row is ended, so the typed values are in the table. Under Mono the
+        ''' DataGridView adds a row to the table whenever its new-row line becomes the current row,
+        ''' also when nothing is typed in it; such empty rows are dropped here.
+        ''' </summary>
         Protected Overrides Sub OnLeave(ByVal e As System.EventArgs)
             EndEdit()
             BindingContext(DataSource, DataMember).EndCurrentEdit()
