@@ -21,7 +21,7 @@ Public Class Duplicatesearch
                     commondsntoread = 1
                     commondsn = 1
                     If menu1.eliminate.Checked Then
-                        fread.postread()
+                        fread.postread_stub()
                     End If
                     dodupin1a(1, commonequls, commonskips, debug, 0)
 

@@ -231,8 +231,8 @@ Module conv_in_FTW
                         Case "INDI AFN"
                             fillrec("1 EVEN", recsout(j))
                             fillrec("2 TYPE LDS Nummer", recsout(j + 1))
-                            fillrec("2 NOTE " & recsin(i).data, recsout(j + 1))
-                            j += 2
+                            fillrec("2 NOTE " & recsin(i).data, recsout(j + 2))
+                            j += 3
                             Do While i < recsin.GetUpperBound(0)
                                 If (recsin(i + 1).level <= 1) Then Exit Do
                                 i += 1
@@ -467,9 +467,9 @@ Module conv_in_FTW
         End Select
     End Sub
     ''' <summary>
-    ''' Writes three nested records starting at this record's level. Each deeper sub-record's data
-    ''' is folded into the third, and those sub-records are removed from recsin. For example,
-    ''' children "Main St" and "Springfield" give ", Main St, Springfield".
+    ''' Writes three nested records starting at this record's level. The third holds the address,
+    ''' each deeper sub-record's data folded in, and those sub-records are removed from recsin. For
+    ''' example, "Main St 1" with child "Springfield" gives "Main St 1, Springfield".
     ''' </summary>
     Sub procindiaddr(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         recsout(j).level = recsin(i).level
@@ -480,12 +480,13 @@ Module conv_in_FTW
         recsout(j + 1).data = ""
         recsout(j + 2).level = recsin(i).level + 2
         recsout(j + 2).tag = 119
-        recsout(j + 2).data = ""
+        recsout(j + 2).data = recsin(i).data
         Do While (i + 1) <= recsin.GetUpperBound(0)
             If recsin(i + 1).level <= recsin(i).level Then Exit Do
             recsout(j + 2).data &= ", " & recsin(i + 1).data
             Call removegedcomrec(recsin, i + 1)
         Loop
+        j = j + 3
     End Sub
     ''' <summary>
     ''' Replaces the record with three: level 1 tag 141, level 2 tag 213 holding gedouttext(151),

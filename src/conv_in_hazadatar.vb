@@ -359,6 +359,9 @@ Module conv_in_hazadatar
                             Case "INDI SOUR PHOTO DATE"
                                 proc_photodate(fsname, i, j, recsin, recsout)
 
+                            Case "INDI SOUR PHOTO NAME"
+                                proc_photoname(fsname, i, j, recsin, recsout)
+
                             Case "INDI SOUR PHOTO REFN"
                                 proc_photorefn(fsname, i, j, recsin, recsout)
 
@@ -432,7 +435,7 @@ Module conv_in_hazadatar
                                 proc_witntype(fsname, i, j, recsin, recsout)
 
                             Case "FAM DIV AGNC"
-                                rectonote(i, j, recsin, recsout, taalfile.getvalue("_betrokkeninstantie") + ": " + recsin(i).data, False)
+                                proc_divagnc(fsname, i, j, recsin, recsout)
 
                             Case "FAM _STRT"
                                 proc_famstrt(fsname, i, j, recsin, recsout)
@@ -519,6 +522,9 @@ Module conv_in_hazadatar
 
                             Case "SOUR PHOTO DATE"
                                 proc_photodate(fsname, i, j, recsin, recsout)
+
+                            Case "SOUR PHOTO NAME"
+                                proc_photoname(fsname, i, j, recsin, recsout)
 
                             Case "SOUR PHOTO REFN"
                                 proc_photorefn(fsname, i, j, recsin, recsout)
@@ -803,11 +809,10 @@ Module conv_in_hazadatar
                 recsout(j).tag = 192
                 Try
                     recsout(j + 1).level = 2
-                    ' The part before the first comma goes to the 94 child. The remainder is taken
-                    ' as the last (comma position + 1) characters of the data and copied into the
-                    ' other three.
+                    ' The part before the first comma goes to the 94 child, the part after it to
+                    ' the other three.
                     recsout(j + 1).data = Left(recsin(i).data, InStr(recsin(i).data, ",") - 1)
-                    Ressi_rp = Right(recsin(i).data, InStr(recsin(i).data, ",") + 1)
+                    Ressi_rp = Mid(recsin(i).data, InStr(recsin(i).data, ",") + 1).Trim
                     recsout(j + 1).tag = 94
                     recsout(j + 3).level = 2
                     recsout(j + 3).tag = 119

@@ -80,6 +80,8 @@ Module conv_in_melvilin
                         recnochange(i, j, recsin, recsout)
                     Case "INDI BIRT _MELVILIN_TIME"
                         proc_birttime(i, j, recsin, recsout)
+                    Case "INDI DEAT _MELVILIN_TIME"
+                        proc_deattime(i, j, recsin, recsout)
                     Case "INDI _MELVILIN_TBS"
                         proc_tbs(i, j, recsin, recsout)
                     Case "INDI _MELVILIN_VRM"
@@ -178,7 +180,6 @@ Module conv_in_melvilin
         datavalue = recsin(i).data
         j = j + 1
 
-        i = i + 1
         recsout(j).level = recsin(i).level + 1
         recsout(j).tag = gedtags.TTYPE
         recsout(j).data = cDeclares.gedouttext(149)
@@ -244,7 +245,6 @@ Module conv_in_melvilin
         datavalue = recsin(i).data
         j = j + 1
 
-        i = i + 1
         recsout(j).level = currentlevel + 1
         recsout(j).tag = gedtags.TTYPE
         recsout(j).data = cDeclares.gedouttext(150)

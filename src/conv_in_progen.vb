@@ -142,6 +142,12 @@ Module conv_in_progen
                         recnochange(i, j, recsin, recsout)
                         recsout(j - 1).tag = gedtags.TRFN
 
+                    Case "INDI RFN"
+                        proc_rfn(i, j, recsin, recsout)
+
+                    Case "INDI ALIA"
+                        proc_indialia(i, j, recsin, recsout)
+
                     Case "INDI SEX"
                         proc_indisex(i, j, recsin, recsout)
 

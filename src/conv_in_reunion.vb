@@ -192,6 +192,9 @@ Friend Module conv_in_reunion
                         Case "INDI RESI"
                             indiresi(i, j, recsin, recsout)
 
+                        Case "NOTE"
+                            procnote_reunion(i, j, recsin, recsout, dsn, False)
+
                         Case Else
                             recnochange(i, j, recsin, recsout)
 
@@ -295,7 +298,7 @@ Friend Module conv_in_reunion
 
     ''' <summary>
     ''' Builds a RESI, ADDR, CONT chain at j, j + 1 and j + 2 and folds every deeper record into
-    ''' the CONT data.
+    ''' the CONT data, after the address itself.
     ''' </summary>
     Sub procindiaddr(ByRef i As Integer,
                        ByRef j As Integer,
@@ -312,15 +315,15 @@ Friend Module conv_in_reunion
 
         recsout(j + 2).level = recsin(i).level + 2
         recsout(j + 2).tag = gedtags.TCONT
-        recsout(j + 2).data = ""
+        recsout(j + 2).data = recsin(i).data
 
         While (i + 1) <= recsin.GetUpperBound(0)
 
             If recsin(i + 1).level <= recsin(i).level Then
                 Exit While
             Else
-                ' Each child adds ", " plus its value, so children "Main St" and "Springfield"
-                ' give ", Main St, Springfield".
+                ' Each child adds ", " plus its value, so "Main St" with child "Springfield"
+                ' gives "Main St, Springfield".
                 recsout(j + 2).data &= ", " & recsin(i + 1).data
                 ' A removed child is no longer seen by the main loop; position i + 1 is read again
                 ' after each removal.
@@ -328,7 +331,7 @@ Friend Module conv_in_reunion
             End If
 
         End While
-
+        j = j + 3
 
     End Sub
 
@@ -536,7 +539,7 @@ Friend Module conv_in_reunion
         'eerst de [bron en] het adres naar 2 verhogen
         Dim x As Integer = i + 1
         ' CORP and NOTE records below the fact are raised to level 2.
-        While x <= recsin.GetUpperBound(0) And recsin(x).level > 1
+        While x <= recsin.GetUpperBound(0) AndAlso recsin(x).level > 1
             If recsin(x).tag = gedtags.TCORP Then
                 recsin(x).level = 2
             End If
@@ -552,11 +555,10 @@ Friend Module conv_in_reunion
             'verander het in een facts die ingelezen moet worden en voeg de NOTE toe
             recsin(i).level = 1
             recsin(i).tag = gedtags.TEVEN
-            ' The record after the OCCU is overwritten by the TYPE line, and a NOTE with the
-            ' occupation is inserted after it; "1 OCCU Baker" becomes "1 EVEN", "2 TYPE
-            ' Opleiding", "2 NOTE Baker".
+            ' A TYPE line and a NOTE with the occupation are inserted after the OCCU; "1 OCCU
+            ' Baker" becomes "1 EVEN", "2 TYPE Opleiding", "2 NOTE Baker".
+            insertgedcomrec(recsin, i + 1, , 2)
             fillrec("2 TYPE Opleiding", recsin(i + 1))
-            insertgedcomrec(recsin, i + 2, , 1)
             fillrec("2 NOTE " & recsin(i).data, recsin(i + 2))
             recsin(i).data = ""
             ' Steps back so the main loop reads the rewritten EVEN next, which procindioccu (Case

@@ -121,13 +121,32 @@ Module conv_out_kstableau
                         recnochange(i, j, recsin, recsout)
                     Case "FAM CHIL NOTE"
                         proc_famchilnote(i, j, recsin, recsout)
+                    Case "FAM DIV DATE"
+                        proc_divdate(i, j, recsin, recsout)
+                    Case "FAM DIV NOTE"
+                        proc_divnote(i, j, recsin, recsout)
+                    Case "FAM DIV PLAC"
+                        proc_divplac(i, j, recsin, recsout)
+                    Case "FAM HUSB NOTE"
+                        proc_famhusbnote(i, j, recsin, recsout)
+                    Case "FAM MARB"
+                        proc_fammarb_ald(i, j, recsin, recsout)
+                    Case "FAM MARL"
+                        proc_fammarl_ald(i, j, recsin, recsout, False)
                     Case "FAM MARR"
                         marfound = True
                         If typset = 0 Then typset = -j
                         recnochange(i, j, recsin, recsout)
                     Case "FAM MARR TYPE"
                         proc_fammarrtype(i, j, recsin, recsout)
-                        recnochange(i, j, recsin, recsout)
+                    Case "FAM MARR DATE"
+                        proc_marrdate(i, j, recsin, recsout)
+                    Case "FAM MARR NOTE", "FAM NOTE"
+                        proc_famnote(i, j, recsin, recsout)
+                    Case "FAM TYPE"
+                        proc_famtype(i, j, recsin, recsout)
+                    Case "FAM WIFE NOTE"
+                        proc_famwifenote(i, j, recsin, recsout)
                     Case "HEAD"
                         If isindi Then proc_inidend(i, j, recsin, recsout, 0, indiid, Nothing, Nothing)
                         If isfam Then proc_endfam(i, j, recsin, recsout)
@@ -144,23 +163,64 @@ Module conv_out_kstableau
                         recnochange(i, j, recsin, recsout)
                     Case "INDI ADOP TYPE"
                         proc_indiadoptype(i, j, recsin, recsout)
+                    Case "INDI ADOP"
+                        proc_indiadop(i, j, recsin, recsout)
+                    Case "INDI ADOP DATE"
+                        proc_indiadopdate(i, j, recsin, recsout)
+                    Case "INDI ADOP PLAC"
+                        proc_indiadopplac(i, j, recsin, recsout)
                     Case "INDI ALIA"
+                        proc_alia(fsname, i, j, recsin, recsout)
+                    Case "INDI BIRT"
+                        birtfound = True
+                        recnochange(i, j, recsin, recsout)
+                    Case "INDI BIRT DATE"
+                        proc_birtdate(i, j, recsin, recsout)
+                    Case "INDI BIRT NOTE"
+                        proc_birtnote(i, j, recsin, recsout)
                     Case "INDI BIRT TIME"
                         proc_time(i, j, recsin, recsout)
+                    Case "INDI BURI DATE"
+                        proc_buridate(i, j, recsin, recsout)
+                    Case "INDI BURI NOTE"
+                        proc_burinote(i, j, recsin, recsout)
+                    Case "INDI BURI TYPE"
+                        proc_buritype(i, j, recsin, recsout)
                     Case "INDI CHR"
                         proc_chr(i, j, recsin, recsout)
+                    Case "INDI CHR DATE", "INDI BAPM DATE"
+                        proc_chrdate(i, j, recsin, recsout)
+                    Case "INDI CHR NOTE", "INDI BAPM NOTE"
+                        proc_chrnote(i, j, recsin, recsout)
                     ' Cremation date and note text are appended to the last output record (j - 1)
                     ' with no separator, and j does not advance.
                     Case "INDI CREM DATE"
                         recsout(j - 1).data &= recsin(i).data
                     Case "INDI CREM NOTE"
                         recsout(j - 1).data &= recsin(i).data
+                    Case "INDI DEAT"
+                        deatfound = True
+                        recnochange(i, j, recsin, recsout)
+                    Case "INDI DEAT DATE"
+                        proc_deatdate(i, j, recsin, recsout)
+                    Case "INDI DEAT NOTE"
+                        proc_deatnote(i, j, recsin, recsout)
                     Case "INDI DEAT TIME"
                         proc_time(i, j, recsin, recsout)
                     Case "INDI DEAT TYPE"
                         recnochange(i, j, recsin, recsout)
+                    Case "INDI FAMC NOTE", "INDI FAMC PEDI"
+                        proc_indifamcnotepedi(i, j, recsin, recsout)
+                    Case "INDI FAMS NOTE"
+                        proc_indifamsnote(i, j, recsin, recsout)
                     Case "INDI NAME"
                         procindiname(i, j, recsin, recsout)
+                    Case "INDI OCCU"
+                        proc_Occu(i, j, recsin, recsout)
+                    Case "INDI OCCU DATE"
+                        proc_occudate(i, j, recsin, recsout)
+                    Case "INDI OCCU NOTE"
+                        proc_occuNote(i, j, recsin, recsout)
                     Case "INDI TITL"
                         proc_indititl(i, j, recsin, recsout)
                     Case "SUBM"
@@ -388,6 +448,7 @@ Module conv_out_kstableau
 
         ' Per-family state must be cleared here, before the next FAM line starts collecting notes
         ' and marriage flags.
+        typset = 0
         marfound = False
         isfam = False
         numfamnotes = 0

@@ -313,6 +313,7 @@ Module conv_out_melvilin
                     Case "FAM MARR RELI" : proc_marrreli(i, j, recsin, recsout)
 
                     Case "FAM MARR SOUR" : proc_allsour(i, j, recsin, recsout, path2(levelnr))
+                    Case "FAM MARR TYPE" : proc_fammarrtype(i, j, recsin, recsout)
 
                     ' j - 1 is the line recnochange has just copied. Only its output copy loses
                     ' its slashes.

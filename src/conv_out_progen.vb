@@ -595,6 +595,8 @@ Module conv_out_progen
         Do Until eve > recsin.GetUpperBound(0)
             If recsin(eve).level = recsin(i).level Then Exit Do
             Select Case recsin(eve).tag
+                Case commonconstandstrucs.gedtags.TTYPE
+                    type = recsin(eve).data
                 Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(eve).data
                 Case commonconstandstrucs.gedtags.TPLAC
@@ -820,6 +822,8 @@ Module conv_out_progen
         Do Until eve > recsin.GetUpperBound(0)
             If recsin(eve).level = recsin(i).level Then Exit Do
             Select Case recsin(eve).tag
+                Case commonconstandstrucs.gedtags.TTYPE
+                    type = recsin(eve).data
                 Case commonconstandstrucs.gedtags.TDATE
                     datatext = recsin(eve).data
                 Case commonconstandstrucs.gedtags.TPLAC
@@ -1529,7 +1533,7 @@ Module conv_out_progen
                     photntext = recsin(recnos).data
                 Case commonconstandstrucs.gedtags.TAGNC
                     aggrtext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.TTITL
+                Case commonconstandstrucs.gedtags.TTITL, commonconstandstrucs.gedtags.TSOUR
                     titletext = recsin(recnos).data
                 Case commonconstandstrucs.gedtags.TNOTE
                     note = note + 1
@@ -1574,7 +1578,7 @@ Module conv_out_progen
             Next notengr
         End If
         chartext = gedouttext(73)
-        If textidtext <> "" Then chartext = chartext & varinlitteral(gedouttext(81), textidtext)
+        If titletext <> "" Then chartext = chartext & varinlitteral(gedouttext(81), titletext)
         If kindtext <> "" Then chartext = chartext & varinlitteral(gedouttext(74), kindtext)
         If plactext <> "" Then chartext = chartext & varinlitteral(gedouttext(75), plactext)
         If datentext <> "" Then chartext = chartext & varinlitteral(gedouttext(76), datentext)
@@ -1777,8 +1781,6 @@ Module conv_out_progen
         ' to this one.
         datanotetext = ""
         newrecord = calcdate(record)
-        record = Format(newrecord, "dd-MM-yyyy")
-        datanotetext = formatdate(record, False, "")
         If InStr(record, "FROM") > 0 Then
             datanotetext = upfirst(gedouttext(129))
         ElseIf InStr(record, "EST") > 0 Then

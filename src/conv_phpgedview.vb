@@ -86,6 +86,61 @@ Module conv_phpgedview
                         ' The record now carries the MARR tag; stepping i back cancels the
                         ' increment below, so the same record is matched again under its new path.
                         i = i - 1
+                    ' A new level-0 record first completes the open individual or family.
+                    Case "FAM"
+                        If isindi Then proc_inidend(i, j, recsin, recsout)
+                        If isfam Then proc_endfam(i, j, recsin, recsout)
+                        isfam = True
+                        isindi = False
+                        recnochange(i, j, recsin, recsout)
+                    Case "HEAD", "SUBM"
+                        If isindi Then proc_inidend(i, j, recsin, recsout)
+                        If isfam Then proc_endfam(i, j, recsin, recsout)
+                        isfam = False
+                        isindi = False
+                        recnochange(i, j, recsin, recsout)
+                    Case "INDI"
+                        If isindi Then proc_inidend(i, j, recsin, recsout)
+                        If isfam Then proc_endfam(i, j, recsin, recsout)
+                        isfam = False
+                        isindi = True
+                        indiid = Mid(recsin(i).data, InStr(recsin(i).data, "@") + 1)
+                        indiid = Left(indiid, InStr(indiid, "@") - 1)
+                        recnochange(i, j, recsin, recsout)
+                    Case "SOUR"
+                        If isindi Then proc_inidend(i, j, recsin, recsout)
+                        If isfam Then proc_endfam(i, j, recsin, recsout)
+                        isfam = False
+                        isindi = False
+                        proc_sour(i, j, recsin, recsout)
+                    Case "FAM DIV PLAC"
+                        proc_divplac(i, j, recsin, recsout)
+                    Case "FAM MARB"
+                        proc_fammarb_pgv(i, j, recsin, recsout)
+                    Case "FAM MARL"
+                        proc_fammarl_pgv(i, j, recsin, recsout, False)
+                    Case "FAM MARR"
+                        marfound = True
+                        If typset = 0 Then typset = -j
+                        recnochange(i, j, recsin, recsout)
+                    Case "FAM MARR TYPE"
+                        proc_fammarrtype(i, j, recsin, recsout)
+                    Case "FAM TYPE"
+                        proc_famtype(i, j, recsin, recsout)
+                    Case "INDI BIRT"
+                        birtfound = True
+                        recnochange(i, j, recsin, recsout)
+                    Case "INDI DEAT"
+                        deatfound = True
+                        recnochange(i, j, recsin, recsout)
+                    Case "INDI FAMC NOTE", "INDI FAMC PEDI"
+                        proc_indifamcnotepedi(i, j, recsin, recsout)
+                    Case "INDI FAMS NOTE"
+                        proc_indifamsnote(i, j, recsin, recsout)
+                    Case "INDI RESI"
+                        proc_indiresi(i, j, recsin, recsout)
+                    ' proc_indiresi leaves i on the RESI line, so its subrecords are dropped here.
+                    Case "INDI RESI ADDR", "INDI RESI ADDR CITY", "INDI RESI ADDR CONT", "INDI RESI ADDR CTRY", "INDI RESI ADDR POST", "INDI RESI CITY", "INDI RESI CONT", "INDI RESI CTRY", "INDI RESI DATE", "INDI RESI NOTE", "INDI RESI NOTE CONT", "INDI RESI PHON", "INDI RESI PLAC", "INDI RESI ROLE", "INDI RESI SOUR", "INDI RESI POST"
                     Case "INDI ASSO", "INDI _INQUBIRT", "INDI _INQURELA", "INDI _INQUCHIL", "INDI _INQUDEAT", _
                     "INDI _INQUVAR1", "INDI _INQUVAR2", "INDI _INQUVAR3", _
                     "INDI _INQUVAR1CAT", "INDI _INQUVAR2CAT", "INDI _INQUVAR3CAT", "INDI _HIDENOTE", "INDI _PRIVATE", "INDI _NOCHECK", _
@@ -212,7 +267,7 @@ Module conv_phpgedview
                 k = -typset
                 Do While k >= 1
                     If recsout(k).level = 0 Or (recsout(k).level = 1 And recsout(k).tag = gedtags.TMARR) Then
-                        Select Case recsin(k).level
+                        Select Case recsout(k).level
                             Case Is = 0
                                 k = -typset
                                 insertgedcomrec(recsout, k + 1)
@@ -269,6 +324,7 @@ Module conv_phpgedview
         End If
         ' This state is module-level and shared across records, so it must be cleared here or it
         ' carries into the next family.
+        typset = 0
         marfound = False
         isfam = False
         numfamnotes = 0

@@ -70,10 +70,10 @@ Module conv_uit_SDLuxe
                 hlp = 0
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
                 ' Only lines below level 0 whose data ends in "@" are treated as references; the
-                ' header-style tags listed next keep their data as is.
+                ' header-style tags and the family links listed next keep their data as is.
                 If Right(recsin(i).data.Trim, 1) = "@" And recsin(i).level > 0 Then
                     Select Case recsin(i).tag  ' excludes first standard directives 
-                        Case gedtags.TSOUR, gedtags.TMAP, gedtags.TFILE
+                        Case gedtags.TSOUR, gedtags.TMAP, gedtags.TFILE, gedtags.TFAMC, gedtags.TFAMS, gedtags.THUSB, gedtags.TWIFE, gedtags.TCHIL
                         Case Else
                             Dim lev As Integer, tmpstr As String
                             lev = recsin(i).level

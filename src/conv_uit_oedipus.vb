@@ -797,6 +797,7 @@ Module conv_uit_oedipus
 
         End If
 
+        typset = 0
         marfound = False
         isfam = False
 
@@ -1489,6 +1490,12 @@ Module conv_uit_oedipus
             recsout(j).level = recsin(i).level + 1
             recsout(j).tag = 211
             recsout(j).data = soed
+            j += 1
+        End If
+        If repi <> "" Then
+            recsout(j).level = recsin(i).level + 1
+            recsout(j).tag = 201
+            recsout(j).data = repi
             j += 1
         End If
         If median <> "" Then

@@ -78,6 +78,7 @@ Module enrich_GDWIN
                 gsets.dc(dsn).numrelations += 1
                 With gsets.dc(dsn).fams(gsets.dc(dsn).numrelations)
                     .id = "@F" + (Val(intn) + 1).ToString + "@"
+                    .origid = .id
                     logsconsolelog("Voegt relatie " + gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).id + " toe uit huweltab.")
                     gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).chilcnt = 0
                     gsets.dc(dsn).fams(gsets.dc(dsn).numrelations).numrecords = 3
@@ -356,6 +357,7 @@ Module enrich_GDWIN
                     ' Including the child's number keeps the id unique per child.
                     pind2 = "@fammoth" + (Val(nog1) + 1).ToString + "chil" + (Val(persnum1) + 1).ToString + "@"
                     .id = pind2
+                    .origid = .id
                     .husbid = ""
                     .wifeid = moederid
                     .chilcnt = 1
@@ -385,6 +387,7 @@ Module enrich_GDWIN
                     ' number in place of the mother's.
                     pind2 = "@fammoth" + (Val(nog2) + 1).ToString + "chil" + (Val(persnum1) + 1).ToString + "@"
                     .id = pind2
+                    .origid = .id
                     .wifeid = ""
                     .husbid = vaderid
                     .chilcnt = 1
@@ -434,6 +437,7 @@ Module enrich_GDWIN
                     ' paindex finds this block through the id "@GDWIN<n>@ RESI", so the format
                     ' must match the lookup there.
                     .id = "@GDWIN" + refnr.ToString + "@ RESI"
+                    .origid = .id
                     .recs(.numrecords).level = 0
                     .recs(.numrecords).tag = 192
                     .recs(.numrecords).data = "@GDWIN" + refnr.ToString + "@"
@@ -572,6 +576,7 @@ Module enrich_GDWIN
                 With .refs(.numrefblocks)
                     .numrecords = 1
                     .id = "@GDWIN" + docnr.ToString + "@ SOUR"
+                    .origid = .id
                     .recs(.numrecords).level = 0
                     .recs(.numrecords).tag = 201 'sour
                     .recs(.numrecords).data = "@GDWIN" + docnr.ToString + "@"

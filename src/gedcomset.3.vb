@@ -403,8 +403,6 @@ Partial Public Structure gedcomset
 
         Dim a As Integer
         Dim retvar() As gedcomrec
-        ' The converters below are given recsin2, the copy taken here before the tag 174 rewrite.
-        cDeclares.recsin2 = CType(recsin.Clone, gedcomrec())
         ' The EVEN TYPE rewrite only runs when record 1 has tag 142.
         If recsin(1).tag = 142 Then
             ' The loop walks downward, so inserting a record after position a never shifts a
@@ -417,6 +415,8 @@ Partial Public Structure gedcomset
                 End If
             Next
         End If
+        ' The converters below are given recsin2, the copy taken here after the tag 174 rewrite.
+        cDeclares.recsin2 = CType(recsin.Clone, gedcomrec())
         'conversion is taking place here.
         ReDim retvar(1000)
         ' The dialect name is matched in lower case. An unknown name returns retvar as 1001 empty

@@ -289,14 +289,14 @@ Partial Public Structure gedcomset
         analyse()
 
         ' Association rows get the same prefix on each id column. A "." stands for no value in
-        ' quay and famnaar and is left unchanged.
+        ' famnaar and is left unchanged; rela and quay are no ids and are copied as they are.
         For Each row As DataRow In gsets.dc(dssn).dataset33.asstable.Rows
             attndtbl = dataset33.asstable.NewRow
             attndtbl.item("indivan") = "@f" & dssn.ToString & "*" & Mid(row("indivan"), 2)
             attndtbl.item("indinaar") = "@f" & dssn.ToString & "*" & Mid(row("indinaar"), 2)
 
-            attndtbl.item("rela") = "@f" & dssn.ToString & "*" & Mid(row("rela"), 2)
-            attndtbl.item("quay") = IIf(row("quay") <> ".", "@f" & dssn.ToString & "*" & Mid(row("quay"), 2), ".")
+            attndtbl.item("rela") = row("rela")
+            attndtbl.item("quay") = row("quay")
             attndtbl.item("famnaar") = IIf(row("famnaar") <> ".", "@f" & dssn.ToString & "*" & Mid(row("famnaar"), 2), ".")
             dataset33.asstable.Rows.Add(attndtbl)
 

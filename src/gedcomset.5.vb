@@ -61,6 +61,7 @@ Partial Public Structure gedcomset
 
         ' persids holds the per-position id list only during this pass and is emptied again.
         ReDim persids(0)
+        cDeclares.procopt_automatic_merge = knipper
 
     End Sub
     Public Sub buildpartssl(ByVal dsn)
@@ -483,7 +484,7 @@ Partial Public Structure gedcomset
                         ' Every family reached through a tag 144 record is taken into the split.
                         gsets.dc(dsn).fams(ts).filtered = True
                         For dz = 1 To gsets.dc(dsn).fams(ts).numrecords
-                            If gsets.dc(dsn).fams(ts).recs(dz).tag = 109 AndAlso gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(ts).recs(dz).data, False) <> 0 Then
+                            If gsets.dc(dsn).fams(ts).recs(dz).tag = 109 AndAlso gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(ts).recs(dz).data, False) > 0 Then
                                 ' Members found here always continue in the same direction and
                                 ' never upward.
                                 gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(ts).recs(dz).data, False)).addtosplit(False, True, dsn)

@@ -28,7 +28,7 @@ Module logging
             MsgBox(dataregel)
         End If
         If onscreen Then
-
+            If boodschap <> "" Then logsstatusbarupd(boodschap)
         End If
         lastfile = filnum
         dataregel = calctime() & " " & boodschap

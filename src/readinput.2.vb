@@ -102,6 +102,7 @@ Partial Public Class readinput
         ' The header is parsed only when the first line starts with "0 HEAD". It ends at the first
         ' "0 @" record, the trailer or the EOF marker. CHAR is read after the file is already
         ' open, so it cannot change how this file is decoded.
+        pastheader = False
         regel = readinputline(dsn, channeldsn)
         If Left(regel.Trim, 6) = "0 HEAD" Then
             regel = readinputline(dsn, channeldsn)
@@ -125,7 +126,7 @@ Partial Public Class readinput
                 regel = readinputline(dsn, channeldsn)
             Loop
             If gsets.dc(dsn).dialect = "" Or gsets.dc(dsn).dialect.ToUpper = "GEDCOMPARE" Then
-                If Not gsets.dc(dsn).destination = "" Or Not gsets.dc(dsn).destination.ToUpper = "GEDCOMPARE" Then
+                If Not gsets.dc(dsn).destination = "" And Not gsets.dc(dsn).destination.ToUpper = "GEDCOMPARE" Then
                     gsets.dc(dsn).dialect = gsets.dc(dsn).destination
                 End If
             End If

@@ -101,7 +101,7 @@ Partial Public Class readinput
 
         With gsets.dc(dsn)
             If .numrefblocks > 0 Then
-                If .refs(linenum).recs IsNot Nothing AndAlso .refs(linenum).recs.GetUpperBound(0) >= 0 Then
+                If .refs(refsno).recs IsNot Nothing AndAlso .refs(refsno).recs.GetUpperBound(0) >= 0 Then
                     change_dub_at_sign(.refs(refsno).recs, .refs(refsno).numrecords)
 
                     ' The source id has the form "<pointer> <tag>", matching the key that

@@ -131,6 +131,7 @@ Partial Public Class readinput
                 If gsets.dc(dsn).dialect.ToUpper = "REUNION" Then proccsta(inbuf, inbuflen, dsn)
 
                 procconc(inbuf, inbuflen, dsn)
+                If gsets.dc(dsn).dialect.ToUpper = "LEGACY" Then conversion_in_legacy(inbuf)
             Else
                 logsconsolelog("No data follows record '" & inbuf(1) & "'. This record is discarded (and may be reported missing later on.", 0, "consist", True, False)
 

@@ -116,10 +116,10 @@ Partial Public Class readinput
                 For i = 1 To .numrefblocks - 1
                     k = i + 1
                     If .refs(i).id = .refs(k).id Then
-                        ' The id ends in "@", so "@S12@" becomes "@S12a@".
-                        .refs(k).id = Left(.refs(k).id, Len(.refs(k).id) - 1) + "a@"
+                        ' The pointer ends in "@", so "@S12@" becomes "@S12a@" and the id "@S12a@ SOUR".
+                        .refs(k).recs(1).data = Left(.refs(k).recs(1).data, Len(.refs(k).recs(1).data) - 1) + "a@"
+                        .refs(k).id = .refs(k).recs(1).data & Mid(.refs(k).id, InStr(.refs(k).id, " "))
                         .refs(k).origid = .refs(k).id
-                        .refs(k).recs(1).data = .refs(k).id
                         ' Three equal ids leave the first and third unchanged in one pass, and a
                         ' renamed id can hit an existing one. So repeat until a pass renames
                         ' nothing.

@@ -117,9 +117,9 @@ Partial Public Class readinput
 								' An exception from the prompt or from a name lookup is swallowed,
 								' and that pair is skipped.
 								Try
-									askjoin("De volgende echtgenoten zijn in één relatie gevonden als partner van " & noma & _
+									yn = askjoin("De volgende echtgenoten zijn in één relatie gevonden als partner van " & noma & _
 										". Geef aan wat te doen.", _
-										"person", .pers(.decodepersnum(huschilid(rests), False)).id, .pers(.decodepersnum(huschilid(v), False)).id, dsn, False, False, VB.IIf(procopt_automatic_merge = 4, False, True))
+										"person", .pers(.decodepersnum(huschilid(rests), False)).id, .pers(.decodepersnum(huschilid(v), False)).id, dsn, False, VB.IIf(procopt_automatic_merge = 4, False, True))
 									
 									If yn Then
 										changedf = True
@@ -227,7 +227,7 @@ Partial Public Class readinput
 									End If
 									Try
 										yn = askjoin("De volgende echtgenotes zijn in één relatie gevonden als partner van " & noma & _
-											". Geef aan wat te doen.", "person", .pers(.decodepersnum(wichilid(rests), False)).id, .pers(.decodepersnum(wichilid(v), False)).id, dsn, False, False, VB.IIf(procopt_automatic_merge = 4, False, True))
+											". Geef aan wat te doen.", "person", .pers(.decodepersnum(wichilid(rests), False)).id, .pers(.decodepersnum(wichilid(v), False)).id, dsn, False, VB.IIf(procopt_automatic_merge = 4, False, True))
 										If yn Then
 											changedf = True
 										End If

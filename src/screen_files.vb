@@ -196,6 +196,7 @@ Public Class screen_files
         ' file loaded, only the first-file fields are open. Otherwise the active menu option
         ' decides whether file2 may be chosen.
         If processing = False Then
+            titel.Text = "Geef de te gebruiken bestanden op"
             CheckBox3.Enabled = True
             CheckBox4.Enabled = True
             If Module1.gsets.dc(1).filename Is Nothing Then

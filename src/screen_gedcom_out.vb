@@ -164,7 +164,7 @@ Partial Public Class screen_gedcom_out
                 opts_phpgedview_out()
             Case "OEDIPUS"
                 opts_oedipus_out()
-            Case "KSTableau"
+            Case "KSTABLEAU"
                 'nop
             Case "HUMOGEN", "HUMO"
                 'nop

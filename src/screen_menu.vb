@@ -224,7 +224,12 @@ Public Class screen_menu
         Dim logstart As System.Diagnostics.Process = New System.Diagnostics.Process
         logstart.StartInfo.FileName = filenamelog
         logstart.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
-        logstart.Start()
+        ' Without a program for .htm files the start fails; the menu stays open.
+        Try
+            logstart.Start()
+        Catch ex As Exception
+            MsgBox(filenamelog & vbCrLf & ex.Message)
+        End Try
     End Sub
 
     Private Sub RadioButton9_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles RadioButton9.CheckedChanged
@@ -234,7 +239,11 @@ Public Class screen_menu
         Dim logstart As System.Diagnostics.Process = New System.Diagnostics.Process
         logstart.StartInfo.FileName = filenamerep
         logstart.StartInfo.WindowStyle = ProcessWindowStyle.Maximized
-        logstart.Start()
+        Try
+            logstart.Start()
+        Catch ex As Exception
+            MsgBox(filenamerep & vbCrLf & ex.Message)
+        End Try
     End Sub
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click

@@ -334,6 +334,7 @@ namesok:        If thesearenotgenerations(dsn, numa, numb) = False Then Return F
         Dim i As Integer, fn As Integer, t As Integer
         With gsets.dc(dsn)
             For f = 1 To .pers(nummer).numrecords
+                If f > .pers(nummer).numrecords Then Exit For
                 If .pers(nummer).recs(f).tag = 143 Or .pers(nummer).recs(f).tag = 144 Then
                     t = f
                     fn = gsets.dc(dsn).decodefamsnum(.pers(nummer).recs(f).data, False)
@@ -405,6 +406,7 @@ namesok:        If thesearenotgenerations(dsn, numa, numb) = False Then Return F
         Dim i As Integer, pn As Integer, t As Integer
         With gsets.dc(dsn)
             For f = 1 To .fams(nummer).numrecords
+                If f > .fams(nummer).numrecords Then Exit For
                 ' t keeps the position of the current member record so the copy loop can return to
                 ' it.
                 t = f

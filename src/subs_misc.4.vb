@@ -217,8 +217,8 @@ Partial Module subs_misc
         End If
         If verbodennamen.contains(gsets.dc(dsn).pers(i).name) Then Return False
         If verbodennamen.contains(gsets.dc(dsn2).pers(j).name) Then Return False
-        If verbodenvoornamen.contains(gsets.dc(dsn).pers(i).name) Then Return False
-        If verbodenvoornamen.contains(gsets.dc(dsn2).pers(j).name) Then Return False
+        If verbodenvoornamen.contains(gsets.dc(dsn).pers(i).firstname) Then Return False
+        If verbodenvoornamen.contains(gsets.dc(dsn2).pers(j).firstname) Then Return False
 
         If daterangesnotconflict(dsn, i, j, dsn2, "") < 0 Then Return False
         neklar = gsets.dc(dsn).pers(i).recs Is Nothing Or gsets.dc(dsn2).pers(j).recs Is Nothing

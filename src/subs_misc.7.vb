@@ -437,7 +437,8 @@ Partial Module subs_misc
         Dim i As Integer, bb As Integer, j As Integer
         Dim k As Integer, div1() As gedcomrec, div2() As gedcomrec
         Dim i2 As Short
-        For i = 1 To item.GetUpperBound(0)
+        i = 1
+        Do While i <= item.GetUpperBound(0)
             If item(i).level = level Then
                 ReDim div1(1)
                 bb = i
@@ -499,11 +500,10 @@ Partial Module subs_misc
                                     Call removegedcomrec(item, j)
                                 End If
                             End While
-                            ' Setting i to 0 and j to the last index ends the sibling scan and
-                            ' restarts the outer scan from index 1, because the removal shifted
-                            ' indices already checked.
+                            ' Setting i to 0 and leaving the sibling scan restarts the outer scan
+                            ' from index 1, because the removal shifted indices already checked.
                             i = 0
-                            j = item.GetUpperBound(0)
+                            Exit For
                         ElseIf div1.GetUpperBound(0) = 0 Then
                             Call removegedcomrec(item, i)
                             While i <= item.GetUpperBound(0)
@@ -514,11 +514,12 @@ Partial Module subs_misc
                                 End If
                             End While
                             i = 0
-                            j = item.GetUpperBound(0)
+                            Exit For
                         End If
                     End If
                 Next
             End If
-        Next
+            i += 1
+        Loop
     End Sub
 End Module

@@ -184,7 +184,7 @@ Partial Module subs_misc
                     Case 213
 
                         Dim recnum As Integer = famrecs1(z2).tag
-                        Dim linetotest As String
+                        Dim linetotest As String = famrecs1(z2).data
                         Dim linetobetested As String
                         Dim idrecord As gedcomrec
                         Dim nl As Integer = 1
@@ -249,7 +249,7 @@ Partial Module subs_misc
 
                     Case 125
                         Dim recnum As Integer = famrecs1(z2).tag
-                        Dim linetotest As String
+                        Dim linetotest As String = famrecs1(z2).data
                         Dim linetobetested As String
                         Dim overlaprange As String
                         Dim persrecfound As gedcomrec

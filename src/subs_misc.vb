@@ -278,9 +278,9 @@ Elim_pers_at_rel_name:
         ' Directories are compared upper-cased, so paths differing only in case count as equal.
         ' Both paths need a backslash, because LastIndexOf gives -1 otherwise and Left rejects a
         ' negative length.
-        Dim dr1 As String = Left(filenamelog, filenamelog.LastIndexOf("\")).ToUpper ' eerst gsets.dc(gdnr).filename
-        Dim dr2 As String = Left(filenamerep, filenamerep.LastIndexOf("\")).ToUpper
-        If dr1 = dr2 Then              '<------------------------------------
+        Dim dr1 As String = Left(filenamelog, filenamelog.LastIndexOf("\")) ' eerst gsets.dc(gdnr).filename
+        Dim dr2 As String = Left(filenamerep, filenamerep.LastIndexOf("\"))
+        If dr1.ToUpper = dr2.ToUpper Then              '<------------------------------------
             ' The name is gdctussenres followed by yyyyMMdd.HHmm. and ged, so it is exact to the
             ' minute. Two saves within one minute get the same name.
             filename1 = dr2 & "\gdctussenres" & Format(Now(), "yyyyMMdd.HHmm.") & "ged"
@@ -340,7 +340,7 @@ Elim_pers_at_rel_name:
             dsnftotrel = dsn1
         End If
 
-        fread.checkduplrels(dsn3, changed, False, True, 0, gsets.dc(dsn1).numrelations)
+        fread.checkduplrels(dsn3, changed, False, True, 0, IIf(dsn3 = dsn1, 0, gsets.dc(dsn1).numrelations))
         ' these are possible maybe sameas's -- meaning a possible fam-record in the other gedcom
         Dim dsn_fam_data As Integer = dsn3
         Dim incrs As Integer
@@ -374,7 +374,7 @@ Elim_pers_at_rel_name:
                         ' dsn2. With 120 relations in dsn1, exactpos 135 gives relation 15 of
                         ' dsn2.
                         report = report _
-                        & gedcomset.writeitemtablehtmllong(gsets.dc(dsn1).fams(incrs).itemmise(dsn1), gsets.dc(dsn2).fams(exactpos - gsets.dc(dsn1).numrelations).itemmise(dsn2), Nothing) _
+                        & gedcomset.writeitemtablehtmllong(gsets.dc(dsn1).fams(incrs).itemmise(dsn1), gsets.dc(dsn2).fams(exactpos - IIf(dsn3 = dsn1, 0, gsets.dc(dsn1).numrelations)).itemmise(dsn2), Nothing) _
                         & "<br>"
                         logsconsolelog(report, fnumrep, Nothing, False, False)
 

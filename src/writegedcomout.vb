@@ -584,28 +584,41 @@ Class writegedcomout
             ' misschien zijn er nog preparedinserts
             ' die moeten in de file staan maar
             ' voorlopig zet ik ze in een temp file en voeg ze daar aan toe
-            If preparedinserts Is Nothing Then
-                ' Closes both numbers first, so the temp file written above is complete before it
-                ' is read back.
-                FileClose(fnumgedout, fnumgedouttemp)
-                FileOpen(fnumgedouttemp, filenamegedout & "temp", OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
-                FileOpen(fnumgedout, filenamegedout & "temp2", OpenMode.Output, OpenAccess.Write, OpenShare.Shared)
-                Dim regel As String
-                regel = LineInput(fnumgedouttemp)
-                Do While regel <> "0 TRLR"
-                    PrintLine(fnumgedout, regel)
-                    regel = LineInput(fnumgedouttemp)
-                    ' Drops empty lines and lines that start with "0  _wegg" (an empty id followed
-                    ' by that tag). The copy ends at the TRLR line written above; without that
-                    ' line LineInput reads past the end and the outer handler stops the program.
-                    While regel = "" Or Left(regel, 8) = "0  _wegg"
-                        regel = LineInput(fnumgedouttemp)
-                    End While
-                Loop
+            ' The copy to temp2 adds the prepared inserts of a person at the end of its record.
+            If preparedinserts IsNot Nothing Then sortinserts()
+            ' Closes both numbers first, so the temp file written above is complete before it
+            ' is read back.
+            FileClose(fnumgedout, fnumgedouttemp)
+            FileOpen(fnumgedouttemp, filenamegedout & "temp", OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
+            FileOpen(fnumgedout, filenamegedout & "temp2", OpenMode.Output, OpenAccess.Write, OpenShare.Shared)
+            Dim regel As String
+            Dim insertfor As Integer = 0
+            regel = LineInput(fnumgedouttemp)
+            Do While regel <> "0 TRLR"
                 PrintLine(fnumgedout, regel)
-                FileClose(fnumgedout, fnumgedouttemp)
-
-            End If
+                regel = LineInput(fnumgedouttemp)
+                ' Drops empty lines and lines that start with "0  _wegg" (an empty id followed
+                ' by that tag). The copy ends at the TRLR line written above; without that
+                ' line LineInput reads past the end and the outer handler stops the program.
+                While regel = "" Or Left(regel, 8) = "0  _wegg"
+                    regel = LineInput(fnumgedouttemp)
+                End While
+                If preparedinserts IsNot Nothing Then
+                    If insertfor > 0 And Left(regel, 1) = "0" Then
+                        For ins As Integer = 1 To preparedinserts(insertfor).numrecs
+                            procrec(d, preparedinserts(insertfor).recordtoinsert(ins))
+                        Next
+                        insertfor = 0
+                    End If
+                    For ins As Integer = 1 To preparedinserts.GetUpperBound(0)
+                        If regel = "0 " & persnumtoidstring(preparedinserts(ins).personid, d) & " INDI" Then insertfor = ins
+                    Next
+                End If
+            Loop
+            PrintLine(fnumgedout, regel)
+            FileClose(fnumgedout, fnumgedouttemp)
+            ' The inserts belong to this write only.
+            preparedinserts = Nothing
 
             If achtbits = True Then
                 Dim kstr As String = ""
@@ -736,10 +749,11 @@ Class writegedcomout
                         End If
 
                         If refsnum > 0 Then
-                            ' The reference pass further down only copies blocks that are not
-                            ' filtered. That pass must therefore stay after this family pass, or
-                            ' blocks that families point at are lost.
+                            ' The reference pass further down copies the blocks marked here that
+                            ' are not filtered. That pass must therefore stay after this family
+                            ' pass, or blocks that families point at are lost.
                             gsets.dc(dsn).refs(refsnum).filtered = False
+                            gsets.dc(dsn).refs(refsnum).copietooutput = True
                             ' Cuts the data right after the second "@". "abcdefg@R1@ tail" becomes
                             ' "abcdefg@R1@".
                             rec.data = Left(rec.data, InStr(Mid(rec.data, InStr(rec.data, "@") + 1), "@") + InStr(rec.data, "@"))

@@ -1,0 +1,115 @@
+Imports System.Windows.Forms
+''' <summary>
+''' Slips in the core (issue 12): each test reads a small file through the program's own code and
+''' checks the step that went wrong.
+''' </summary>
+Public Class SlipTests
+    ' Reading repairs the shared records: of two records with one id the second gets "a" in its
+    ' pointer, and a pointer in a shared record that leads nowhere is dropped.
+    <Fact>
+    Public Sub ReadRenamesDuplicateRefIdAndDropsDanglingPointer()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("slip_refs.ged")
+        Dim s = Module1.gsets.dc(1)
+        Dim n = s.decoderefsnum("@N1a@ NOTE", True)
+        Assert.True(n > 0)
+        Assert.Equal("@N1a@", s.refs(n).recs(1).data)
+        Dim r = s.refs(s.decoderefsnum("@R1@ REPO"))
+        Assert.DoesNotContain(r.recs.Skip(1), Function(x) x.tag = gedtags.TOBJE)
+    End Sub
+
+    ' Two husbands in one family, repaired on reading (option 5): the duplicate question is asked,
+    ' and once it drops one husband the choice of the partner who stays is not asked as well.
+    <Fact>
+    Public Sub RepairAsksOnceAboutTwoHusbands()
+        StartProgram()
+        Module1.menu1.activeoption = 5
+        cDeclares.procopt_automatic_merge = -1
+        Dim asked As New List(Of String)
+        ReadFile("slip_twohusb.ged", 1, Function(f As Form)
+                                             Dim d = TryCast(f, screen_dispdiv)
+                                             If d IsNot Nothing Then
+                                                 asked.Add("dubbel")
+                                                 d.RadioButton2.Checked = True
+                                                 d.Button2.PerformClick()
+                                                 Return True
+                                             End If
+                                             Dim o = TryCast(f, screen_opts_conv)
+                                             If o IsNot Nothing AndAlso o.Problem.Text.Contains("HUSB") Then
+                                                 asked.Add("partner")
+                                                 o.option2.Checked = True
+                                             End If
+                                             Return False
+                                         End Function)
+        Assert.Equal({"dubbel"}, asked)
+    End Sub
+
+    ' Merging a second file (option 4) copies each file into set 0 and then merges duplicate ids:
+    ' an association's relation and certainty are no ids and keep their values, and the merge mode
+    ' is given back after the duplicate persons.
+    <Fact>
+    Public Sub MergeCopyKeepsAssociationValuesAndMergeMode()
+        StartProgram()
+        Module1.menu1.activeoption = 4
+        cDeclares.procopt_automatic_merge = -1
+        ' A MELVILIN read leaves the multimedia option on "ask"; later reads of other tests expect it set.
+        Dim multimedia = cDeclares.multimedtooutput
+        ReadFile("slip_asso.ged")
+        cDeclares.multimedtooutput = multimedia
+        Module1.gsets.dc(0) = New gedcomset(0)
+        Module1.gsets.dc(0).adddata(1)
+        Module1.gsets.dc(0).dubpersid()
+        Dim row = Module1.gsets.dc(0).dataset33.asstable.Rows(0)
+        Assert.Equal("civil", row("rela"))
+        Assert.Equal("2", row("quay"))
+        Assert.Equal(-1, CInt(cDeclares.procopt_automatic_merge))
+    End Sub
+
+    ' Joining two families as checkduplrels asks it, in merge mode 4 (no questions): a level-1 line
+    ' that only the first family has is taken over and the join comes to an end.
+    <Fact>
+    Public Sub FamilyJoinTakesOverLineOnlyFirstHas()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        cDeclares.procopt_automatic_merge = -1
+        ReadFile("slip_famjoin.ged")
+        cDeclares.procopt_automatic_merge = 4
+        Dim join = Threading.Tasks.Task.Run(Function() askjoin("", "fams", "@F1@", "@F2@", 1, False, False))
+        Dim ended = join.Wait(10000)
+        cDeclares.procopt_automatic_merge = -1
+        Assert.True(ended)
+        Assert.Contains(Module1.gsets.dc(1).fams(1).recs, Function(r) r.level = 1 AndAlso r.tag = gedtags.TDATE AndAlso r.data = "1924")
+    End Sub
+
+    ' Duplicates in one file without eliminating (option 1): the report lists the two families with
+    ' the same partners, and leaves out two persons whose first name is a forbidden one ("NN").
+    <Fact>
+    Public Sub OneFileReportListsDuplicateFamilies()
+        StartProgram()
+        Module1.menu1.activeoption = 1
+        Module1.menu1.eliminate.Checked = False
+        cDeclares.procopt_automatic_merge = -1
+        ReadFile("slip_dupfams.ged")
+        Dim report = cDeclares.filenamerep.Replace("\", "/")
+        Dim start = File.ReadAllText(report).Length
+        WithAnswers(Sub() cDeclares.ds.handlescreen())
+        Dim added = File.ReadAllText(report).Substring(start)
+        Assert.Contains("dezelfde relatie kunnen betreffen", added)
+        Assert.Contains("@F2@", added)
+        Assert.DoesNotContain("@I6@", added)
+    End Sub
+
+    ' Splitting off a subset (option 7), as the person list does it: after the child is deleted there,
+    ' marking its father with all descendants passes over the child that no longer exists.
+    <Fact>
+    Public Sub SplitMarkSkipsDeletedChild()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("family.ged")
+        Module1.gsets.dc(1).removepersrec(3)
+        Module1.gsets.dc(1).persids = Nothing
+        Module1.gsets.dc(1).pers(1).addtosplit(False, True, 1)
+        Assert.True(Module1.gsets.dc(1).pers(2).filtered)
+    End Sub
+End Class
