@@ -95,13 +95,15 @@ Partial Friend Module subs_misc
         Dim t2 As String = dups2.TextBox2.Text.Clone
         Dim tx As String
         ' Order the two values so the larger string comes first. The key for saved choices is then
-        ' the same whichever duplicate is passed as id1, and both text boxes are swapped to match.
+        ' the same whichever duplicate is passed as id1, and both text boxes and the two values
+        ' are swapped to match, so the action beside a text box applies to the value it shows.
         If t1 < t2 Then
             tx = t2
             t2 = t1
             t1 = tx
             dups2.TextBox1.Text = t1.Clone
             dups2.TextBox2.Text = t2.Clone
+            tx = item1 : item1 = item2 : item2 = tx
         End If
         dubsinquote(t1)
         dubsinquote(t2)
@@ -140,7 +142,6 @@ Partial Friend Module subs_misc
                 Return False
             End If
             dups2.RadioButton2.Visible = True
-            dups2.Visible = True
             form3 = dups2
             dodialog(form3)
             dups2 = DirectCast(form3, dupl2)

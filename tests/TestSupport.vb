@@ -53,7 +53,21 @@ Public Module TestSupport
     Public Sub ReadFile(name As String, Optional dsn As Integer = 1, Optional answer As Func(Of Form, Boolean) = Nothing)
         StartProgram()
         If dsn = 1 Then cDeclares.filename1 = DataFile(name) Else cDeclares.filename2 = DataFile(name)
+        Module1.gsets.dc(dsn) = New gedcomset(dsn)
         cDeclares.commondsn = dsn
         WithAnswers(Sub() Module1.fread.proces_gedcom_in(), answer)
     End Sub
+
+    ''' <summary>
+    ''' Writes set 1 to outfile in the given dialect as screen_gedcom_out's OK does with its
+    ''' defaults, and returns the lines written.
+    ''' </summary>
+    Public Function WriteSet1(dialect As String, outfile As String, Optional answer As Func(Of Form, Boolean) = Nothing) As String()
+        cDeclares.dialect_out = dialect
+        cDeclares.decdeat = True
+        cDeclares.filenamegedout = outfile
+        cDeclares.commondsntowrite = 1
+        WithAnswers(Sub() cDeclares.go.writegecomout(), answer)
+        Return File.ReadAllLines(outfile)
+    End Function
 End Module
