@@ -1,0 +1,192 @@
+Imports System.Windows.Forms
+''' <summary>
+''' Reading converts a file from the dialect named in its header (1 SOUR, else 1 DEST): each
+''' dialect's sample is read as menu option 5 reads it and written back in the general dialect.
+''' </summary>
+Public Class InputTests
+    ''' <summary>
+    ''' Reads the sample as option 5 does, then writes set 1 in the general dialect as the OK of
+    ''' screen_gedcom_out does. Returns the written lines, trimmed. A name holding "\" is read by a
+    ''' path in Windows form, as enrich_GDWIN takes its folder up to the last backslash.
+    ''' </summary>
+    Private Function ReadAndWrite(name As String, Optional answer As Func(Of Form, Boolean) = Nothing) As String()
+        StartProgram()
+        Module1.menu1.activeoption = 5
+        Dim answers As Func(Of Form, Boolean) = Function(f) CommonAnswers(f) OrElse (answer IsNot Nothing AndAlso answer(f))
+        If name.Contains("\") Then
+            cDeclares.filename1 = DataFile(name).Replace("/", "\")
+            Module1.gsets.dc(1) = New gedcomset(1)
+            cDeclares.commondsn = 1
+            WithAnswers(Sub() Module1.fread.proces_gedcom_in(), answers)
+            name = name.Substring(name.LastIndexOf("\") + 1)
+        Else
+            ReadFile(name, 1, answers)
+        End If
+        fread.resolverefsfase1(1, False)
+        Return WriteSet1("General", Path.Combine(workdir, name & ".out.ged"), answers).Select(Function(l) l.Trim()).ToArray()
+    End Function
+
+    ''' <summary>Picks option n of a screen_opts_conv dialog and leaves the OK to WithAnswers.</summary>
+    Private Shared Function Pick(f As Form, n As Integer) As Boolean
+        DirectCast(f.Controls.Find("option" & n, True)(0), RadioButton).Checked = True
+        Return False
+    End Function
+
+    ''' <summary>The questions every read asks: no common note, a blank between CONC parts, no hidden references.</summary>
+    Private Shared Function CommonAnswers(f As Form) As Boolean
+        Dim c = TryCast(f, screen_opts_conv)
+        If c Is Nothing Then Return False
+        For Each q In {"gemeenschappelijke", "voortgezette regels", "verborgen verwijzingen"}
+            If c.Problem.Text.Contains(q) Then Pick(f, 1)
+        Next
+        Return False
+    End Function
+
+    ''' <summary>Asserts that the lines hold these lines one after another.</summary>
+    Private Shared Sub AssertRun(lines As String(), ParamArray run As String())
+        For k = 0 To lines.Length - run.Length
+            If run.Select(Function(r, n) lines(k + n) = r).All(Function(b) b) Then Return
+        Next
+        Assert.True(False, "Not found in order: " & String.Join(" | ", run) & vbLf & String.Join(vbLf, lines))
+    End Sub
+
+    <Fact>
+    Public Sub FtwEventsSchemaAndAddress()
+        Dim lines = ReadAndWrite("in_ftw.ged")
+        Assert.Contains("2 DATE ABT 1850", lines)
+        AssertRun(lines, "1 EVEN", "2 TYPE Emigratie", "2 DATE 1880", "2 PLAC Rotterdam")
+        AssertRun(lines, "1 EVEN", "2 TYPE LDS Nummer", "2 NOTE 12AB-34")
+        AssertRun(lines, "1 EVEN", "2 TYPE Militaire dienst", "2 NOTE Soldaat")
+        AssertRun(lines, "1 EVEN", "2 TYPE medische gegevens", "2 NOTE Astma")
+        Assert.Contains("1 REFN 1234ABCD", lines)
+        AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Dorpsstraat 1, Urk")
+        AssertRun(lines, "1 DIV Y", "2 DATE 1890")
+        AssertRun(lines, "1 CHIL @I3@", "2 PEDI Adopted")
+    End Sub
+
+    <Fact>
+    Public Sub FtwSchemaAlsoOnALaterRead()
+        ReadAndWrite("in_own.ged")
+        Dim lines = ReadAndWrite("in_ftw.ged")
+        AssertRun(lines, "1 EVEN", "2 TYPE Militaire dienst", "2 NOTE Soldaat")
+    End Sub
+
+    <Fact>
+    Public Sub LegacyLinesCleared()
+        Dim lines = ReadAndWrite("in_legacy.ged")
+        Assert.Contains("1 REFN 5C2A01", lines)
+        Assert.Contains("4 LATI N53.2", lines)
+        Assert.DoesNotContain(lines, Function(l) l.Contains("LONG") OrElse l.Contains("MAP"))
+    End Sub
+
+    <Fact>
+    Public Sub MelvilinSpecials()
+        Dim lines = ReadAndWrite("in_melvilin.ged")
+        AssertRun(lines, "1 EVEN", "2 TYPE Predikaat", "2 NOTE jonkheer")
+        AssertRun(lines, "2 DATE 02 Feb 1800", "2 NOTE tijdstip van geboorte: 10.30")
+        AssertRun(lines, "2 DATE 04 Apr 1870", "2 NOTE tijdstip van overlijden: 23.15")
+        AssertRun(lines, "1 CENS", "2 NOTE volkstelling")
+        AssertRun(lines, "1 EVEN", "2 TYPE opleiding", "2 NOTE rechten", "2 DATE 1820")
+        AssertRun(lines, "1 EVEN", "2 TYPE bezit", "2 NOTE huis", "1 EVEN", "2 TYPE Opleiding", "2 NOTE notaris")
+        AssertRun(lines, "1 EVEN", "2 NOTE burgemeester", "2 DATE 1840")
+        Assert.Contains("1 TITL baron (1850)", lines)
+        AssertRun(lines, "1 MARR", "2 NOTE vermoedelijke relatie")
+        Assert.Contains("1 NOTE geen relatie", lines)
+    End Sub
+
+    <Fact>
+    Public Sub HazaDataOptionsAskedOneByOne()
+        Dim asked As New List(Of String)
+        Dim lines = ReadAndWrite("in_haza.ged",
+            Function(f)
+                Dim c = TryCast(f, screen_opts_conv)
+                If c Is Nothing Then Return False
+                asked.Add(c.Problem.Text)
+                For Each q In {"set opties|3", "#-tekens|1", "patroniem|1", "extra namen|1", "getuigen|2", "het adres|4", "levend/overleden|2", "vondelingen|3", "rol bij een bron|2", "betrokken instantie|1"}
+                    If c.Problem.Text.Contains(q.Split("|"c)(0)) Then Return Pick(f, CInt(q.Split("|"c)(1)))
+                Next
+                Return False
+            End Function)
+        Assert.Equal(10, asked.Where(Function(q) Not q.Contains("gemeenschappelijke") AndAlso Not q.Contains("voortgezette") AndAlso Not q.Contains("verborgen") AndAlso Not q.Contains("identificaties")).Count())
+        AssertRun(lines, "1 NAME Jan Pietersz/Haas/", "2 NOTE Patroniem", "1 NICK Johannes Haas")
+        AssertRun(lines, "1 OCCU bakker")
+        Assert.Contains(lines, Function(l) l.EndsWith("NOTE volgens akte"))
+        AssertRun(lines, "2 DATE 01 May 1901", "2 NOTE Onwettig")
+        AssertRun(lines, "1 CHR", "2 NOTE getuigen bij de doop: Piet Haas en  Klaas Haas")
+        Assert.Contains("2 CAUS Verdronken", lines)
+        AssertRun(lines, "1 RESI", "2 ADDR Kerkstraat 5", "2 CITY Haarlem")
+        AssertRun(lines, "1 EVEN", "2 TYPE vondeling", "2 DATE 1901")
+        AssertRun(lines, "2 NOTE Rol dopeling", "2 OBJE", "3 FILE akte.jpg")
+        Assert.EndsWith("NOTE Datum 1901", lines(Array.IndexOf(lines, "3 FILE akte.jpg") + 1))
+        Assert.Contains(lines, Function(l) l.StartsWith("1 NOTE In leven volgens gegevens van"))
+        Assert.Contains("2 NOTE Nadere aanduiding hierbij: kerk", lines)
+        AssertRun(lines, "1 DIV", "2 NOTE Betrokken instantie: Rechtbank Haarlem")
+    End Sub
+
+    <Fact>
+    Public Sub ProgenTags()
+        Dim lines = ReadAndWrite("in_progen.ged")
+        AssertRun(lines, "1 NICK Henk", "1 NAME Hendrik/Mulder/")
+        AssertRun(lines, "1 RFN 17", "1 RFN A12")
+        Assert.Contains("2 WITN Jan Mulder", lines)
+        AssertRun(lines, "1 CREM", "2 DATE 1950")
+        Assert.Contains("1 NOTE boer", lines)
+        Assert.Contains("1 NOTE Woonadres: markt 3", lines)
+        AssertRun(lines, "1 NAME Geertje/Kok/", "1 SEX F")
+        Assert.Contains("1 NOTE kenmerk: 5", lines)
+        AssertRun(lines, "1 MARR", "2 DATE 04 Apr 1905", "2 TYPE Civil")
+        Assert.Contains("2 NOTE Godsdienst: NH", lines)
+        AssertRun(lines, "1 EVEN", "2 TYPE Living together")
+    End Sub
+
+    <Fact>
+    Public Sub SdlNoteBlanks()
+        Dim lines = ReadAndWrite("in_sdl.ged")
+        Assert.Contains("1 NOTE Boer in Drenthe en Groningen", lines)
+    End Sub
+
+    <Fact>
+    Public Sub ReunionFactsNamesAndNotes()
+        Dim lines = ReadAndWrite("in_reunion.ged")
+        AssertRun(lines, "1 EVEN", "2 TYPE Titel achter de naam", "2 NOTE jr.", "1 NAME Thomas/van den Berg/")
+        AssertRun(lines, "1 EVEN", "2 TYPE Opleiding", "2 NOTE smid", "1 EVEN", "2 TYPE medische gegevens", "2 NOTE jicht")
+        AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Molenweg 2, Assen")
+        AssertRun(lines, "1 EVEN", "2 TYPE schilderes")
+        Assert.Contains(lines, Function(l) l.EndsWith("NOTE tweede regel  blz 4"))
+        AssertRun(lines, "1 MARR", "2 DATE 03 Mar 1990", "2 TYPE Civil")
+        AssertRun(lines, "1 DIV", "2 DATE 1995")
+        AssertRun(lines, "1 CHIL @I3@", "2 PEDI (F) adopted")
+    End Sub
+
+    <Fact>
+    Public Sub GdwinWithTables()
+        cDeclares.procopt_enrich = True
+        Dim lines = ReadAndWrite("in_gdwin\in_gdwin.ged")
+        cDeclares.procopt_enrich = False
+        AssertRun(lines, "1 ALIA Gert", "1 NAME Gerrit/Post/")
+        AssertRun(lines, "1 BIRT", "2 SOUR geboorteakte nr. 101")
+        Assert.Contains("2 WITN Jan /Post/", lines)
+        Assert.DoesNotContain(lines, Function(l) l.StartsWith("1 CHAN"))
+        AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Dorpsweg 4", "3 CITY Zwolle", "3 POST 8011 AB", "2 NOTE boerderij")
+        Assert.Contains("2 DATE FROM 1870 TO 1880", lines)
+        AssertRun(lines, "1 DEAT Y", "2 SOUR overlijdensakte nr. 55")
+        Assert.Contains(lines, Function(l) l.EndsWith("TITL Doopboek Zwolle"))
+        AssertRun(lines, "1 MARR", "2 DATE 02 May 1875", "2 TYPE Civil", "2 SOUR huwelijksakte nr. 45")
+        Assert.Contains("2 NOTE Godsdienst: NH", lines)
+        AssertRun(lines, "1 MARR", "2 DATE 20 Apr 1880", "2 PLAC Zwolle", "1 MARB", "2 DATE 01 Apr 1880")
+        Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
+    End Sub
+
+    <Fact>
+    Public Sub FamyxKeepsItsTags()
+        Dim lines = ReadAndWrite("in_famyx.ged")
+        Assert.Contains("1 _TITL2 ir.", lines)
+        Assert.Contains("2 _CHUR Grote Kerk", lines)
+    End Sub
+
+    <Fact>
+    Public Sub OwnDialectWithoutDestStays()
+        ReadAndWrite("in_own.ged")
+        Assert.Equal("GEDCOMPARE", Module1.gsets.dc(1).dialect)
+    End Sub
+End Class
