@@ -180,7 +180,7 @@ Partial Public Class readinput
 								While rests <= .fams(j).numrecords
 									If Not .fams(j).recs(rests).tag = 152 Then
 										rests = rests + 1
-									ElseIf i = choice Then
+									ElseIf i = choice Or .fams(j).recs(rests).data <> huschilid(i) Then
 										rests = rests + 1
 									Else
 										' remove reference to family in person record
@@ -280,7 +280,7 @@ Partial Public Class readinput
 								While rests <= .fams(j).numrecords
 									If Not .fams(j).recs(rests).tag = 216 Then
 										rests = rests + 1
-									ElseIf i = choicew Then
+									ElseIf i = choicew Or .fams(j).recs(rests).data <> wichilid(i) Then
 										rests = rests + 1
 									Else
 										' remove reference to family in person record
