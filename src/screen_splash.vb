@@ -193,6 +193,9 @@ Public Class screen_splash
                         ' Set 1 is stored in slot 0 here and written back from slot 0 at the end
                         ' of this option, whether or not any persons remain.
                         gsets.dc(0) = gsets.dc(1)
+                        ' gedcomset is a Structure, so the copy shares its arrays: they are copied too.
+                        gsets.dc(0).pers = gsets.dc(1).pers.Clone
+                        gsets.dc(0).fams = gsets.dc(1).fams.Clone
                         dodialog(perslist)
                         og = 1
                         ' Indexes run from 1, so slot 0 is never visited. Unfiltered persons get
