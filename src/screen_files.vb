@@ -197,6 +197,7 @@ Public Class screen_files
         ' decides whether file2 may be chosen.
         If processing = False Then
             titel.Text = "Geef de te gebruiken bestanden op"
+            Button2.Enabled = True
             CheckBox3.Enabled = True
             CheckBox4.Enabled = True
             If Module1.gsets.dc(1).filename Is Nothing Then
@@ -261,7 +262,6 @@ Public Class screen_files
                 End Select
             End If
 
-            Button2.Enabled = True
         Else
             titel.Text = "Bezig met gegevensverwerking"
             Label1.Enabled = False

@@ -1,0 +1,168 @@
+Imports System.Windows.Forms
+''' <summary>
+''' The jobs of the menu (issue 9), each run as the start screen runs it on the flow_*.ged samples:
+''' screen_files gets the names, then the routine its Continue button starts on its worker thread
+''' runs here on the test's thread.
+''' </summary>
+Public Class FlowTests
+    ''' <summary>
+    ''' Fills screen_files for menu option opt as the start screen does and runs what Continue runs;
+    ''' returns what the report got meanwhile.
+    ''' </summary>
+    Private Shared Function RunOption(opt As Integer, name1 As String, name2 As String, Optional answer As Func(Of Form, Boolean) = Nothing) As String
+        StartProgram()
+        Module1.menu1.activeoption = opt
+        cDeclares.procopt_automatic_merge = -1
+        ' The window size main sets before the first screen.
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        cDeclares.filename1 = DataFile(name1) : cDeclares.filename2 = If(name2 = "", "", DataFile(name2))
+        Module1.files.file1.Text = cDeclares.filename1 : Module1.files.file2.Text = cDeclares.filename2
+        Module1.files.logfile.Text = cDeclares.filenamelog : Module1.files.reportfile.Text = cDeclares.filenamerep
+        cDeclares.commondsntoread = If(opt <= 1, 1, 2)
+        Dim report = cDeclares.filenamerep.Replace("\", "/")
+        Dim start = If(File.Exists(report), File.ReadAllText(report).Length, 0)
+        WithAnswers(Sub()
+                        Try
+                            Module1.fread.proces_gedcom_in_stub()
+                        Catch ex As Threading.ThreadAbortException
+                            ' The routine ends the worker thread it is meant for.
+                            Threading.Thread.ResetAbort()
+                        End Try
+                    End Sub, answer)
+        Return File.ReadAllText(report).Substring(start)
+    End Function
+
+    ''' <summary>
+    ''' Saves through screen_gedcom_out in the general dialect. OK is pressed from the message queue,
+    ''' so the questions the writing asks are answered too.
+    ''' </summary>
+    Private Shared Function SaveGeneral(f As Form) As Boolean
+        Dim g = TryCast(f, screen_gedcom_out)
+        If g Is Nothing Then Return False
+        g.radio_general.Checked = True
+        g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
+        Return True
+    End Function
+
+    ' Option 0: the file is read and its dangling child pointer repaired, which the log tells.
+    <Fact>
+    Public Sub Option0ReadsAndLogsRepair()
+        StartProgram()
+        Module1.gsets.dc(1) = New gedcomset(1)
+        Dim log = cDeclares.filenamelog.Replace("\", "/")
+        Dim start = If(File.Exists(log), File.ReadAllText(log).Length, 0)
+        RunOption(0, "flow_a.ged", "")
+        Assert.Contains("onopgeloste verwijzing hersteld", File.ReadAllText(log).Substring(start))
+        Assert.Equal(5, Module1.gsets.dc(1).numpersons)
+    End Sub
+
+    ' A file name that names no file is refused when screen_files comes up: Continue is disabled and
+    ' the program's message shows.
+    <Fact>
+    Public Sub WrongFileNameIsRefused()
+        StartProgram()
+        Module1.gsets.dc(1) = New gedcomset(1)
+        Module1.menu1.activeoption = 0
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        cDeclares.filename1 = DataFile("flow_none.ged")
+        ' A new screen as initobjects makes it, shown before any read changes its texts.
+        Module1.files = New screen_files
+        ' What its activation does under a window manager: messages go to its status bar.
+        cDeclares.defaultlogscreen = Module1.files
+        Module1.files.file1.Text = cDeclares.filename1 : Module1.files.file2.Text = ""
+        Module1.files.logfile.Text = cDeclares.filenamelog : Module1.files.reportfile.Text = cDeclares.filenamerep
+        Dim refused As Boolean, shown As String = ""
+        WithAnswers(Sub() dodialog(Module1.files), Function(f As Form)
+                                                         If f IsNot Module1.files Then Return False
+                                                         ' The user leaves the name field.
+                                                         Module1.files.file1.Select()
+                                                         Module1.files.logfile.Select()
+                                                         refused = Not Module1.files.Button2.Enabled
+                                                         shown = Module1.files.StatusBar1.Text
+                                                         Module1.files.finished()
+                                                         Return True
+                                                     End Function)
+        Assert.True(refused)
+        Assert.Contains("U dient een geldige naam voor bestand 1 op te geven", shown)
+    End Sub
+
+    ' Option 1 with "Elimineren": the family that holds the duplicate as a second husband asks which
+    ' partner stays, only the other one loses the link, and the intermediate result is saved through
+    ' screen_gedcom_out as gdctussenres<date>.
+    <Fact>
+    Public Sub Option1EliminateKeepsChosenPartnerAndSaves()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("flow_c.ged")
+        Module1.menu1.eliminate.Checked = True
+        Try
+            RunOption(1, "flow_c.ged", "", Function(f As Form)
+                                               Dim o = TryCast(f, screen_opts_conv)
+                                               If o IsNot Nothing AndAlso o.Problem.Text.Contains("HUSB") Then o.option2.Checked = True
+                                               Return SaveGeneral(f)
+                                           End Function)
+        Finally
+            Module1.menu1.eliminate.Checked = False
+        End Try
+        Dim f1 = Module1.gsets.dc(1).fams(Module1.gsets.dc(1).decodefamsnum("@F1@"))
+        Assert.Equal({"@I1@"}, f1.recs.Where(Function(r) r.tag = gedtags.THUSB).Select(Function(r) r.data).ToArray())
+        Assert.NotEmpty(Directory.GetFiles(workdir, "gdctussenres*.ged"))
+    End Sub
+
+    ' Option 2: the report shows the person of the second file that is the same as one of the first.
+    <Fact>
+    Public Sub Option2ReportsOverlapWithSecondFile()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("flow_a.ged")
+        Dim report = RunOption(2, "flow_a.ged", "flow_b.ged")
+        Assert.Contains("Mogelijk overlap in personen", report)
+        Assert.Contains("@P1@", report)
+    End Sub
+
+    ' Option 3: persons of the first file without a match and with their best match in the second.
+    <Fact>
+    Public Sub Option3ComparesBothFiles()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("flow_a.ged")
+        Dim report = RunOption(3, "flow_a.ged", "flow_b.ged")
+        Assert.Contains("heeft geen match in", report)
+        Assert.Contains("beste match voor de persoon", report)
+        Assert.Contains("@P1@", report)
+    End Sub
+
+    ' Option 4: the second file is merged into the first; set 1 then holds the persons of both.
+    <Fact>
+    Public Sub Option4MergesSecondFileIntoFirst()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("flow_a.ged")
+        RunOption(4, "flow_a.ged", "flow_b.ged", AddressOf SaveGeneral)
+        Dim s = Module1.gsets.dc(1)
+        Assert.Equal(8, s.numpersons)
+        Assert.Contains(s.pers.Skip(1), Function(p) p.id = "@f2*P3@")
+    End Sub
+
+    ' Menu 9 opens the log in the desktop's viewer; where none is, the menu tells so and stays,
+    ' without an unhandled error.
+    <Fact>
+    Public Sub MenuOpenLogKeepsMenu()
+        StartProgram()
+        Dim crashed As Boolean
+        WithAnswers(Sub() dodialog(Module1.menu1), Function(f As Form)
+                                                         If f IsNot Module1.menu1 Then Return False
+                                                         f.BeginInvoke(New MethodInvoker(Sub()
+                                                                                             Try
+                                                                                                 Module1.menu1.RadioButton7.Checked = True
+                                                                                             Catch ex As Exception
+                                                                                                 crashed = True
+                                                                                             End Try
+                                                                                             Module1.menu1.RadioButton7.Checked = False
+                                                                                             Module1.menu1.Close()
+                                                                                         End Sub))
+                                                         Return True
+                                                     End Function)
+        Assert.False(crashed)
+    End Sub
+End Class
