@@ -1,0 +1,60 @@
+''' <summary>The rules the duplicate search and the file comparison rest on: calcdiv, calcmatch, brosys.</summary>
+Public Class CompareRuleTests
+    ' Records as "level tag data"; element 0 stays unused, as in the program's record arrays.
+    Private Shared Function R(ParamArray lines() As String) As commonconstandstrucs.gedcomrec()
+        Dim a(lines.Length) As commonconstandstrucs.gedcomrec
+        For k As Integer = 0 To lines.Length - 1
+            Dim p() As String = lines(k).Split(New Char() {" "c}, 3)
+            a(k + 1).level = CByte(p(0))
+            a(k + 1).tag = [Enum].Parse(GetType(commonconstandstrucs.gedtags), "T" & p(1))
+            a(k + 1).data = If(p.Length > 2, p(2), "")
+        Next
+        Return a
+    End Function
+
+    <Fact>
+    Public Sub CalcdivKeepsOnlyTheDifferingBlocks()
+        StartProgram()
+        Dim a = R("0 INDI @I1@", "1 NAME Jan /Smit/", "1 BIRT", "2 DATE 1 JAN 1900", "2 PLAC Leiden", "1 OCCU bakker")
+        Dim b = R("0 INDI @I2@", "1 NAME Jan /Smit/", "1 BIRT", "2 DATE 1 JAN 1900", "2 PLAC Delft")
+        subs_misc.calcdiv(a, b)
+        Assert.Equal(4, a.GetUpperBound(0))
+        Assert.Equal(3, b.GetUpperBound(0))
+        Assert.Equal("Delft", b(3).data)
+        a = R("0 INDI @I1@", "1 NAME Jan /Smit/", "1 SEX M")
+        b = R("0 INDI @I2@", "1 SEX M", "1 NAME Jan /Smit/")
+        subs_misc.calcdiv(a, b)
+        Assert.Equal(0, a.GetUpperBound(0))
+        Assert.Equal(0, b.GetUpperBound(0))
+    End Sub
+
+    <Fact>
+    Public Sub CalcdivSkipsParentLinksUnlessNofilter()
+        StartProgram()
+        For t As Integer = 1 To 13 : cDeclares.commonskips(t) = t >= 6 : Next
+        Dim a = R("0 INDI @I1@", "1 FAMC @F1@", "1 SEX M")
+        Dim b = R("0 INDI @I2@", "1 FAMC @F1@", "1 SEX M")
+        subs_misc.calcdiv(a, b)
+        Assert.Equal(1, a.GetUpperBound(0))
+        a = R("0 INDI @I1@", "1 FAMC @F1@", "1 SEX M")
+        b = R("0 INDI @I2@", "1 FAMC @F1@", "1 SEX M")
+        subs_misc.calcdiv(a, b, "nofilter")
+        Assert.Equal(0, a.GetUpperBound(0))
+    End Sub
+
+    <Fact>
+    Public Sub BrothersAreNoDuplicatesButACopyIs()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        cDeclares.perc_equalvalue = 75
+        ReadFile("cmp_brothers.ged")
+        Dim s = Module1.gsets.dc(1)
+        Dim jan = s.decodepersnum("@I3@", False), klaas = s.decodepersnum("@I4@", False), piet = s.decodepersnum("@I1@", False)
+        s.pers(jan).fatherid = "@I1@" : s.pers(jan).motherid = "@I2@"
+        s.pers(klaas).fatherid = "@I1@" : s.pers(klaas).motherid = "@I2@"
+        Assert.True(subs_misc.brosys(1, jan, klaas, 1))
+        Assert.False(subs_misc.brosys(1, jan, piet, 1))
+        Assert.Equal(100, subs_misc.calcmatch(jan, jan, 1, 1))
+        Assert.True(subs_misc.calcmatch(jan, klaas, 1, 1) < cDeclares.perc_equalvalue)
+    End Sub
+End Class
