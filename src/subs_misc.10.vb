@@ -168,7 +168,7 @@ Partial Module subs_misc
             recmerged.recs = CType(.pers(.pers1).recs.Clone(), commonconstandstrucs.gedcomrec())
             Dim gc1x As commonconstandstrucs.gedcomrec()
             gc1x = CType(gc1.Clone(), commonconstandstrucs.gedcomrec())
-            calcdiv(recmerged.recs, gc1x, "")
+            calcdiv(recmerged.recs, gc1x, "nofilter")
 
             recmerged.recsadd(.pers(.pers1).recs(1), 1)
             ignorerecs = 1

@@ -4,49 +4,32 @@ Partial Module subs_misc
     ''' Removes from a and b the level-1 blocks (the level-1 line with its deeper lines) that the
     ''' other list also holds, so each keeps only its differences: an upper bound of 0 afterwards
     ''' means nothing differed. Level-0 lines are always removed; element 0 is not used. With mode ""
-    ''' a block of a kind flagged in commonskips is not compared and stays in both lists; with
-    ''' "nofilter" every block is compared.
+    ''' the blocks of a kind flagged in commonskips are not compared: they are left out of both
+    ''' lists, as no difference; with "nofilter" every block is compared.
     ''' </summary>
     Public Sub calcdiv(ByRef a() As gedcomrec, ByRef b() As gedcomrec, Optional ByVal mode As String = "")
         Dim scana(a.GetUpperBound(0)) As Int32
         Dim scanb(b.GetUpperBound(0)) As Int32
         Dim i, j, k, na, nb As Integer
-        Dim skip As Boolean
+        For j = 1 To b.GetUpperBound(0)
+            If b(j).level = 1 AndAlso notcompared(b(j).tag, mode) Then markblock(b, scanb, j)
+        Next
         For i = 1 To a.GetUpperBound(0)
             If a(i).level = 1 Then
-                ' The flags as dodupin1a names them (subs_misc.vb:98-101): 9 parents, 10 husband
-                ' or wife used as parent, 11 double families, 12 double children.
-                skip = False
-                If mode <> "nofilter" Then
-                    Select Case a(i).tag
-                        Case gedtags.TFAMC : skip = commonskips(9)
-                        Case gedtags.THUSB, gedtags.TWIFE : skip = commonskips(10)
-                        Case gedtags.TFAMS : skip = commonskips(11)
-                        Case gedtags.TCHIL : skip = commonskips(12)
-                    End Select
-                End If
-                na = 1
-                While i + na <= a.GetUpperBound(0) AndAlso a(i + na).level > 1
-                    na += 1
-                End While
+                na = markblock(a, scana, i, notcompared(a(i).tag, mode))
                 ' Each block of b is paired at most once, so a block held twice in a and once
                 ' in b leaves one copy in a.
                 For j = 1 To b.GetUpperBound(0)
-                    If Not skip And b(j).level = 1 And scanb(j) <> 99 Then
-                        nb = 1
-                        While j + nb <= b.GetUpperBound(0) AndAlso b(j + nb).level > 1
-                            nb += 1
-                        End While
+                    If scana(i) <> 99 And b(j).level = 1 And scanb(j) <> 99 Then
+                        nb = markblock(b, scanb, j, False)
                         k = 0
                         While k < na AndAlso na = nb AndAlso a(i + k).level = b(j + k).level _
                             AndAlso a(i + k).tag = b(j + k).tag AndAlso a(i + k).data = b(j + k).data
                             k += 1
                         End While
                         If k = na And na = nb Then
-                            For k = 0 To na - 1
-                                scana(i + k) = 99
-                                scanb(j + k) = 99
-                            Next
+                            markblock(a, scana, i)
+                            markblock(b, scanb, j)
                             Exit For
                         End If
                     End If
@@ -62,6 +45,38 @@ Partial Module subs_misc
             If b(j).level = 0 Then removegedcomrec(b, j)
         Next
     End Sub
+
+    ''' <summary>
+    ''' The length of the block that starts at level-1 line i; with mark, its lines get 99 in scan,
+    ''' the mark removebyblock removes.
+    ''' </summary>
+    Private Function markblock(recs() As gedcomrec, scan() As Int32, i As Integer, Optional mark As Boolean = True) As Integer
+        markblock = 1
+        While i + markblock <= recs.GetUpperBound(0) AndAlso recs(i + markblock).level > 1
+            markblock += 1
+        End While
+        If mark Then
+            For k As Integer = i To i + markblock - 1
+                scan(k) = 99
+            Next
+        End If
+    End Function
+
+    ''' <summary>
+    ''' True when calcdiv leaves a level-1 tag out. The flags as dodupin1a names them
+    ''' (subs_misc.vb:98-101): 9 parents, 10 husband or wife used as parent, 11 double families,
+    ''' 12 double children.
+    ''' </summary>
+    Private Function notcompared(tag As Byte, mode As String) As Boolean
+        If mode = "nofilter" Then Return False
+        Select Case tag
+            Case gedtags.TFAMC : Return commonskips(9)
+            Case gedtags.THUSB, gedtags.TWIFE : Return commonskips(10)
+            Case gedtags.TFAMS : Return commonskips(11)
+            Case gedtags.TCHIL : Return commonskips(12)
+        End Select
+        Return False
+    End Function
 
     ''' <summary>
     ''' The percentage (0-100) of the relevant data of person i in dsn1 and person j in dsn2 that

@@ -36,6 +36,9 @@ Partial Module subs_misc
             '                     in bestand2 verwijzen naar een persoon in bestand 1
             Exit Sub
         End If  ' als geen eliminate nodig is in het heletnormale deel met eerst elimduprels = true
+        ' The merge mode askjoin works by (1 asks every pair ... 4 asks nothing); -1 stands for not
+        ' asked yet, the answer is kept in gedcompare.ini and offered again at the next start.
+        If procopt_automatic_merge = -1 Then getparameter("procopt_automatic_merge", procopt_automatic_merge, procopt_automatic_merge_question, procopt_automatic_merge_options, 0)
         fread.multipleparents(dsn, lookatpersons, False)
         fread.resolverefsfase1(dsn, False) '  verwijdert header- en fam-recods die 2 of meer 
         ' persoons- resp header-refs hebben en dus niet als familienaam gebruikt moeten worden

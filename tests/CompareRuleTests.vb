@@ -28,18 +28,22 @@ Public Class CompareRuleTests
         Assert.Equal(0, b.GetUpperBound(0))
     End Sub
 
+    ' With the duplicate search's flags set, parent links are not compared and count as no
+    ' difference; "nofilter" compares them.
     <Fact>
-    Public Sub CalcdivSkipsParentLinksUnlessNofilter()
+    Public Sub CalcdivLeavesOutParentLinksUnlessNofilter()
         StartProgram()
         For t As Integer = 1 To 13 : cDeclares.commonskips(t) = t >= 6 : Next
         Dim a = R("0 INDI @I1@", "1 FAMC @F1@", "1 SEX M")
-        Dim b = R("0 INDI @I2@", "1 FAMC @F1@", "1 SEX M")
+        Dim b = R("0 INDI @I2@", "1 FAMC @F2@", "1 SEX M")
         subs_misc.calcdiv(a, b)
-        Assert.Equal(1, a.GetUpperBound(0))
-        a = R("0 INDI @I1@", "1 FAMC @F1@", "1 SEX M")
-        b = R("0 INDI @I2@", "1 FAMC @F1@", "1 SEX M")
-        subs_misc.calcdiv(a, b, "nofilter")
         Assert.Equal(0, a.GetUpperBound(0))
+        Assert.Equal(0, b.GetUpperBound(0))
+        a = R("0 INDI @I1@", "1 FAMC @F1@", "1 SEX M")
+        b = R("0 INDI @I2@", "1 FAMC @F2@", "1 SEX M")
+        subs_misc.calcdiv(a, b, "nofilter")
+        Assert.Equal("@F1@", a(1).data)
+        Assert.Equal(1, a.GetUpperBound(0))
     End Sub
 
     <Fact>

@@ -44,6 +44,41 @@ Public Class FlowTests
         Return True
     End Function
 
+    ''' <summary>
+    ''' Answers the merge of options 1 and 4 as a user does: the merge mode with option mode, each pair
+    ''' screen_dispdiv shows with "Samenvoegen", each conflict dupl2 shows by keeping the first value,
+    ''' also at later merges; the result is saved. Each dialog's kind goes to asked.
+    ''' </summary>
+    Private Shared Function Merging(mode As Integer, asked As List(Of String)) As Func(Of Form, Boolean)
+        Return Function(f As Form)
+                   Dim o = TryCast(f, screen_opts_conv)
+                   If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then
+                       asked.Add("mode")
+                       o.option1.Checked = mode = 1
+                       o.option4.Checked = mode = 4
+                       Return False
+                   End If
+                   Dim d = TryCast(f, screen_dispdiv)
+                   If d IsNot Nothing Then
+                       asked.Add("pair")
+                       d.BeginInvoke(New MethodInvoker(Sub()
+                                                           d.RadioButton1.Checked = True
+                                                           d.Button2.PerformClick()
+                                                       End Sub))
+                       Return True
+                   End If
+                   Dim d2 = TryCast(f, dupl2)
+                   If d2 IsNot Nothing Then
+                       asked.Add("value")
+                       d2.ComboBox1.SelectedItem = "gebruiken" : d2.ComboBox2.SelectedItem = "weggooien"
+                       d2.RadioButton2.Checked = True
+                       d2.BeginInvoke(New MethodInvoker(AddressOf d2.Button1.PerformClick))
+                       Return True
+                   End If
+                   Return SaveGeneral(f)
+               End Function
+    End Function
+
     ' Option 0: the file is read and its dangling child pointer repaired, which the log tells.
     <Fact>
     Public Sub Option0ReadsAndLogsRepair()
@@ -96,10 +131,11 @@ Public Class FlowTests
         ReadFile("flow_c.ged")
         Module1.menu1.eliminate.Checked = True
         Try
+            Dim merge = Merging(4, New List(Of String))
             RunOption(1, "flow_c.ged", "", Function(f As Form)
                                                Dim o = TryCast(f, screen_opts_conv)
                                                If o IsNot Nothing AndAlso o.Problem.Text.Contains("HUSB") Then o.option2.Checked = True
-                                               Return SaveGeneral(f)
+                                               Return merge(f)
                                            End Function)
         Finally
             Module1.menu1.eliminate.Checked = False
@@ -107,6 +143,37 @@ Public Class FlowTests
         Dim f1 = Module1.gsets.dc(1).fams(Module1.gsets.dc(1).decodefamsnum("@F1@"))
         Assert.Equal({"@I1@"}, f1.recs.Where(Function(r) r.tag = gedtags.THUSB).Select(Function(r) r.data).ToArray())
         Assert.NotEmpty(Directory.GetFiles(workdir, "gdctussenres*.ged"))
+    End Sub
+
+    ' Option 1 with "Elimineren" asks the merge mode; asked for every pair, the user merges the two
+    ' Jan Jansens in screen_dispdiv and keeps the first birth place in dupl2. The merged person keeps
+    ' both marriages once, and the choice, saved in the .GXL file, settles the same conflict at the
+    ' next merge without asking.
+    <Fact>
+    Public Sub Option1EliminateMergesAsAskedAndReusesTheChoice()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("flow_d.ged")
+        Dim gxl = Path.Combine(workdir, "flow_d.GXL")
+        File.WriteAllText(gxl, "<dataset2 />")
+        cDeclares.filenamekeuzes = gxl
+        Module1.menu1.eliminate.Checked = True
+        Dim first As New List(Of String), second As New List(Of String)
+        Try
+            RunOption(1, "flow_d.ged", "", Merging(1, first))
+            RunOption(1, "flow_d.ged", "", Merging(1, second))
+        Finally
+            Module1.menu1.eliminate.Checked = False
+            cDeclares.filenamekeuzes = ""
+        End Try
+        Assert.Equal({"mode", "pair", "value"}, first.Distinct())
+        Assert.Equal({"mode", "pair"}, second.Distinct())
+        Dim s = Module1.gsets.dc(1)
+        Assert.Equal(3, s.numpersons)
+        Dim jan = s.pers(s.decodepersnum("@I1@", False)).recs
+        Assert.Equal({"@F1@", "@F2@"}, jan.Where(Function(r) r.tag = gedtags.TFAMS).Select(Function(r) r.data))
+        Assert.Contains(jan, Function(r) r.tag = gedtags.TPLAC AndAlso r.data = "Haarlem")
+        Assert.Contains("<gebruik_x0020_bij_x0020_merge>ja", File.ReadAllText(gxl))
     End Sub
 
     ' Option 2: the report shows the person of the second file that is the same as one of the first.
@@ -132,15 +199,18 @@ Public Class FlowTests
         Assert.Contains("@P1@", report)
     End Sub
 
-    ' Option 4: the second file is merged into the first; set 1 then holds the persons of both.
+    ' Option 4: the second file is merged into the first in merge mode 4 (no questions); set 1 then
+    ' holds the persons of both, the three Jan Jansens and the two Maries merged.
     <Fact>
     Public Sub Option4MergesSecondFileIntoFirst()
         StartProgram()
         Module1.menu1.activeoption = 0
         ReadFile("flow_a.ged")
-        RunOption(4, "flow_a.ged", "flow_b.ged", AddressOf SaveGeneral)
+        RunOption(4, "flow_a.ged", "flow_b.ged", Merging(4, New List(Of String)))
         Dim s = Module1.gsets.dc(1)
-        Assert.Equal(8, s.numpersons)
+        Dim names = s.pers.Skip(1).Take(s.numpersons).Select(Function(p) p.name).ToArray()
+        Assert.Equal(5, names.Length)
+        Assert.Single(names, "Jan/Jansen/")
         Assert.Contains(s.pers.Skip(1), Function(p) p.id = "@f2*P3@")
     End Sub
 
