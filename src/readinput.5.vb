@@ -92,25 +92,6 @@ Partial Public Class readinput
                                 End If
                                 inbuf(inbufpos) = hs
                             Else
-                                aa = inbuf(inbufpos)
-                                'controleren of extra id netjes geformatteerd is
-                                If Left((aa), 1) = "0" Then
-
-                                    concatstuff = Mid(aa, aa.LastIndexOf("@") + 3)
-                                    If InStr(concatstuff, " ") > 0 Then
-                                        inbufpos += 1
-                                        inbuf(inbufpos) = Val(Left((aa), 1) + 1).ToString & " " & concatstuff & Mid(aa, InStr(aa, concatstuff) + Len(concatstuff) + 1)
-                                        concatstuff = Left(concatstuff, InStr(concatstuff, " ") - 1)
-                                        aa = Left(aa, InStr(aa, concatstuff) + Len(concatstuff))
-                                        inbuf(inbufpos - 1) = aa
-                                    End If
-                                End If
-
-
-                                If inbufpos = 1 Then
-                                    logsconsolelog("No data follows record '" & inbuf(1) & "'. This record is discarded (and may be reported missing later on.", 0, "consist", True, False)
-
-                                End If
                                 nexttoread = hs
                                 Exit Do
                             End If
@@ -122,6 +103,21 @@ Partial Public Class readinput
                 ' The Do loop always runs once. Exit Do inside the While leaves both loops.
                 Exit Do
             Loop
+            aa = inbuf(1)
+            'controleren of extra id netjes geformatteerd is
+            ' Text after the tag of a record with an id ("0 @N1@ NOTE text") moves to a new
+            ' level-1 line right below the 0-line; maakkortetags left a blank after every line.
+            If Left((aa), 1) = "0" AndAlso Mid(aa, 3, 1) = "@" Then
+                concatstuff = Mid(aa, aa.LastIndexOf("@") + 3).Trim
+                If InStr(concatstuff, " ") > 0 Then
+                    insertline(inbuf, 2, inbufpos, 1)
+                    inbuf(2) = Val(Left((aa), 1) + 1).ToString & " " & concatstuff & Mid(aa, InStr(aa, concatstuff) + Len(concatstuff) + 1)
+                    concatstuff = Left(concatstuff, InStr(concatstuff, " ") - 1)
+                    aa = Left(aa, InStr(aa, concatstuff) + Len(concatstuff))
+                    inbuf(1) = aa
+                End If
+            End If
+
             ReDim Preserve inbuf(inbufpos)
             inbuflen = inbufpos
 

@@ -8,4 +8,22 @@ Public Class ReadTests
         Assert.Equal(3, s.numpersons)
         Assert.Equal(1, s.numrelations)
     End Sub
+
+    ' A NOTE record with its text on the 0-line and CONT or CONC lines below it keeps its text, and
+    ' the persons keep their pointers to it, also when it is the last record before TRLR.
+    <Fact>
+    Public Sub NoteRecordWithTextOnItsZeroLineIsRead()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("r16_note.ged")
+        Dim s = Module1.gsets.dc(1)
+        For Each n In {"1", "2"}
+            Assert.Contains(s.pers(s.decodepersnum("@I" & n & "@", False)).recs, Function(r) r.tag = gedtags.TNOTE AndAlso r.data = "@N" & n & "@")
+        Next
+        Dim n1 = s.refs(s.decoderefsnum("@N1@ NOTE", True)).recs
+        Assert.Equal({"Gerrit was schipper", "op de trekschuit."}, {n1(2).data, n1(3).data})
+        Dim n2 = s.refs(s.decoderefsnum("@N2@ NOTE", True)).recs
+        Assert.StartsWith("Trijntje kwam uit Sneek", n2(2).data)
+        Assert.EndsWith("en trouwde in Leeuwarden.", n2(2).data)
+    End Sub
 End Class
