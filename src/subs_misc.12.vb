@@ -137,8 +137,9 @@ Partial Module subs_misc
                     ls = ""
                 End If
                 ' Each month takes three letters in the lookup string, so a match at position 1, 4
-                ' ... 34 maps to month 1 to 12. MAR is found at 7, giving (7 + 2) / 3 = 3.
-                k = (InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", ls2.ToUpper) + 2) / 3
+                ' ... 34 maps to month 1 to 12. MAR is found at 7, giving (7 + 2) \ 3 = 3; no month
+                ' (ABT, EST, CAL) gives 0.
+                k = (InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", ls2.ToUpper) + 2) \ 3
                 If k < 1 Then
                     ' if here, three element string without month is assumed to contain
                     '   text with a forced out year
@@ -250,11 +251,13 @@ skiploop:
         End If
 
         ' Field texts are rebuilt from the qualifier and the formatted date. Later steps search
-        ' these texts for AFT, BEF, ABT and EST and return them as the overlap.
-        t(1) = strabt(1) & " " & formatdate(beststart.ToShortDateString, False, "")
-        t(2) = strabt(2) & " " & formatdate(secondstartdate.ToShortDateString, False, "")
-        t(3) = strabt(3) & " " & formatdate(bestend.ToShortDateString, False, "")
-        t(4) = strabt(4) & " " & formatdate(secondenddate.ToShortDateString, False, "")
+        ' these texts for AFT, BEF, ABT and EST and return them as the overlap. The dates go to
+        ' formatdate as day, month name and year, whatever the machine's date format.
+        Dim ic As Globalization.CultureInfo = Globalization.CultureInfo.InvariantCulture
+        t(1) = strabt(1) & " " & formatdate(beststart.ToString("dd MMM yyyy", ic), False, "")
+        t(2) = strabt(2) & " " & formatdate(secondstartdate.ToString("dd MMM yyyy", ic), False, "")
+        t(3) = strabt(3) & " " & formatdate(bestend.ToString("dd MMM yyyy", ic), False, "")
+        t(4) = strabt(4) & " " & formatdate(secondenddate.ToString("dd MMM yyyy", ic), False, "")
 
         If InStr(t(1), "AFT") > 0 AndAlso secondstartdate = beststart Then
             secondstartdate = CDate(Nothing)

@@ -61,4 +61,17 @@ Public Class CompareRuleTests
         Assert.Equal(100, subs_misc.calcmatch(jan, jan, 1, 1))
         Assert.True(subs_misc.calcmatch(jan, klaas, 1, 1) < cDeclares.perc_equalvalue)
     End Sub
+
+    ' rangesoverlap: a year with a qualifier is that year, not its January, so it overlaps a day
+    ' later in the year; the overlap of a day and its year is the day, written as formatdate
+    ' reads it whatever the machine's date format.
+    <Fact>
+    Public Sub RangesoverlapReadsQualifiedYearAndGivesTheDay()
+        StartProgram()
+        Dim overlap As String = ""
+        Assert.True(subs_misc.rangesoverlap("ABT 1848", "22 APR 1848", overlap))
+        Assert.True(subs_misc.rangesoverlap("5 MAY 1882", "EST 1882", overlap))
+        Assert.True(subs_misc.rangesoverlap("12 JAN 1920", "1920", overlap))
+        Assert.Equal("12 JAN 1920", overlap.Trim().ToUpper())
+    End Sub
 End Class
