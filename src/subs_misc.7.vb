@@ -385,7 +385,12 @@ Partial Module subs_misc
         Catch
         End Try
     End Sub
-    Public Sub opschonenpersoon(ByRef hulppers As persrecords, ByVal dsn As Integer)
+    ''' <summary>
+    ''' Removes repeated parent links and records of a person. With vragen, two parent links to
+    ''' different families ask whether the families are one; a family merge cleans its members
+    ''' without it, so no join runs into that merge.
+    ''' </summary>
+    Public Sub opschonenpersoon(ByRef hulppers As persrecords, ByVal dsn As Integer, Optional ByVal vragen As Boolean = True)
         Dim oudepaarherhaal As Boolean, i As Integer, col As Integer
         Dim k As Integer, famsnum As Integer, bresult As Boolean
         oudepaarherhaal = True
@@ -401,14 +406,17 @@ Partial Module subs_misc
                     If famsnum > 0 Then
                         For k = i + 1 To hulppers.numrecords
                             ' An exact repeat of the same FAMC value is removed without asking.
-                            ' Any other later record is passed to askjoin instead.
+                            ' A second FAMC to another family asks whether both families are one.
                             If hulppers.recs(i).data = hulppers.recs(k).data Then
                                 Call removegedcomrec(hulppers.recs, k)
                                 oudepaarherhaal = True
                                 Exit For
-                            Else
+                            ElseIf vragen AndAlso hulppers.recs(k).tag = gedtags.TFAMC Then
                                 bresult = askjoin(taalfile.getvalue("zelfdeouders", Nothing) & hulppers.expname(False) & ": " & hulppers.recs(i).data & vbLf & hulppers.recs(k).data & " ?", _
-                                                  "pers", hulppers.recs(i).data, hulppers.recs(k).data, dsn, True, True)
+                                                  "fams", hulppers.recs(i).data, hulppers.recs(k).data, dsn, True, True)
+                                ' A join relinks this person: the repeated links are merged (with
+                                ' their sub-records) and the pass starts again.
+                                If bresult Then verwijderdubbelerecords(hulppers.recs) : oudepaarherhaal = True : Exit For
 
                             End If
                         Next

@@ -603,7 +603,7 @@ Partial Module subs_misc
                             opschonenpersoon(
                              gsets.dc(dsn).pers(
                 gsets.dc(dsn).decodepersnum(gsets.dc(dsn).fams(gsets.dc(dsn).fams1).recs(j).data)),
-                             dsn)
+                             dsn, False)
                         End If
 
                     Catch

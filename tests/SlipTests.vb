@@ -112,4 +112,40 @@ Public Class SlipTests
         Module1.gsets.dc(1).pers(1).addtosplit(False, True, 1)
         Assert.True(Module1.gsets.dc(1).pers(2).filtered)
     End Sub
+
+    ' Option 1 with "Elimineren", merge mode 4: two duplicate families that hold the same child are
+    ' joined once (cleaning the child does not start that join again), and the merged Klaas, linked
+    ' to two parent families, has them joined. No record makes askjoin report an unknown type (in
+    ' modes 1-3 a message box).
+    <Fact>
+    Public Sub EliminateJoinsTheParentFamiliesOfOnePerson()
+        StartProgram()
+        Module1.menu1.activeoption = 1
+        cDeclares.procopt_automatic_merge = -1
+        ReadFile("r16_famc.ged")
+        Dim log = cDeclares.filenamelog.Replace("\", "/")
+        Dim start = File.ReadAllText(log).Length
+        Module1.menu1.eliminate.Checked = True
+        Try
+            WithAnswers(Sub() cDeclares.ds.handlescreen(), Function(f As Form)
+                                                                 Dim o = TryCast(f, screen_opts_conv)
+                                                                 If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then o.option4.Checked = True
+                                                                 Dim g = TryCast(f, screen_gedcom_out)
+                                                                 If g Is Nothing Then Return False
+                                                                 g.radio_general.Checked = True
+                                                                 g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
+                                                                 Return True
+                                                             End Function)
+        Finally
+            Module1.menu1.eliminate.Checked = False
+            cDeclares.procopt_automatic_merge = -1
+        End Try
+        Assert.DoesNotContain("niet herkend type in askjoin", File.ReadAllText(log).Substring(start))
+        Dim s = Module1.gsets.dc(1)
+        Dim famc = Function(id As String) s.pers(s.decodepersnum(id, False)).recs.Where(Function(r) r.tag = gedtags.TFAMC).Select(Function(r) r.data)
+        Assert.Single({"@F1@", "@F2@"}, Function(id) s.decodefamsnum(id, False) > 0)
+        Assert.Single(famc("@I3@"))
+        Assert.Equal({"@F3@"}, famc("@I5@"))
+        Assert.True(s.decodefamsnum("@F4@", False) < 0)
+    End Sub
 End Class
