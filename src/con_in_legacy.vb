@@ -11,7 +11,7 @@ Module con_in_legacy
                 Case "_UID"
                     Mid(line, 3, 4) = "REFN"
                     recs(recnum) = line
-                Case "_PRI", "_TYP", "_NAM", "MAP ", "ALT ", "LONG"
+                Case "_PRI", "_TYP", "_NAM", "MAP ", "ALT ", "LATI", "LONG"
                     ' Cleared lines stay in the array as empty entries.
                     recs(recnum) = ""
                 Case "NAME", "WITN"

@@ -86,7 +86,7 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
                     Case "INDI CHAN"
                         'niet transporteren
 
-                    Case "INDI CHAN DATE"
+                    Case "INDI CHAN DATE", "INDI CHAN DATE TIME"
                         'niet transporteren
 
                     Case "INDI CREM SOUR"

@@ -28,7 +28,7 @@ Module conv_in_hazadatar
     ''' at a time, until no usable pair is left. It runs before the main loop updates currentlevel
     ''' and level for record i, so the NAME test below sees the tag of the record handled before
     ''' this one. Option 1 adds a level+1 record with tag 201 and a level+2 note. Option 2 adds only
-    ''' the level+2 note. Option 3 or higher leaves the data as it is.
+    ''' a level+1 note. Option 3 or higher leaves the data as it is.
     ''' </summary>
     Sub checkdubnumsign(ByRef i As Integer, ByRef recsin() As gedcomrec)
         Dim quabeg As Integer
@@ -91,7 +91,7 @@ Module conv_in_hazadatar
                     End If
                 ElseIf numsignsource_hzd = 2 Then
                     insertgedcomrec(recsin, i + 1)
-                    recsin(i + 1).level = recsin(i).level + 2
+                    recsin(i + 1).level = recsin(i).level + 1
                     recsin(i + 1).tag = 168
                     recsin(i + 1).data = Mid(recsin(i).data, quabeg + 1, quaend - 1)
                     recsin(i).data = Left(recsin(i).data, quabeg - 1) + Mid(recsin(i).data, quabeg + quaend + 1)
@@ -1333,10 +1333,10 @@ Module conv_in_hazadatar
     End Sub
 
     ''' <summary>
-    ''' Options 2 and 3 overwrite the most recently written output record with a level-1 note
-    ''' stating the living status and today's date. Options 4 and 5 only drop that last written
-    ''' record, since the next write or the final trim replaces it. "dd MMM yyyy" takes its month
-    ''' abbreviation from the current culture.
+    ''' Options 2 and 3 write a level-1 note stating the living status and today's date; a level-2
+    ''' marker (1 EVEN, 2 TYPE LIVING) overwrites the record written before it, its event, and a
+    ''' level-1 marker (1 _ALIV J) takes its own place. Options 4 and 5 drop that event, or only
+    ''' the level-1 marker. "dd MMM yyyy" takes its month abbreviation from the current culture.
     ''' </summary>
     Private Sub proc_typeliving(ByRef fsname As String, ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
 
@@ -1350,13 +1350,13 @@ Module conv_in_hazadatar
             Case 1
                 recnochange(i, j, recsin, recsout)
             Case 2, 3
-                j = j - 1
+                If recsin(i).level > 1 Then j = j - 1
                 recsout(j).level = 1
                 recsout(j).tag = 168
                 recsout(j).data = upfirst(varinlitteral(gedouttext(32), Format(Now, "dd MMM yyyy")))
                 j = j + 1
             Case 4, 5
-                j = j - 1
+                If recsin(i).level > 1 Then j = j - 1
         End Select
     End Sub
 

@@ -238,12 +238,13 @@ Friend Module conv_in_reunion
 
         recnochange(i, j, recsin, recsout)
         i = i + 1
-        While recsin(i).level > 1
+        While i <= recsin.GetUpperBound(0) AndAlso recsin(i).level > 1
             recnochange(i, j, recsin, recsout)
             i = i + 1
         End While
 
         insertgedcomrec(recsout, savej + 1, , 1)
+        j = j + 1
         recsout(savej + 1).level = 2
         recsout(savej + 1).tag = gedtags.TNOTE
         recsout(savej + 1).data = recsout(savej).data
@@ -556,9 +557,9 @@ Friend Module conv_in_reunion
             recsin(i).level = 1
             recsin(i).tag = gedtags.TEVEN
             ' A TYPE line and a NOTE with the occupation are inserted after the OCCU; "1 OCCU
-            ' Baker" becomes "1 EVEN", "2 TYPE Opleiding", "2 NOTE Baker".
+            ' Baker" becomes "1 EVEN", "2 TYPE Beroep", "2 NOTE Baker".
             insertgedcomrec(recsin, i + 1, , 2)
-            fillrec("2 TYPE Opleiding", recsin(i + 1))
+            fillrec("2 TYPE Beroep", recsin(i + 1))
             fillrec("2 NOTE " & recsin(i).data, recsin(i + 2))
             recsin(i).data = ""
             ' Steps back so the main loop reads the rewritten EVEN next, which procindioccu (Case

@@ -31,9 +31,9 @@ Module enrich_GDWIN
         Const emptystring As String = "*##*"
         getparameter("procoptsourseqnum_gdw", procoptsourseqnum_gdw, procoptsourseqnum_gdw_question, procoptsourseqnum_gdw_options, 0, emptystring, emptystring)
 
-        ' Folder part of the path, e.g. "C:\data\tree.ged" gives "C:\data". The path must contain
-        ' a backslash.
-        Dim testfile As String = Left(gedcomfile, gedcomfile.LastIndexOf("\"))
+        ' Folder part of the path, up to the platform's last separator: "C:\data\tree.ged" gives
+        ' "C:\data" on Windows, "/data/tree.ged" gives "/data" on Linux.
+        Dim testfile As String = Left(gedcomfile, gedcomfile.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
         ' Each table is only opened and closed here, to prove it is present before anything is
         ' added. One missing file aborts the whole merge.

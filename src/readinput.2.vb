@@ -110,7 +110,8 @@ Partial Public Class readinput
             Do Until Left(regel.Trim, 3) = "0 @" Or regel = "EOF REACHED" Or regel = "0 TRLR"
 
                 If Left(regel, 9) = "1 _SCHEMA" And (gsets.dc(dsn).destination = "FTW" Or gsets.dc(dsn).dialect = "FTW") Then
-                    readftwschema(dsn)
+                    regel = readftwschema(dsn)
+                    Continue Do
                 End If
                 If Left(regel, 6) = "1 CHAR" Then
                     ' Mid$ from position 8 skips the 7-character tag and its space: "1 CHAR ANSEL"

@@ -7,7 +7,7 @@ Partial Public Class readinput
     '================================================================================================================
     ' readftwschema
     '================================================================================================================
-    Public Sub readftwschema(ByVal dsn As Integer)
+    Public Function readftwschema(ByVal dsn As Integer) As String
         Dim inputline As String
         Dim schemain As String
         With gsets.dc(dsn)
@@ -15,7 +15,7 @@ Partial Public Class readinput
             ReDim .ftwschemarecs(0)
             inputline = readinputline(dsn, channeldsn)
             ' The string comparison keeps reading while lines start with "2" or higher. The line
-            ' that ends the loop has already been read and is not handed back.
+            ' that ends the loop has already been read and is handed back to the caller.
             Do While Left(inputline, 1) >= "2"
                 schemain = Mid(inputline, 3).Trim
                 inputline = readinputline(dsn, channeldsn)
@@ -29,7 +29,8 @@ Partial Public Class readinput
                 Loop
             Loop
         End With
-    End Sub
+        Return inputline
+    End Function
     '================================================================================================================
     'maak korte tags
     '================================================================================================================
@@ -131,7 +132,7 @@ Partial Public Class readinput
                 conv_in_FTW.conversion_in_FTW(gsets.dc(dsn).filename, recsin, dummy, dsn)
             Case "MELVILIN", "HANSSJAB"
                 conv_in_melvilin.conversion_in_melvilin(gsets.dc(dsn).filename, recsin, dummy, dsn)
-            Case "HAZADATA", "HAZA-DATA", "HAZA-21"
+            Case "HAZADATA", "HAZA-DATA", "HAZA-21", "HAZA"
                 conv_in_hazadatar.conversion_in_hazadata(gsets.dc(dsn).filename, recsin, dummy, dsn, dsn)
             Case "PRO-GEN", "PROGEN"
                 conv_in_progen.conversion_in_progen(gsets.dc(dsn).filename, recsin, dummy, dsn)

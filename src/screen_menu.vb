@@ -159,9 +159,9 @@ Public Class screen_menu
             If Not exc.InnerException Is Nothing Then innertext = exc.InnerException.ToString
             MsgBox(innertext + vbCrLf + exc.Message)
         End Try
-        ' Both options end disabled even after an exception; the option handler enables them again
-        ' when an action is chosen.
-        Me.procopt_enrich.Enabled = False
+        ' Both options end disabled even after an exception, but for the preselected option 0 the
+        ' enrich box stays usable; the option handler enables them again when an action is chosen.
+        Me.procopt_enrich.Enabled = (activeoption = 0)
         Me.procopt_privfilter.Enabled = False
 
     End Sub

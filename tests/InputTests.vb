@@ -6,24 +6,15 @@ Imports System.Windows.Forms
 Public Class InputTests
     ''' <summary>
     ''' Reads the sample as option 5 does, then writes set 1 in the general dialect as the OK of
-    ''' screen_gedcom_out does. Returns the written lines, trimmed. A name holding "\" is read by a
-    ''' path in Windows form, as enrich_GDWIN takes its folder up to the last backslash.
+    ''' screen_gedcom_out does. Returns the written lines, trimmed.
     ''' </summary>
     Private Function ReadAndWrite(name As String, Optional answer As Func(Of Form, Boolean) = Nothing) As String()
         StartProgram()
         Module1.menu1.activeoption = 5
         Dim answers As Func(Of Form, Boolean) = Function(f) CommonAnswers(f) OrElse (answer IsNot Nothing AndAlso answer(f))
-        If name.Contains("\") Then
-            cDeclares.filename1 = DataFile(name).Replace("/", "\")
-            Module1.gsets.dc(1) = New gedcomset(1)
-            cDeclares.commondsn = 1
-            WithAnswers(Sub() Module1.fread.proces_gedcom_in(), answers)
-            name = name.Substring(name.LastIndexOf("\") + 1)
-        Else
-            ReadFile(name, 1, answers)
-        End If
+        ReadFile(name, 1, answers)
         fread.resolverefsfase1(1, False)
-        Return WriteSet1("General", Path.Combine(workdir, name & ".out.ged"), answers).Select(Function(l) l.Trim()).ToArray()
+        Return WriteSet1("General", Path.Combine(workdir, Path.GetFileName(name) & ".out.ged"), answers).Select(Function(l) l.Trim()).ToArray()
     End Function
 
     ''' <summary>Picks option n of a screen_opts_conv dialog and leaves the OK to WithAnswers.</summary>
@@ -50,9 +41,11 @@ Public Class InputTests
         Assert.True(False, "Not found in order: " & String.Join(" | ", run) & vbLf & String.Join(vbLf, lines))
     End Sub
 
+    ' The schema stands last in the header, where FTW puts it; the person after it is read too.
     <Fact>
     Public Sub FtwEventsSchemaAndAddress()
         Dim lines = ReadAndWrite("in_ftw.ged")
+        Assert.Contains("1 NAME Jan/Smit/", lines)
         Assert.Contains("2 DATE ABT 1850", lines)
         AssertRun(lines, "1 EVEN", "2 TYPE Emigratie", "2 DATE 1880", "2 PLAC Rotterdam")
         AssertRun(lines, "1 EVEN", "2 TYPE LDS Nummer", "2 NOTE 12AB-34")
@@ -75,8 +68,7 @@ Public Class InputTests
     Public Sub LegacyLinesCleared()
         Dim lines = ReadAndWrite("in_legacy.ged")
         Assert.Contains("1 REFN 5C2A01", lines)
-        Assert.Contains("4 LATI N53.2", lines)
-        Assert.DoesNotContain(lines, Function(l) l.Contains("LONG") OrElse l.Contains("MAP"))
+        Assert.DoesNotContain(lines, Function(l) l.Contains("LONG") OrElse l.Contains("MAP") OrElse l.Contains("LATI"))
     End Sub
 
     <Fact>
@@ -123,6 +115,15 @@ Public Class InputTests
         AssertRun(lines, "1 DIV", "2 NOTE Betrokken instantie: Rechtbank Haarlem")
     End Sub
 
+    ' A header with just HAZA is converted too; with the fixed option set, text between # signs
+    ' becomes a note one level below its line, and 1 _ALIV J a note after the line before it.
+    <Fact>
+    Public Sub HazaHeaderWithFixedOptions()
+        Dim lines = ReadAndWrite("in_haza_head.ged", Function(f) TypeOf f Is screen_opts_conv AndAlso DirectCast(f, screen_opts_conv).Problem.Text.Contains("set opties") AndAlso Pick(f, 1))
+        AssertRun(lines, "2 PLAC Haarlem", "3 NOTE volgens doopboek")
+        Assert.StartsWith("1 NOTE In leven volgens gegevens van", lines(Array.IndexOf(lines, "1 SEX F") + 1))
+    End Sub
+
     <Fact>
     Public Sub ProgenTags()
         Dim lines = ReadAndWrite("in_progen.ged")
@@ -149,24 +150,41 @@ Public Class InputTests
     Public Sub ReunionFactsNamesAndNotes()
         Dim lines = ReadAndWrite("in_reunion.ged")
         AssertRun(lines, "1 EVEN", "2 TYPE Titel achter de naam", "2 NOTE jr.", "1 NAME Thomas/van den Berg/")
-        AssertRun(lines, "1 EVEN", "2 TYPE Opleiding", "2 NOTE smid", "1 EVEN", "2 TYPE medische gegevens", "2 NOTE jicht")
+        AssertRun(lines, "1 EVEN", "2 TYPE Beroep", "2 NOTE smid", "1 EVEN", "2 TYPE medische gegevens", "2 NOTE jicht")
         AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Molenweg 2, Assen")
         AssertRun(lines, "1 EVEN", "2 TYPE schilderes")
         Assert.Contains(lines, Function(l) l.EndsWith("NOTE tweede regel  blz 4"))
         AssertRun(lines, "1 MARR", "2 DATE 03 Mar 1990", "2 TYPE Civil")
         AssertRun(lines, "1 DIV", "2 DATE 1995")
         AssertRun(lines, "1 CHIL @I3@", "2 PEDI (F) adopted")
+        AssertRun(lines, "1 RESI Assen", "2 NOTE Assen", "2 DATE 1990")
     End Sub
 
+    ' The menu opens with option 0 preselected; its box for the GD-Win tables is ticked there, and
+    ' the read takes it as screen_files does. The file's path is as the file dialog gives it.
     <Fact>
     Public Sub GdwinWithTables()
-        cDeclares.procopt_enrich = True
-        Dim lines = ReadAndWrite("in_gdwin\in_gdwin.ged")
+        StartProgram()
+        Module1.gsets.dc(1) = New gedcomset(1)
+        Dim enabled As Boolean
+        WithAnswers(Sub() dodialog(Module1.menu1), Function(f)
+            If f IsNot Module1.menu1 Then Return False
+            f.BeginInvoke(New MethodInvoker(Sub()
+                GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {EventArgs.Empty})
+                enabled = Module1.menu1.procopt_enrich.Enabled
+                Module1.menu1.procopt_enrich.Checked = True
+                f.Close()
+            End Sub))
+            Return True
+        End Function)
+        Assert.True(enabled)
+        cDeclares.procopt_enrich = Module1.menu1.procopt_enrich.Checked
+        Dim lines = ReadAndWrite("in_gdwin/in_gdwin.ged")
         cDeclares.procopt_enrich = False
         AssertRun(lines, "1 ALIA Gert", "1 NAME Gerrit/Post/")
         AssertRun(lines, "1 BIRT", "2 SOUR geboorteakte nr. 101")
         Assert.Contains("2 WITN Jan /Post/", lines)
-        Assert.DoesNotContain(lines, Function(l) l.StartsWith("1 CHAN"))
+        Assert.DoesNotContain(lines, Function(l) l.StartsWith("1 CHAN") OrElse l.StartsWith("3 TIME"))
         AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Dorpsweg 4", "3 CITY Zwolle", "3 POST 8011 AB", "2 NOTE boerderij")
         Assert.Contains("2 DATE FROM 1870 TO 1880", lines)
         AssertRun(lines, "1 DEAT Y", "2 SOUR overlijdensakte nr. 55")
