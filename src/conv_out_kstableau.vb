@@ -112,7 +112,6 @@ Module conv_out_kstableau
                         If isfam Then proc_endfam(i, j, recsin, recsout)
                         isfam = True
                         isindi = False
-                        j += 2
                         ' The ID is the text between the first two "@" signs, so "@F12@" gives
                         ' "F12". Without a second "@", Left gets a negative length and raises an
                         ' error, which the handler below turns into a stop.

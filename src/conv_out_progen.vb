@@ -465,7 +465,8 @@ Module conv_out_progen
                 Case commonconstandstrucs.gedtags.TGIVN, commonconstandstrucs.gedtags.TNAME
                     recsout(j).level = recsin(i).level + CByte(1)
                     recsout(j).tag = commonconstandstrucs.gedtags.TGIVN
-                    recsout(j).data = recsin(indi).data
+                    ' The given names only: a NAME's surname between slashes stays out.
+                    recsout(j).data = Split(recsin(indi).data, "/")(0).Trim
                     j = j + 1
                 Case commonconstandstrucs.gedtags.TSURN
                     recsout(j).level = recsin(i).level + CByte(1)
@@ -1011,7 +1012,7 @@ Module conv_out_progen
         Loop
         ' An explicit 2 TYPE under this MARR wins: CIVIL gives MARR, RELIGIOUS gives MARB, and any
         ' other non-empty value gives MARC. Only an empty or UNKNOWN type falls back to the
-        ' family-wide flags, and then to the nomarroutprocopt_prg option (1 MARR, 2 MARB, 3 MARC).
+        ' family-wide flags, and then to the nomarroutprocopt_prg option (1 MARR, 2 MARR, 3 MARC).
         Select Case labeltext.ToUpper
             Case Is = "", Is = "UNKNOWN"
                 If typeregis = True Then
@@ -1035,7 +1036,7 @@ Module conv_out_progen
                             recsout(j).tag = commonconstandstrucs.gedtags.TMARR
                         Case 2
                             recsout(j).level = 1
-                            recsout(j).tag = commonconstandstrucs.gedtags.TMARB
+                            recsout(j).tag = commonconstandstrucs.gedtags.TMARR
                         Case 3
                             recsout(j).level = 1
                             recsout(j).tag = commonconstandstrucs.gedtags.TMARC
@@ -1497,7 +1498,8 @@ Module conv_out_progen
         pagetext = ""
         photntext = ""
         textntext = ""
-        titletext = ""
+        ' An expanded source has its text on the SOUR line itself.
+        titletext = recsin(i).data
         repotext = ""
         reftext = ""
         medtext = Nothing

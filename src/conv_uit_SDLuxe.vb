@@ -495,11 +495,10 @@ Module conv_uit_SDLuxe
                     Case gedtags.TCONC
                         i = i + 1
                         notetemp(j).data &= recsin(i).data
-                    Case gedtags.TCOMA
+                    Case gedtags.TCOMA, gedtags.TCONT
+                        ' SDLuxe files cannot contain CONTs: their text joins the note.
                         i = i + 1
                         notetemp(j).data &= " " & recsin(i).data
-                    Case gedtags.TCONT
-                        GoTo ontsn 'SDLuxe files cannot contain CONTs, skip now
                     Case Else
                         GoTo ontsn
                 End Select

@@ -283,7 +283,7 @@ Partial Public Structure gedcomset
                                     End Select
                                     If omschrijving <> "" Then
                                         PrintLine(fnumgedout, "1 EVEN")
-                                        PrintLine(fnumgedout, "2 Type Getuige bij")
+                                        PrintLine(fnumgedout, "2 TYPE Getuige bij")
                                         If assorow("famnaar") = "." Then
                                             PrintLine(fnumgedout, "2 NOTE " & omschrijving & " van " & pers(decodepersnum(assorow("indinaar"), False)).expname(False))
                                         Else
@@ -316,7 +316,7 @@ Partial Public Structure gedcomset
                                     End Select
                                     If omschrijving <> "" Then
                                         PrintLine(fnumgedout, "1 EVEN")
-                                        PrintLine(fnumgedout, "2 Type Aanw. getuige")
+                                        PrintLine(fnumgedout, "2 TYPE Aanw. getuige")
                                         PrintLine(fnumgedout, "2 NOTE " & omschrijving & ":  " & pers(decodepersnum(assorow("indivan"), False)).expname(False))
                                         If Not assorow("quay") = "." Then
                                             PrintLine(fnumgedout, "2 CONC met een zekerheid van " + assorow("quay") + " op een schaal van 0 tot 3.")

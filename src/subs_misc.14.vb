@@ -312,12 +312,12 @@ Partial Module subs_misc
                     i = i + 1
                     While i <= recsin.GetUpperBound(0)
 
-                        ' Following lines at the note's level or deeper are kept: CONT and NOTE
-                        ' lines are copied at the note's level, CONC text is joined to the last
-                        ' output line.
+                        ' Following lines at the note's level or deeper are kept: NOTE lines are
+                        ' copied at the note's level and CONT lines one level below it, CONC text
+                        ' is joined to the last output line.
                         Select Case recsin(i).tag
                             Case gedtags.TCONT, gedtags.TNOTE
-                                recsin(i).level = lev1val
+                                recsin(i).level = lev1val + If(recsin(i).tag = gedtags.TCONT, 1, 0)
                                 j = j + 1
                                 recsout(j) = recsin(i)
                             Case gedtags.TCONC

@@ -111,18 +111,20 @@ Class writegedcomout
 
                                                 If refnum >= 0 Then
 
-                                                    If oldrecs(onerec).tag = gedtags.TNOTE Then
+                                                    ' Note and source blocks are read as one text line:
+                                                    ' the text goes on the pointer line.
+                                                    If oldrecs(onerec).tag = gedtags.TNOTE Or oldrecs(onerec).tag = gedtags.TSOUR Then
                                                         Dim maxaantal As Integer = gsets.dc(sourceset).refs(refnum).numrecords
                                                         Dim oorlevel = oldrecs(onerec).level
                                                         oldrecs(onerec).data = gsets.dc(sourceset).refs(refnum).recs(2).data
                                                         For ro As Integer = 3 To maxaantal
                                                             ' The target index rises with ro, so the block keeps
                                                             ' its own record order after the reference. Levels
-                                                            ' shift by the NOTE's level minus 1, e.g. a level-2
-                                                            ' NOTE moves level-1 block records to level 2.
+                                                            ' shift by the pointer's level, so the block's level-1
+                                                            ' CONT lines stand one level below the pointer line.
                                                             insertgedcomrec(oldrecs, onerec + ro - 2, -1, 1)
                                                             oldrecs(onerec + ro - 2) = gsets.dc(sourceset).refs(refnum).recs(ro)
-                                                            oldrecs(onerec + ro - 2).level += (oorlevel - 1)
+                                                            oldrecs(onerec + ro - 2).level += oorlevel
                                                         Next
                                                         ' The scan restarts at record 2 (1 plus the step at
                                                         ' the loop end), so references inside the inserted
@@ -263,6 +265,8 @@ Class writegedcomout
                                     prevrec = New gedcomrec
                                 Else
                                     PrintLine(fnumgedout, oldrecs(onerec).toprintline)
+                                    ' These lines bypass procrec too, e.g. the SOUR above a source's NOTE.
+                                    prevrec = New gedcomrec
                                 End If
                             Next
                         End If
@@ -287,7 +291,7 @@ Class writegedcomout
                 ' numargs restarts per family, so only 1 to numargs are written.
                 ReDim Preserve newrecs(numargs)
 
-                oldrecs = gsets.dc(sourceset).famsrecs(still, True, dialect_out, menuopt_procopt_privfilter)
+                oldrecs = gsets.dc(sourceset).famsrecs(still, False, dialect_out, menuopt_procopt_privfilter)
                 If oldrecs IsNot Nothing Then
 
                     If oldrecs.Length <> 1 Then
@@ -304,14 +308,14 @@ Class writegedcomout
                                         If oldrecs(onerec).data.LastIndexOf("@") >= 2 Then
                                             Dim refnum As Integer = gsets.dc(sourceset).decoderefsnum(oldrecs(onerec).data & " " & Mid(System.Enum.GetName(GetType(gedtags), oldrecs(onerec).tag), 2), False)
                                             If refnum >= 0 Then
-                                                If oldrecs(onerec).tag = gedtags.TNOTE Then
+                                                If oldrecs(onerec).tag = gedtags.TNOTE Or oldrecs(onerec).tag = gedtags.TSOUR Then
                                                     Dim maxaantal As Integer = gsets.dc(sourceset).refs(refnum).numrecords
                                                     Dim oorlevel = oldrecs(onerec).level
                                                     oldrecs(onerec).data = gsets.dc(sourceset).refs(refnum).recs(2).data
                                                     For ro As Integer = 3 To maxaantal
                                                         insertgedcomrec(oldrecs, onerec + ro - 2, -1, 1)
                                                         oldrecs(onerec + ro - 2) = gsets.dc(sourceset).refs(refnum).recs(ro)
-                                                        oldrecs(onerec + ro - 2).level += (oorlevel - 1)
+                                                        oldrecs(onerec + ro - 2).level += oorlevel
                                                     Next
                                                     onerec = 1
                                                 Else
@@ -338,6 +342,10 @@ Class writegedcomout
 
                             onerec += 1
                         Loop
+                        ' Converted after the expansion, as persons are, so the converters see the
+                        ' sources; they get the family's own id line, as famsrecs gave them.
+                        oldrecs(1).data = gsets.dc(sourceset).fams(still).recs(1).data
+                        oldrecs = gsets.dc(d).convertrecsintermed(oldrecs, dialect_out, still, d)
 
                         If oldrecs IsNot Nothing Then
 
@@ -644,6 +652,7 @@ Class writegedcomout
                 End While
                 FileClose(fnumgedout)
                 sr.Close()
+                System.IO.File.Delete(filenamegedout & "temp2")
             Else
                 Try
                     ' Removing the old file first lets a missing target pass through the handler

@@ -4,11 +4,14 @@ Imports System.Windows.Forms
 ''' picks a dialect's radio button and presses OK as a user does, then checks the written file.
 ''' </summary>
 Public Class OutputTests
-    ''' <summary>Writes out_sample.ged in the dialect of the named radio button; returns the trimmed lines.</summary>
-    Private Function WriteOut(radio As String) As String()
+    ''' <summary>
+    ''' Writes the sample (out_sample.ged unless named) in the dialect of the named radio button, in
+    ''' UTF-8 when utf8 is set; returns the trimmed lines.
+    ''' </summary>
+    Private Function WriteOut(radio As String, Optional sample As String = "out_sample.ged", Optional utf8 As Boolean = False) As String()
         StartProgram()
         Module1.menu1.activeoption = 0
-        ReadFile("out_sample.ged")
+        ReadFile(sample)
         Module1.menu1.activeoption = 6
         cDeclares.idtorin = 2
         fread.resolverefsfase1(1, False)
@@ -19,11 +22,13 @@ Public Class OutputTests
                     Function(f)
                         If f IsNot Module1.ged_out Then Return False
                         CType(Module1.ged_out.GroupBox1.Controls(radio), RadioButton).Checked = True
+                        Module1.ged_out.CheckBox2.Checked = utf8
                         Module1.ged_out.TextBox1.Text = outfile
                         f.BeginInvoke(New MethodInvoker(AddressOf Module1.ged_out.Button2.PerformClick))
                         Return True
                     End Function)
         Module1.ged_out = Nothing
+        cDeclares.achtbits = False
         Assert.False(File.Exists(outfile & "temp2"))
         Return File.ReadAllLines(outfile).Select(Function(l) l.Trim()).ToArray()
     End Function
@@ -41,7 +46,7 @@ Public Class OutputTests
         Dim jan = Rec(lines, "@I1@")
         Assert.Contains(jan, Function(l) l.StartsWith("1 NAME Jan") And l.EndsWith("/Jansen/"))
         Assert.Contains("2 DATE 01 Jan 1900", jan)
-        Assert.Contains("3 SOUR Doopboek Amsterdam", jan)
+        Assert.Contains("2 SOUR Doopboek Amsterdam", jan)
         Assert.Contains("1 NOTE Jan was bakker", jan)
         Assert.Single(jan, Function(l) l = "1 OCCU bakker")
         Dim f1 = Rec(lines, "@F1@")
@@ -97,7 +102,7 @@ Public Class OutputTests
     <Fact>
     Public Sub OedipusKeepsTheSourceTextAndGivesEachMarriageItsType()
         Dim lines = WriteOut("Radio_oedipus")
-        Assert.Contains("3 SOUR Doopboek Amsterdam", Rec(lines, "@I1@"))
+        Assert.Contains("2 SOUR Doopboek Amsterdam", Rec(lines, "@I1@"))
         Assert.Equal({"1 MARR", "2 TYPE Civil", "2 DATE ABT 1950"}, Rec(lines, "@F2@").Skip(3))
     End Sub
 
@@ -112,5 +117,64 @@ Public Class OutputTests
         Assert.Contains("2 NOTE Getrouwd in de kerk", f1)
         Assert.Single(Rec(lines, "@F2@"), Function(l) l = "1 MARR")
         Assert.Single(Rec(lines, "@F3@"), Function(l) l = "2 TYPE Religious")
+    End Sub
+
+    ''' <summary>The lines that follow the first line of the record equal to line.</summary>
+    Private Function After(record As String(), line As String, count As Integer) As String()
+        Dim start = Array.IndexOf(record, line)
+        Assert.True(start >= 0, line)
+        Return record.Skip(start + 1).Take(count).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub NotesKeepTheirContinuationsAndSourcesTheirText()
+        Dim hendrik = Rec(WriteOut("radio_general", "out_write.ged"), "@I1@")
+        ' A shared note record and a note of the person itself, each of two lines.
+        Assert.Equal({"2 CONT Zie ook het archief in Leeuwarden."}, After(hendrik, hendrik.First(Function(l) l.EndsWith("kwam uit Friesland.")), 1))
+        Assert.Equal({"2 CONT aan de Kleine Houtstraat."}, After(hendrik, "1 NOTE Hendrik had een smederij", 1))
+        ' The source record's text stands on the pointer's line, its citation below it.
+        Assert.Equal({"2 PAGE akte 123"}, After(hendrik, "1 SOUR Burgerlijke stand Haarlem Gemeente Haarlem", 1))
+        ' Stamboom de Luxe has no CONT: the continuation joins its note.
+        hendrik = Rec(WriteOut("radio_SDL", "out_write.ged"), "@I1@")
+        Assert.DoesNotContain(hendrik, Function(l) l.Contains("CONT"))
+        Assert.Contains(hendrik, Function(l) l.EndsWith("kwam uit Friesland. Zie ook het archief in Leeuwarden."))
+        Assert.Contains(hendrik, Function(l) l.EndsWith("Hendrik had een smederij aan de Kleine Houtstraat."))
+    End Sub
+
+    <Fact>
+    Public Sub FamilySourcesKeepTheirPlaceInEachDialect()
+        Dim lines = WriteOut("radio_Melvilin", "out_write.ged")
+        Assert.Contains("1 SOUR @F1bron0@", Rec(lines, "@F1@"))
+        Assert.Contains(Rec(lines, "@F1bron0@"), Function(l) l.StartsWith("1 TEXT") And l.Contains("Bevolkingsregister Utrecht"))
+        Assert.Contains(Rec(WriteOut("radio_SDL", "out_write.ged"), "@F1@"), Function(l) l.StartsWith("1 NOTE") And l.EndsWith("Bevolkingsregister Utrecht"))
+        lines = WriteOut("radio_progen", "out_write.ged")
+        Assert.Equal({"2 NOTE Bron: titel: Bevolkingsregister Utrecht."}, After(Rec(lines, "@F1@"), "1 SOUR", 1))
+        ' A person's source keeps its note below it after a note of the person.
+        Assert.Equal({"2 NOTE Bron: titel: Burgerlijke stand Haarlem Gemeente Haarlem."}, After(Rec(lines, "@I1@"), "1 SOUR", 1))
+        lines = WriteOut("Radio_KSTableau", "out_write.ged")
+        Assert.Single(lines, Function(l) l = "0 @F1@ FAM")
+        Assert.Contains("1 SOUR Bevolkingsregister Utrecht", Rec(lines, "@F1@"))
+    End Sub
+
+    <Fact>
+    Public Sub WitnessEventsCarryTheTypeTag()
+        Dim lines = WriteOut("radio_general", "out_asso.ged")
+        ' Reading a Melvilin file leaves the multimedia question to be asked at the next read.
+        cDeclares.multimedtooutput = multimedtooutput_def
+        Assert.Equal({"2 TYPE Getuige bij"}, After(Rec(lines, "@I2@"), "1 EVEN", 1))
+        Assert.Equal({"2 TYPE Aanw. getuige"}, After(Rec(lines, "@I1@"), "1 EVEN", 1))
+    End Sub
+
+    <Fact>
+    Public Sub ProgenWritesAnUntypedMarriageAsCivilAndOnlyTheGivenNames()
+        Dim lines = WriteOut("radio_progen", "out_write.ged")
+        Assert.Contains("1 MARR", Rec(lines, "@F1@"))
+        Assert.Contains("2 GIVN Hendrik", Rec(lines, "@I1@"))
+    End Sub
+
+    <Fact>
+    Public Sub Utf8WriteLeavesNoTemporaryFile()
+        ' WriteOut checks that no temp2 file is left.
+        Assert.Equal("1 CHAR UTF8", WriteOut("radio_general", "out_write.ged", True).First(Function(l) l.StartsWith("1 CHAR")))
     End Sub
 End Class
