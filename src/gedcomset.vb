@@ -352,15 +352,15 @@ Partial Public Structure gedcomset
                Dim tt, nperss2 As Integer
                Dim virtloopfound As Boolean
                virtloopfound = False
-               ' Level 3 keeps name and sex without sub-lines and only note, source and refn with
-               ' theirs, so family links are dropped.
+               ' Level 3 keeps name, sex and family links without sub-lines and only note, source
+               ' and refn with theirs.
                For tt = 1 To virtrecs.GetUpperBound(0)
                   If virtrecs(tt).level = 0 Then
                      nperss2 += 1
                      nperss(nperss2) = virtrecs(tt)
                   ElseIf virtrecs(tt).level = 1 Then
                      Select Case virtrecs(tt).tag
-                        Case commonconstandstrucs.gedtags.TNAME, commonconstandstrucs.gedtags.TSEX
+                        Case commonconstandstrucs.gedtags.TNAME, commonconstandstrucs.gedtags.TSEX, commonconstandstrucs.gedtags.TFAMS, commonconstandstrucs.gedtags.TFAMC
                            virtloopfound = False
                            nperss2 += 1
                            nperss(nperss2) = virtrecs(tt)
@@ -381,8 +381,8 @@ Partial Public Structure gedcomset
                ReDim Preserve nperss(nperss2)
             Case 4
                ' Level 4 rebuilds the person from stored fields: header, name and sex, then every
-               ' refn and note line at any depth, without their other sub-lines. The result lives
-               ' in persresultrecs, and the next level 4 or 5 call replaces it.
+               ' refn, note and family link line at any depth, without their other sub-lines. The
+               ' result lives in persresultrecs, and the next level 4 or 5 call replaces it.
                ReDim persresultrecs(3)
                persresultrecs(1) = pers(i).recs(1)
                persresultrecs(2).level = 1
@@ -393,7 +393,7 @@ Partial Public Structure gedcomset
                persresultrecs(3).data = pers(i).sex
                Dim tt As Integer
                For tt = 1 To pers(i).numrecords
-                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Then
+                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TFAMS Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TFAMC Then
                      ReDim Preserve persresultrecs(persresultrecs.GetUpperBound(0) + 1)
                      persresultrecs(persresultrecs.GetUpperBound(0)) = pers(i).recs(tt)
                   End If
@@ -412,7 +412,7 @@ Partial Public Structure gedcomset
                persresultrecs(3).data = pers(i).sex
                Dim tt As Integer
                For tt = 1 To pers(i).numrecords
-                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Then
+                  If pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TREFN Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TNOTE Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TFAMS Or pers(i).recs(tt).tag = commonconstandstrucs.gedtags.TFAMC Then
                      ReDim Preserve persresultrecs(persresultrecs.GetUpperBound(0) + 1)
                      persresultrecs(persresultrecs.GetUpperBound(0)) = pers(i).recs(tt)
                   End If
@@ -544,9 +544,9 @@ Partial Public Structure gedcomset
                         Select Case nfamss(tt).tag
                            Case commonconstandstrucs.gedtags.THUSB, commonconstandstrucs.gedtags.TWIFE, commonconstandstrucs.gedtags.TCHIL
                               ' Husband, wife and child lines survive only when the person
-                              ' numbered by their data is not filtered.
-                              husb2 = CInt(Val(nfamss(tt).data))
-                              If pers(husb2).filtered = False Then
+                              ' their data points to is not filtered.
+                              husb2 = decodepersnum(nfamss(tt).data, False)
+                              If husb2 < 1 OrElse pers(husb2).filtered = False Then
                                  kk = kk + 1
                                  nfamss2(kk) = nfamss(tt)
                               End If

@@ -94,6 +94,8 @@ Public Class screen_menu
             Me.procopt_enrich.Checked = False
             Me.procopt_privfilter.Enabled = False
             Me.procopt_privfilter.Checked = False
+            ' A new menu's box is unchecked already, so the line above raises no CheckedChanged.
+            menuopt_procopt_privfilter = False
             ' Persons are loaded but the file name is lost, so it is read back from the ini file;
             ' if that fails the name stays Nothing and the menu acts as if no file were loaded.
             If gsets.dc(1).filename Is Nothing And gsets.dc(1).numpersons > 0 Then
@@ -266,7 +268,7 @@ Public Class screen_menu
     End Sub
 
     Private Sub procopt_privfilter_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles procopt_privfilter.CheckedChanged
-        ' Every activation unchecks the box, which sets this flag back to False.
+        ' Every activation unchecks the box and sets this flag back to False.
         menuopt_procopt_privfilter = Me.procopt_privfilter.Checked
     End Sub
 

@@ -185,6 +185,9 @@ Public Class screen_splash
                         ged_out = New screen_gedcom_out
                         ged_out.ShowInTaskbar = True : Me.ShowInTaskbar = False
                         dodialog(ged_out)
+                        ' The privacy filter's marks hold for this write only.
+                        For i = 1 To gsets.dc(1).numpersons : gsets.dc(1).pers(i).filtered = False : Next
+                        For i = 1 To gsets.dc(1).numrelations : gsets.dc(1).fams(i).filtered = False : Next
                         Me.ShowInTaskbar = True
                         act = False
                         ged_out = Nothing : perslist = Nothing
@@ -193,9 +196,16 @@ Public Class screen_splash
                         ' Set 1 is stored in slot 0 here and written back from slot 0 at the end
                         ' of this option, whether or not any persons remain.
                         gsets.dc(0) = gsets.dc(1)
-                        ' gedcomset is a Structure, so the copy shares its arrays: they are copied too.
+                        ' gedcomset is a Structure, so the copy shares its arrays: they are copied too,
+                        ' down to the record lines, which the split removes in place.
                         gsets.dc(0).pers = gsets.dc(1).pers.Clone
                         gsets.dc(0).fams = gsets.dc(1).fams.Clone
+                        For i = 1 To gsets.dc(1).numpersons
+                            If gsets.dc(1).pers(i).recs IsNot Nothing Then gsets.dc(1).pers(i).recs = gsets.dc(1).pers(i).recs.Clone
+                        Next
+                        For i = 1 To gsets.dc(1).numrelations
+                            If gsets.dc(1).fams(i).recs IsNot Nothing Then gsets.dc(1).fams(i).recs = gsets.dc(1).fams(i).recs.Clone
+                        Next
                         dodialog(perslist)
                         og = 1
                         ' Indexes run from 1, so slot 0 is never visited. Unfiltered persons get
@@ -208,10 +218,27 @@ Public Class screen_splash
                                 gsets.dc(og).pers(i).filtered = False
                             End If
                         Next
-                        ' The same pass for families, bounded by numrelations. With zero relations
+                        ' A family stays, with the members that stay, when two or more of them stay:
+                        ' decodepersnum is negative for a person whose id got "#". With zero relations
                         ' the body never runs.
                         For i = 1 To gsets.dc(og).numrelations
-                            If gsets.dc(og).fams(i).filtered = False Then
+                            Dim members As Integer = 0, r As Integer = 2
+                            Do While r <= gsets.dc(og).fams(i).numrecords
+                                Select Case gsets.dc(og).fams(i).recs(r).tag
+                                    Case gedtags.THUSB, gedtags.TWIFE, gedtags.TCHIL
+                                        If gsets.dc(og).decodepersnum(gsets.dc(og).fams(i).recs(r).data, False) > 0 Then
+                                            members += 1
+                                        Else
+                                            ' The line goes with the deeper lines under it.
+                                            Do
+                                                removegedcomrec(gsets.dc(og).fams(i).recs, r)
+                                            Loop While r <= gsets.dc(og).fams(i).numrecords AndAlso gsets.dc(og).fams(i).recs(r).level > 1
+                                            r -= 1
+                                        End If
+                                End Select
+                                r += 1
+                            Loop
+                            If members < 2 Then
                                 gsets.dc(og).fams(i).id = gsets.dc(og).fams(i).id & "#"
                             Else
                                 gsets.dc(og).fams(i).filtered = False
@@ -219,9 +246,10 @@ Public Class screen_splash
                         Next
                         gsets.dc(1).removeblanks()
                         If gsets.dc(1).numpersons > 0 Then
-                            ' newfams is 2 only for this resolve call and is set back to -1 right
-                            ' after it, so later code sees -1 again.
-                            newfams = 2
+                            ' newfams is 1 only for this resolve call and is set back to -1 right
+                            ' after it, so later code sees -1 again: a link to a family that did not
+                            ' stay is removed.
+                            newfams = 1
                             fread.resolverefsfase1(1, False)
                             newfams = -1
                             Me.ShowInTaskbar = True

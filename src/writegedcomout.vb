@@ -359,11 +359,10 @@ Class writegedcomout
                                 ' any filter level.
                                 If husfiltered Or wiffiltered Then gsets.dc(sourceset).fams(still).filtered = True
                                 ' Level 6 removes the HUSB line and the deeper lines under it. The
-                                ' loop exits right away because the array has shrunk. The match
-                                ' needs HUSB data equal to the decoded person number as text.
+                                ' loop exits right away because the array has shrunk.
                                 If husfiltered And gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).husbid, False) <> 0 And filterlevel = 6 Then
                                     For minrec = 1 To oldrecs.GetUpperBound(0)
-                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.THUSB And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).husbid, False).ToString Then
+                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.THUSB And oldrecs(minrec).data = gsets.dc(sourceset).fams(still).husbid Then
                                             removegedcomrec(oldrecs, minrec)
                                             While minrec <= oldrecs.GetUpperBound(0)
                                                 If oldrecs(minrec).level <= 1 Then
@@ -375,11 +374,10 @@ Class writegedcomout
                                             Exit For
                                         End If
                                     Next minrec
-                                    gsets.dc(sourceset).fams(still).husbid = ""
                                 End If
-                                If wiffiltered And gsets.dc(sourceset).decodefamsnum(gsets.dc(sourceset).fams(still).wifeid, False) <> 0 And filterlevel = 6 Then
+                                If wiffiltered And gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).wifeid, False) <> 0 And filterlevel = 6 Then
                                     For minrec = 1 To oldrecs.GetUpperBound(0)
-                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.TWIFE And oldrecs(minrec).data = gsets.dc(sourceset).decodepersnum(gsets.dc(sourceset).fams(still).wifeid, False).ToString Then
+                                        If oldrecs(minrec).level = 1 And oldrecs(minrec).tag = gedtags.TWIFE And oldrecs(minrec).data = gsets.dc(sourceset).fams(still).wifeid Then
                                             removegedcomrec(oldrecs, minrec)
                                             While minrec <= oldrecs.GetUpperBound(0)
                                                 If oldrecs(minrec).level <= 1 Then
@@ -391,7 +389,6 @@ Class writegedcomout
                                             Exit For
                                         End If
                                     Next minrec
-                                    gsets.dc(sourceset).fams(still).wifeid = ""
                                 End If
                                 If filterlevel = 6 Then
                                     For minrec = 1 To gsets.dc(sourceset).fams(still).chilcnt

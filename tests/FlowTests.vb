@@ -79,6 +79,84 @@ Public Class FlowTests
                End Function
     End Function
 
+    ''' <summary>
+    ''' Reads the file name as option 0 does, then runs the start screen's menu loop as a user does
+    ''' (issue 19): pass n of the menu chooses option passes(n).opt, with the privacy box ticked when
+    ''' passes(n).level is above 0; the privacy filter then hides the persons named Smit at that
+    ''' level, option 7's person list gets the ids in mark ticked, and screen_gedcom_out writes
+    ''' passes(n).out in the general dialect with the original ids. After the last pass the menu is
+    ''' closed, which ends the loop. Returns the ids that were ticked when option 7's list opened.
+    ''' </summary>
+    Private Shared Function RunMenu(name As String, passes As (opt As Integer, level As Integer, out As String)(), Optional mark As String() = Nothing) As List(Of String)
+        Dim n As Integer = 0, ticked As New List(Of String)
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        ReadFile(name)
+        ' The output keeps the original ids (the question is asked once a run).
+        cDeclares.idtorin = 2
+        Dim menuloop = GetType(screen_splash).GetMethod("Button1_Click", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        WithAnswers(Sub() menuloop.Invoke(Module1.splash, {Nothing, EventArgs.Empty}),
+            Function(f As Form)
+                Dim m = TryCast(f, screen_menu)
+                If m IsNot Nothing Then
+                    ' What a window manager does: the menu sets itself up when activated.
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, {EventArgs.Empty})
+                    If n = passes.Length Then
+                        m.BeginInvoke(New MethodInvoker(AddressOf m.Close))
+                        Return True
+                    End If
+                    ' A new files screen for each pass, so that it comes up here as a new dialog.
+                    Module1.files = New screen_files
+                    Dim opt = If(passes(n).opt = 7, m.RadioButton10, m.RadioButton6)
+                    opt.Checked = True
+                    m.procopt_privfilter.Checked = passes(n).level > 0
+                    n += 1
+                    m.BeginInvoke(New MethodInvoker(AddressOf m.Button1.PerformClick))
+                    Return True
+                End If
+                Dim pf = TryCast(f, screen_filter)
+                If pf IsNot Nothing Then
+                    pf.procopt_filterborn.Checked = False : pf.procopt_filterdead.Checked = False : pf.procopt_filtermarrdate.Checked = False
+                    pf.procopt_filterlastname.Checked = True : pf.lastnamefilter.Text = "Smit"
+                    pf.filterlevel.SelectedIndex = passes(n - 1).level - 1
+                    pf.BeginInvoke(New MethodInvoker(AddressOf pf.Button1.PerformClick))
+                    Return True
+                End If
+                Dim pl = TryCast(f, screen_perslist)
+                If pl IsNot Nothing Then
+                    If Module1.menu1.activeoption = 7 Then
+                        For Each r As DataGridViewRow In pl.DataGridView1.Rows
+                            Dim row = CType(r.DataBoundItem, System.Data.DataRowView)
+                            If CBool(row("gemarkeerd")) Then ticked.Add(CStr(row("id")))
+                            ' What the grid passes on when the user ticks the box.
+                            If mark.Contains(CStr(row("id"))) Then row("gemarkeerd") = True
+                        Next
+                    End If
+                    pl.BeginInvoke(New MethodInvoker(AddressOf pl.Button7.PerformClick))
+                    Return True
+                End If
+                Dim g = TryCast(f, screen_gedcom_out)
+                If g IsNot Nothing Then
+                    g.radio_general.Checked = True
+                    g.TextBox1.Text = passes(n - 1).out
+                    g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
+                    Return True
+                End If
+                If f Is Module1.files Then
+                    f.BeginInvoke(New MethodInvoker(AddressOf Module1.files.Button2.PerformClick))
+                    Return True
+                End If
+                Return False
+            End Function)
+        Return ticked
+    End Function
+
+    ''' <summary>The lines of the record that starts with head in a written file, trimmed.</summary>
+    Private Shared Function Block(lines As String(), head As String) As String()
+        Return lines.Select(Function(l) l.Trim()).SkipWhile(Function(l) l <> head).TakeWhile(Function(l, i) i = 0 OrElse Not l.StartsWith("0 ")).ToArray()
+    End Function
+
     ' Option 0: the file is read and its dangling child pointer repaired, which the log tells.
     <Fact>
     Public Sub Option0ReadsAndLogsRepair()
@@ -212,6 +290,49 @@ Public Class FlowTests
         Assert.Equal(5, names.Length)
         Assert.Single(names, "Jan/Jansen/")
         Assert.Contains(s.pers.Skip(1), Function(p) p.id = "@f2*P3@")
+    End Sub
+
+    ' Options 5/6 with the privacy filter: at level 6 the hidden wife leaves her family, at level 5
+    ' the masked wife keeps her family link as the family keeps her (and hides its marriage), and a
+    ' later write without the box ticked writes everyone in full.
+    <Fact>
+    Public Sub PrivacyFilterHoldsForItsOwnWriteOnly()
+        StartProgram()
+        Dim o = Path.Combine(workdir, "flt_filter")
+        RunMenu("flt_split.ged", {(6, 6, o & "6.ged"), (6, 5, o & "5.ged"), (6, 0, o & "0.ged")})
+        Dim level6 = File.ReadAllText(o & "6.ged"), level5 = File.ReadAllLines(o & "5.ged"), none = File.ReadAllText(o & "0.ged")
+        Assert.Contains("0 @F2@ FAM", level6)
+        Assert.DoesNotContain("@I5@", level6)
+        Assert.Contains("1 NAME Privacy/Filter/", Block(level5, "0 @I5@ INDI"))
+        Assert.Contains("1 FAMS @F2@", Block(level5, "0 @I5@ INDI"))
+        Assert.Contains("1 WIFE @I5@", Block(level5, "0 @F2@ FAM"))
+        Assert.DoesNotContain(Block(level5, "0 @F2@ FAM"), Function(l) l.StartsWith("1 MARR"))
+        Assert.DoesNotContain("Privacy", none)
+        Assert.DoesNotContain("RESN", none)
+    End Sub
+
+    ' Option 7 after a filtered write: the person list opens with nothing ticked. Each family with
+    ' two or more of the ticked persons is written with its own lines and with those members only,
+    ' linked both ways; no family of one and no added person. Set 1 is whole again afterwards.
+    <Fact>
+    Public Sub SplitKeepsTheFamiliesOfTheTickedPersons()
+        StartProgram()
+        Dim o = Path.Combine(workdir, "flt_split")
+        Dim ticked = RunMenu("flt_split.ged", {(6, 5, o & "5.ged"), (7, 0, o & "7.ged")}, {"@I1@", "@I3@", "@I5@", "@I6@", "@I7@"})
+        Assert.Empty(ticked)
+        Dim split = File.ReadAllLines(o & "7.ged")
+        Assert.Equal({"0 @F1@ FAM", "0 @F2@ FAM", "0 @I1@ INDI", "0 @I3@ INDI", "0 @I5@ INDI", "0 @I6@ INDI", "0 @I7@ INDI"}, split.Where(Function(l) l.StartsWith("0 @")).OrderBy(Function(l) l))
+        Dim links = {"HUSB", "WIFE", "CHIL", "FAMS", "FAMC"}
+        Dim linksof = Function(head As String) Block(split, head).Where(Function(l) links.Contains(l.Split(" "c)(1))).ToArray()
+        Assert.Equal({"1 HUSB @I1@", "1 CHIL @I3@"}, linksof("0 @F1@ FAM"))
+        Assert.Equal({"1 HUSB @I3@", "1 WIFE @I5@", "1 CHIL @I7@", "1 CHIL @I6@"}, linksof("0 @F2@ FAM"))
+        Assert.Contains(Block(split, "0 @F2@ FAM"), Function(l) l.StartsWith("1 MARR"))
+        Assert.Contains(Block(split, "0 @F2@ FAM"), Function(l) l.StartsWith("1 SOUR"))
+        Assert.Equal({"1 FAMS @F1@"}, linksof("0 @I1@ INDI"))
+        Assert.Equal({"1 FAMC @F1@", "1 FAMS @F2@"}, linksof("0 @I3@ INDI"))
+        Assert.Equal({"1 FAMC @F2@"}, linksof("0 @I6@ INDI"))
+        Dim f1 = Module1.gsets.dc(1).fams(Module1.gsets.dc(1).decodefamsnum("@F1@"))
+        Assert.Contains(f1.recs, Function(r) r.tag = gedtags.TWIFE AndAlso r.data = "@I2@")
     End Sub
 
     ' Menu 9 opens the log in the desktop's viewer; where none is, the menu tells so and stays,
