@@ -58,12 +58,12 @@ Public Class screen_famslist
         table.Columns.Add("id")
         table.Columns.Add("man")
         table.Columns.Add("vrouw")
-        table.Columns.Add("huwelijk")
+        table.Columns.Add("huwelijk", GetType(listdate))
         table.Columns.Add("plaats")
         table.Columns.Add("kinderen", GetType(Integer))
         For i = 1 To gsets.dc(dsn).numrelations
             With gsets.dc(dsn).fams(i)
-                table.Rows.Add(i, .id, persname(.husbid), persname(.wifeid), .startdate, .startplac, .chilcnt)
+                table.Rows.Add(i, .id, persname(.husbid), persname(.wifeid), New listdate(.startdate), .startplac, .chilcnt)
             End With
         Next
         table.DefaultView.Sort = sortCondition
@@ -99,6 +99,8 @@ Public Class screen_famslist
         gsets.dc(dsn).getpersonseqfromsearch(calcwimdex(TextBox1.Text) & calcwimdex(TextBox2.Text), equals, results, Nothing)
         For i = 1 To results.GetUpperBound(0)
             relations = gsets.dc(dsn).getrelationsfromsearch(results(i))
+            ' The search list still holds persons deleted in the person list; they have no families.
+            If relations Is Nothing Then Continue For
             For Each row In DataGridView1.Rows
                 If Array.IndexOf(relations, row.Cells("id").Value) > 0 Then
                     If Not found Then DataGridView1.CurrentCell = row.Cells("man")
@@ -113,6 +115,8 @@ Public Class screen_famslist
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
         Dim nr As Integer = DataGridView1.CurrentRow.Cells("nr").Value
         If MsgBox("Relatie " & gsets.dc(dsn).fams(nr).id & " verwijderen?", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
+        ' The members' FAMS and FAMC lines that point to the family go with it.
+        dropfamrels(dsn, nr)
         gsets.dc(dsn).removefamsrec(nr)
         ' The removal moves the later families, so the index decodefamsnum keeps is rebuilt.
         gsets.dc(dsn).famsids = Nothing

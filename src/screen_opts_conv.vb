@@ -11,7 +11,8 @@ Public Class screen_opts_conv
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        ' The callers read the answer from conv_procopt after the dialog; 0 when no option is checked.
+        ' The callers read the answer from conv_procopt after the dialog; it stays open until an
+        ' option is checked.
         conv_procopt = 0
         If option1.Checked Then conv_procopt = 1
         If option2.Checked Then conv_procopt = 2
@@ -20,6 +21,7 @@ Public Class screen_opts_conv
         If option5.Checked Then conv_procopt = 5
         If option6.Checked Then conv_procopt = 6
         If Option7.Checked Then conv_procopt = 7
+        If conv_procopt = 0 Then Exit Sub
         Me.Close()
     End Sub
 

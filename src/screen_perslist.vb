@@ -87,16 +87,16 @@ Public Class screen_perslist
         table.Columns.Add("id")
         table.Columns.Add("naam")
         table.Columns.Add("geslacht")
-        table.Columns.Add("geboren")
+        table.Columns.Add("geboren", GetType(listdate))
         table.Columns.Add("geboorteplaats")
-        table.Columns.Add("gedoopt")
+        table.Columns.Add("gedoopt", GetType(listdate))
         table.Columns.Add("doopplaats")
-        table.Columns.Add("overleden")
+        table.Columns.Add("overleden", GetType(listdate))
         table.Columns.Add("overlijdensplaats")
         table.Columns.Add("gemarkeerd", GetType(Boolean))
         For i = 1 To gsets.dc(dsn).numpersons
             With gsets.dc(dsn).pers(i)
-                table.Rows.Add(i, .id, unslash(.name), .sex, .birtdate, .birtplac, .chrdate, .chrplac, .deatdate, .deatplac, .filtered)
+                table.Rows.Add(i, .id, unslash(.name), .sex, New listdate(.birtdate), .birtplac, New listdate(.chrdate), .chrplac, New listdate(.deatdate), .deatplac, .filtered)
             End With
         Next
         For Each c In table.Columns
@@ -171,6 +171,8 @@ Public Class screen_perslist
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         Dim nr As Integer = currentpers()
         If MsgBox(unslash(gsets.dc(dsn).pers(nr).name) & " verwijderen?", MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
+        ' The families' HUSB, WIFE and CHIL lines that point to the person go with it.
+        droppersonrels(dsn, nr)
         gsets.dc(dsn).removepersrec(nr)
         ' The removal moves the later persons, so the index decodepersnum keeps is rebuilt.
         gsets.dc(dsn).persids = Nothing
@@ -202,4 +204,25 @@ Public Class screen_perslist
         f4closing = False
         Me.Close()
     End Sub
+End Class
+
+''' <summary>
+''' A date column of the person and family lists: it shows the date as written and sorts by the
+''' date calcdate reads from it.
+''' </summary>
+Public Class listdate
+    Implements IComparable
+    Private ReadOnly text As String
+
+    Public Sub New(ByVal datetext As String)
+        text = datetext
+    End Sub
+
+    Public Function CompareTo(ByVal other As Object) As Integer Implements IComparable.CompareTo
+        Return calcdate(text).CompareTo(calcdate(CType(other, listdate).text))
+    End Function
+
+    Public Overrides Function ToString() As String
+        Return text
+    End Function
 End Class

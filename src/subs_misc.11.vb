@@ -209,10 +209,11 @@ Partial Friend Module subs_misc
         hulp.data = hulp.data + " is/zijn niet gebruikt bij het samenvoegen van meerdere exemplaren: "
         hulp.tag = 168
 
-        If actie1.ToLower = "notitie maken" Then
+        ' A choice whose action cell was left empty in the grid has no action for that value.
+        If Not actie1 Is Nothing AndAlso actie1.ToLower = "notitie maken" Then
             hulp.data = hulp.data + ("""" + item1 + """")
         End If
-        If actie2.ToLower = "notitie maken" Then
+        If Not actie2 Is Nothing AndAlso actie2.ToLower = "notitie maken" Then
             hulp.data = hulp.data + (", """ + item2 + """")
         End If
         If Not actie3 Is Nothing AndAlso actie3.ToLower = "notitie maken" AndAlso eigeninvoer2 <> "" Then

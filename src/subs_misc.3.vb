@@ -384,6 +384,11 @@ namesok:        If thesearenotgenerations(dsn, numa, numb) = False Then Return F
                                 End If
                             End If
                         Next 'alle family records
+                        ' The family's partners and children are taken again from the lines left.
+                        If replaceby = 0 Then
+                            .fams(fn).husbid = "" : .fams(fn).wifeid = ""
+                            .fams(fn).analyse(dsn)
+                        End If
                     End If
                 Else
                     ' Any record other than a family link is removed with its sub-records; f = 0

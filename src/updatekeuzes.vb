@@ -77,6 +77,9 @@ Public Class updatekeuzes
         ' Commits the grid edits so deleted rows are dropped before the file is written.
         Dataset21.AcceptChanges()
         Dataset21.WriteXml(filenamekeuzes, XmlWriteMode.IgnoreSchema)
+        ' The read that follows takes the choices from dups2, so it gets them as saved here.
+        dups2.Dataset21.handmatige_keuzes.Rows.Clear()
+        dups2.Dataset21.ReadXml(filenamekeuzes, XmlReadMode.IgnoreSchema)
         Dim logstring As String = "Het keuzebestand dat wordt gebruikt heeft (na eventuele wijzigingewn door de gebruiker) de volgende inhoud: <br>"
         logstring += "<table><tr><th>GEDCOM tag</th><th>waarde 1</th><th>waarde 2</th><th>eigen invoer</th><th>optie 1</th><th>optie 2</th><th>optie 3</th><th>gebruik bij merge</th><th>gebruik bij inlezen</th></tr>"
         ' One HTML table row per choice. A null cell is written as empty text.

@@ -137,7 +137,7 @@ Namespace Global.C1.Win.C1FlexGrid
             Dim lijst As IList = CType(BindingContext(DataSource, DataMember), System.Windows.Forms.CurrencyManager).List
             For i As Integer = lijst.Count - 1 To 0 Step -1
                 Dim drv As System.Data.DataRowView = lijst(i)
-                If Array.TrueForAll(drv.Row.ItemArray, Function(v) IsDBNull(v)) Then
+                If Array.TrueForAll(drv.Row.ItemArray, Function(v) Convert.ToString(v) = "") Then
                     If drv.IsNew Then drv.CancelEdit() Else drv.Row.Table.Rows.Remove(drv.Row)
                 End If
             Next

@@ -52,6 +52,8 @@ Public Class FlowTests
     Private Shared Function Merging(mode As Integer, asked As List(Of String)) As Func(Of Form, Boolean)
         Return Function(f As Form)
                    Dim o = TryCast(f, screen_opts_conv)
+                   ' The ids of the saved file: sequential numbers.
+                   If o IsNot Nothing AndAlso o.Problem.Text.Contains("identificaties") Then o.option3.Checked = True
                    If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then
                        asked.Add("mode")
                        o.option1.Checked = mode = 1

@@ -39,6 +39,8 @@ Public Class InputTests
         For Each q In {"gemeenschappelijke", "voortgezette regels", "verborgen verwijzingen"}
             If c.Problem.Text.Contains(q) Then Pick(f, 1)
         Next
+        ' The ids of the written file: sequential numbers.
+        If c.Problem.Text.Contains("identificaties") Then Pick(f, 3)
         Return False
     End Function
 

@@ -11,6 +11,8 @@ Public Class OutputTests
         ReadFile("out_sample.ged")
         Module1.menu1.activeoption = 6
         cDeclares.idtorin = 2
+        ' The dialects that ask for a set of options get the fixed standard set.
+        cDeclares.optsetout = 1
         fread.resolverefsfase1(1, False)
         Dim outfile = Path.Combine(workdir, "out_" & radio & ".ged")
         File.Delete(outfile)

@@ -63,14 +63,41 @@ Public Class ScreenTests
         l.DataGridView1.CurrentCell = l.DataGridView1.Rows.Cast(Of DataGridViewRow).First(Function(r) r.Cells("id").Value = id).Cells("naam")
     End Sub
 
+    ''' <summary>
+    ''' Answers the message box f with Yes or No once it is up; never Yes to stopprog's question
+    ''' (its caption is the program's name), which would end the run.
+    ''' </summary>
+    Private Shared Function Answer(f As Form, yes As Boolean) As Boolean
+        Dim text = If(yes AndAlso f.Text <> "GEDCOMpare 7.6", "Yes", "No")
+        Dim b = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = text)
+        If b Is Nothing Then Return False
+        Later(f, AddressOf b.PerformClick)
+        Return True
+    End Function
+
+    ''' <summary>Names a copy of scr_keuzes.GXL in the working folder as the choices file.</summary>
+    Private Shared Function ChoicesFile(name As String) As String
+        StartProgram()
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        Dim gxl = Path.Combine(workdir, name)
+        File.Copy(DataFile("scr_keuzes.GXL"), gxl, True)
+        cDeclares.filenamekeuzes = gxl
+        Return gxl
+    End Function
+
+    ''' <summary>Types value in the cell col of row n of the grid as a user does.</summary>
+    Private Shared Sub Edit(g As DataGridView, n As Integer, col As String, value As String)
+        g.CurrentCell = g.Rows(n).Cells(col)
+        g.BeginEdit(True)
+        g.EditingControl.Text = value
+        g.EndEdit()
+    End Sub
+
     ' updatekeuzes (shown by Continue when a choices file is named) lists the rows of the .GXL
     ' file; a value edited in the grid is saved by "Gegevens gebruiken".
     <Fact>
     Public Sub UpdatekeuzesShowsAndSavesTheChoicesFile()
-        StartProgram()
-        Dim gxl = Path.Combine(workdir, "scr_keuzes.GXL")
-        File.Copy(DataFile("scr_keuzes.GXL"), gxl, True)
-        cDeclares.filenamekeuzes = gxl
+        Dim gxl = ChoicesFile("scr_keuzes.GXL")
         Dim shown As String() = Nothing
         Try
             Module1.keuzes = New updatekeuzes
@@ -372,5 +399,156 @@ Public Class ScreenTests
             l.Button5.PerformClick()
         End Sub, l.Button7)
         Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@", "@I5@", "@I6@"}, Marked())
+    End Sub
+
+    ' Afsluiten asks whether to stop the program; after "No" the menu stays open.
+    <Fact>
+    Public Sub MenuAfsluitenNoKeepsTheMenuOpen()
+        StartProgram()
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        Dim menu As New screen_menu, result As DialogResult = DialogResult.Abort
+        WithAnswers(Sub() dodialog(menu), Function(f)
+            If f IsNot menu Then
+                If Not Answer(f, False) Then f.Close()
+                Return True
+            End If
+            Later(f, Sub()
+                Activate(f)
+                menu.Button2.PerformClick()
+                result = menu.DialogResult
+                menu.Close()
+            End Sub)
+            Return True
+        End Function)
+        menu.Dispose()
+        Assert.Equal(DialogResult.None, result)
+    End Sub
+
+    ' Deleting Hendrik in the person list also drops the lines of the families that point to him;
+    ' the family list, searched by his name, finds no family and goes on. Deleting his family F2
+    ' there drops Anna's FAMS and Johan's FAMC to it. A resolve then makes neither again.
+    <Fact>
+    Public Sub DeletingInTheListsDropsTheLinks()
+        ReadFamily()
+        Dim l = New screen_perslist, fl As screen_famslist = Nothing, shown As New List(Of String), failure As Exception = Nothing
+        Module1.perslist = l
+        OnScreen(l, Sub()
+            l.TextBox1.Text = "Hendrik" : l.TextBox2.Text = "Bakker"
+            l.Button1.PerformClick()
+            Choose(l, "@I3@")
+            l.Button3.PerformClick()
+            l.Button4.PerformClick()
+        End Sub, l.Button7, Function(f)
+            If TypeOf f IsNot screen_famslist Then Return Answer(f, True)
+            fl = f
+            Later(f, Sub()
+                Try
+                    For Each r As DataGridViewRow In fl.DataGridView1.Rows
+                        If Not r.IsNewRow Then shown.Add(r.Cells("id").Value & " " & r.Cells("man").Value & " " & r.Cells("kinderen").Value)
+                    Next
+                    fl.TextBox1.Text = "Hendrik" : fl.TextBox2.Text = "Bakker"
+                    fl.Button1.PerformClick()
+                    fl.DataGridView1.CurrentCell = fl.DataGridView1.Rows(1).Cells("man")
+                    fl.Button2.PerformClick()
+                Catch ex As Exception
+                    failure = ex
+                End Try
+                fl.Button3.PerformClick()
+            End Sub)
+            Return True
+        End Function)
+        ' The family list owned the message boxes; left to the finalizer it fails.
+        fl.Dispose()
+        Assert.Null(failure)
+        Assert.Equal({"@F1@ Gerrit Bakker 0", "@F2@  1", "@F3@ Johan Bakker 1"}, shown)
+        fread.resolverefsfase1(1, False)
+        Dim s = Module1.gsets.dc(1)
+        Assert.Equal({"@I1@", "@I2@", "@I4@", "@I5@", "@I6@", "@I7@"}, s.pers.Skip(1).Select(Function(p) p.id))
+        Assert.Equal({"@F1@", "@F3@"}, s.fams.Skip(1).Select(Function(p) p.id))
+        Assert.DoesNotContain(s.fams.Skip(1).SelectMany(Function(p) p.recs.Skip(1)), Function(r) r.data = "@I3@")
+        Assert.DoesNotContain(s.pers.Skip(1).SelectMany(Function(p) p.recs.Skip(1)), Function(r) r.data = "@F2@")
+    End Sub
+
+    ' The date columns of both lists sort by date, also where the dates are written differently.
+    <Fact>
+    Public Sub ListsSortTheirDateColumnsByDate()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        cDeclares.sizenow = New Drawing.Size(800, 580)
+        ReadFile("scr_sort.ged")
+        Dim l = New screen_perslist, persons As String() = Nothing, families As String() = Nothing
+        Module1.perslist = l
+        OnScreen(l, Sub()
+            l.DataGridView1.Sort(l.DataGridView1.Columns("geboren"), System.ComponentModel.ListSortDirection.Ascending)
+            persons = Ids(l.DataGridView1)
+            l.Button4.PerformClick()
+        End Sub, l.Button7, Function(f)
+            Dim fl = TryCast(f, screen_famslist)
+            If fl Is Nothing Then Return False
+            fl.DataGridView1.Sort(fl.DataGridView1.Columns("huwelijk"), System.ComponentModel.ListSortDirection.Ascending)
+            families = Ids(fl.DataGridView1)
+            fl.Button3.PerformClick()
+            Return True
+        End Function)
+        Assert.Equal({"@I3@", "@I1@", "@I2@"}, persons)
+        Assert.Equal({"@F2@", "@F1@"}, families)
+    End Sub
+
+    ' OK in screen_opts_conv with no option checked keeps the question open; the option then
+    ' checked is handed back.
+    <Fact>
+    Public Sub OptionDialogWaitsForAnOption()
+        StartProgram()
+        Dim answer As Integer = 0
+        WithAnswers(Sub() getconvprocopt(answer, "Welke?", "een", "twee"), Function(f)
+            Dim o = TryCast(f, screen_opts_conv)
+            If o Is Nothing Then Return False
+            Later(f, Sub()
+                o.Button2.PerformClick()
+                o.option2.Checked = True
+                o.Button2.PerformClick()
+            End Sub)
+            Return True
+        End Function)
+        Assert.Equal(2, answer)
+    End Sub
+
+    ' What is changed in updatekeuzes is used by what follows: the read keeps Hendrik's occupation
+    ' "backer" as the row for it is no longer used at reading, and a row added with some cells
+    ' left empty settles a conflict at a merge without asking.
+    <Fact>
+    Public Sub ChoicesChangedInTheGridAreUsedByTheReadAndTheMerge()
+        Dim gxl = ChoicesFile("scr_grid.GXL")
+        ' As screen_files loads the choices file named there before it opens the grid.
+        Module1.dups2.Dataset21.handmatige_keuzes.Rows.Clear()
+        Module1.dups2.Dataset21.ReadXml(gxl, Data.XmlReadMode.IgnoreSchema)
+        Dim ok As Boolean, merged As gedcomset.persrecords = Nothing, asked = 0
+        Try
+            Module1.keuzes = New updatekeuzes
+            Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
+            OnScreen(Module1.keuzes, Sub()
+                grid.Focus()
+                grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("tag")
+                Dim n = grid.CurrentCell.RowIndex
+                For Each c In {({"tag", "OCCU"}), ({"value1", "mulder"}), ({"value2", "molenaar"}), ({"actie1", "gebruiken"}), ({"gebruik bij merge", "ja"})}
+                    Edit(grid, n, c(0), c(1))
+                Next
+                Edit(grid, 0, "gebruik bij inlezen", "nee")
+                Module1.keuzes.Button1.Select()
+            End Sub, Module1.keuzes.Button1)
+            ReadFamily()
+            WithAnswers(Sub() ok = addvaluetouse(gedtags.TOCCU, "pers", 0, "@I3@", "@I5@", "molenaar", "mulder", Nothing, merged, 1), Function(f)
+                asked += 1
+                Return False
+            End Function)
+        Finally
+            cDeclares.filenamekeuzes = ""
+            Module1.dups2.Dataset21.handmatige_keuzes.Rows.Clear()
+        End Try
+        Dim s = Module1.gsets.dc(1)
+        Assert.Contains(s.pers(s.decodepersnum("@I3@", False)).recs, Function(r) r.tag = gedtags.TOCCU AndAlso r.data = "backer")
+        Assert.True(ok)
+        Assert.Equal(0, asked)
+        Assert.Equal({"mulder"}, merged.recs.Where(Function(r) r.tag = gedtags.TOCCU).Select(Function(r) r.data))
     End Sub
 End Class
