@@ -130,6 +130,8 @@ Public Class SlipTests
             WithAnswers(Sub() cDeclares.ds.handlescreen(), Function(f As Form)
                                                                  Dim o = TryCast(f, screen_opts_conv)
                                                                  If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then o.option4.Checked = True
+                                                                 ' The ids of the saved file: sequential numbers.
+                                                                 If o IsNot Nothing AndAlso o.Problem.Text.Contains("identificaties") Then o.option3.Checked = True
                                                                  Dim g = TryCast(f, screen_gedcom_out)
                                                                  If g Is Nothing Then Return False
                                                                  g.radio_general.Checked = True
