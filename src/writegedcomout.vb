@@ -102,8 +102,10 @@ Class writegedcomout
                                 Case Else
 
 
+                                    ' A pointer starts with "@" and holds a second one from position 3 on,
+                                    ' as the reader takes it; other text with an "@" is written as it is.
                                     If oldrecs(onerec).data.IndexOf("@@") < 0 Then
-                                        If oldrecs(onerec).data.IndexOf("@") <> -1 Then
+                                        If oldrecs(onerec).data.IndexOf("@") = 0 Then
                                             If oldrecs(onerec).data.LastIndexOf("@") >= 2 Then
                                                 ' The lookup key is the pointer text, a space, and
                                                 ' the tag name without its first character.
@@ -251,9 +253,18 @@ Class writegedcomout
                                         procrec(d, oldrecs(onerec))
                                     End If
                                 ElseIf oldrecs(onerec).tag = gedtags.TFAMC Or oldrecs(onerec).tag = gedtags.TFAMS Then
-                                    ' FAMC/FAMS lines whose family number does not decode above 0
-                                    ' are not written. The others get the output id.
-                                    If gsets.dc(sourceset).decodefamsnum(oldrecs(onerec).data, False) > 0 Then
+                                    ' FAMC/FAMS lines whose family number does not decode above 0,
+                                    ' or whose family famsrecs drops (filter level 6, neither spouse
+                                    ' left), are not written. The others get the output id. The mark
+                                    ' famsrecs sets on the family is left to the family pass.
+                                    Dim famnum As Integer = gsets.dc(sourceset).decodefamsnum(oldrecs(onerec).data, False)
+                                    Dim famwritten As Boolean = famnum > 0
+                                    If famwritten Then
+                                        Dim famfiltered As Boolean = gsets.dc(sourceset).fams(famnum).filtered
+                                        famwritten = gsets.dc(sourceset).famsrecs(famnum, False, dialect_out, menuopt_procopt_privfilter) IsNot Nothing
+                                        gsets.dc(sourceset).fams(famnum).filtered = famfiltered
+                                    End If
+                                    If famwritten Then
                                         Dim newrec As gedcomrec
                                         newrec.level = oldrecs(onerec).level
                                         newrec.tag = oldrecs(onerec).tag
@@ -304,7 +315,7 @@ Class writegedcomout
                                 Case gedtags.TWIFE
                                 Case gedtags.TCHIL
                                 Case Else
-                                    If oldrecs(onerec).data.IndexOf("@") <> -1 Then
+                                    If oldrecs(onerec).data.IndexOf("@@") < 0 AndAlso oldrecs(onerec).data.IndexOf("@") = 0 Then
                                         If oldrecs(onerec).data.LastIndexOf("@") >= 2 Then
                                             Dim refnum As Integer = gsets.dc(sourceset).decoderefsnum(oldrecs(onerec).data & " " & Mid(System.Enum.GetName(GetType(gedtags), oldrecs(onerec).tag), 2), False)
                                             If refnum >= 0 Then

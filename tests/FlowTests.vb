@@ -313,6 +313,19 @@ Public Class FlowTests
         Assert.DoesNotContain("RESN", none)
     End Sub
 
+    ' Level 6 hides both Smit parents, so their family is not written: their visible son keeps no
+    ' FAMC to it, and his FAMS to the family his wife leaves stays.
+    <Fact>
+    Public Sub Level6LinksOnlyToTheFamiliesItWrites()
+        StartProgram()
+        Dim o = Path.Combine(workdir, "flt_famc6.ged")
+        RunMenu("flt_famc.ged", {(6, 6, o)})
+        Dim lines = File.ReadAllLines(o)
+        Assert.DoesNotContain(lines, Function(l) l.Contains("@F1@"))
+        Assert.Equal({"1 FAMS @F2@"}, Block(lines, "0 @I3@ INDI").Where(Function(l) l.StartsWith("1 FAM")))
+        Assert.Equal({"0 @F2@ FAM", "1 HUSB @I3@"}, Block(lines, "0 @F2@ FAM"))
+    End Sub
+
     ' Option 7 after a filtered write: the person list opens with nothing ticked. Each family with
     ' two or more of the ticked persons is written with its own lines and with those members only,
     ' linked both ways; no family of one and no added person. Set 1 is whole again afterwards.

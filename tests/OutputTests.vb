@@ -174,6 +174,15 @@ Public Class OutputTests
         Assert.Contains("2 GIVN Hendrik", Rec(lines, "@I1@"))
     End Sub
 
+    ' Only a text that starts with "@" and holds a second one, and no "@@", is a pointer: notes with
+    ' an e-mail address or an escaped "@@" are written in person and family alike.
+    <Fact>
+    Public Sub NotesWithAnAtSignAreWritten()
+        Dim lines = WriteOut("radio_general", "out_at.ged")
+        Assert.Contains("1 NOTE Schreef brieven via j.hoekstra@example.nl", Rec(lines, "@I1@"))
+        Assert.Equal({"1 NOTE @@ Archief: info@tresoar.nl", "1 NOTE Mail via f@example.nl"}, Rec(lines, "@F1@").Where(Function(l) l.StartsWith("1 NOTE")))
+    End Sub
+
     <Fact>
     Public Sub Utf8WriteLeavesNoTemporaryFile()
         ' WriteOut checks that no temp2 file is left.
