@@ -590,9 +590,7 @@ Module conv_out_kstableau
             If numbirtnotes > 0 Then
                 insertgedcomrec(recsout, j + 1, -1, birtnotes.GetUpperBound(0))
                 For nn = 1 To numbirtnotes
-                    recsout(j + nn).level = 2
-                    recsout(j + nn).tag = gedtags.TNOTE
-                    recsout(j + nn).data = birtnotes(nn).data
+                    recsout(j + nn) = birtnotes(nn)
                 Next
             End If
             ' j moves past the BIRT line and its notes. For example, with 2 notes j moves by 3.
@@ -614,9 +612,7 @@ Module conv_out_kstableau
 
             insertgedcomrec(recsout, mypat, -1, numbirtnotes)
             For nn = 1 To numbirtnotes
-                recsout(mypat + nn - 1).level = 2
-                recsout(mypat + nn - 1).tag = gedtags.TNOTE
-                recsout(mypat + nn - 1).data = birtnotes(nn).data
+                recsout(mypat + nn - 1) = birtnotes(nn)
             Next
             ' j moves by the number of inserted notes, because everything after the insertion
             ' point has shifted.
@@ -632,9 +628,7 @@ Module conv_out_kstableau
                 recsout(j).tag = gedtags.TDEAT
                 insertgedcomrec(recsout, j + 1, -1, deatnotes.GetUpperBound(0))
                 For nn = 1 To numdeatnotes
-                    recsout(j + nn).level = 2
-                    recsout(j + nn).tag = gedtags.TNOTE
-                    recsout(j + nn).data = deatnotes(nn).data
+                    recsout(j + nn) = deatnotes(nn)
                 Next
                 j += 1 + numdeatnotes
             End If
@@ -656,9 +650,7 @@ Module conv_out_kstableau
 
                 insertgedcomrec(recsout, j3, -1, numdeatnotes)
                 For nn = 1 To numdeatnotes
-                    recsout(j3 + nn - 1).level = 2
-                    recsout(j3 + nn - 1).tag = gedtags.TNOTE
-                    recsout(j3 + nn - 1).data = deatnotes(nn).data
+                    recsout(j3 + nn - 1) = deatnotes(nn)
                 Next
                 j += numdeatnotes
             End If
@@ -1031,11 +1023,11 @@ Module conv_out_kstableau
 
         birtnotes(numbirtnotes).data = ("(" & upfirst(gedouttext(7)) & ") " & recsin(i).data)
 
-        ' The first note gets a label. Further EVENT_NOTE lines become level-3 NOTE_TEXT
-        ' continuations, and NOTE_TEXT lines are copied as they are.
+        ' The first note gets a label. Further EVENT_NOTE lines below level 1 become level-3
+        ' NOTE_TEXT continuations, and NOTE_TEXT lines are copied as they are.
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
@@ -1064,7 +1056,7 @@ Module conv_out_kstableau
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
@@ -1093,7 +1085,7 @@ Module conv_out_kstableau
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
@@ -1120,7 +1112,7 @@ Module conv_out_kstableau
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
@@ -1211,6 +1203,7 @@ Module conv_out_kstableau
             ElseIf recsin(i).tag = gedtags.TCONT Then
                 numfamnotes += 1
                 famnotes(numfamnotes) = recsin(i)
+                famnotes(numfamnotes).level = 3
 
             Else
                 i -= 1
@@ -1230,7 +1223,7 @@ Module conv_out_kstableau
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)

@@ -1053,9 +1053,7 @@ Module conv_out_melvilin
             If numbirtnotes > 0 Then
                 insertgedcomrec(recsout, j + 1, , birtnotes.GetUpperBound(0))
                 For k = 1 To numbirtnotes
-                    recsout(j + k).level = 2
-                    recsout(j + k).tag = 168
-                    recsout(j + k).data = birtnotes(k).data
+                    recsout(j + k) = birtnotes(k)
                 Next
             End If
             j = j + 1 + numbirtnotes
@@ -1073,9 +1071,7 @@ Module conv_out_melvilin
             End While
             insertgedcomrec(recsout, k, , numbirtnotes)
             For k1 = 1 To numbirtnotes
-                recsout(k + k1 - 1).level = 2
-                recsout(k + k1 - 1).tag = 168
-                recsout(k + k1 - 1).data = birtnotes(k1).data
+                recsout(k + k1 - 1) = birtnotes(k1)
             Next
             j = j + numbirtnotes
 
@@ -1088,10 +1084,7 @@ Module conv_out_melvilin
                 recsout(j).tag = 126
                 insertgedcomrec(recsout, j + 1, , deatnotes.GetUpperBound(0))
                 For k1 = 1 To numdeatnotes
-                    recsout(j + k1).level = 2
-
-                    recsout(j + k1).tag = 168
-                    recsout(j + k1).data = deatnotes(k1).data
+                    recsout(j + k1) = deatnotes(k1)
                 Next
                 j = j + 1 + numdeatnotes
             End If
@@ -1107,9 +1100,7 @@ Module conv_out_melvilin
                 End While
                 insertgedcomrec(recsout, k, , numdeatnotes)
                 For k2 = 1 To numdeatnotes
-                    recsout(k + k2 - 1).level = 2
-                    recsout(k + k2 - 1).tag = 168
-                    recsout(k + k2 - 1).data = deatnotes(k2).data
+                    recsout(k + k2 - 1) = deatnotes(k2)
                 Next
                 j = j + numdeatnotes
             End If
@@ -1600,14 +1591,16 @@ Module conv_out_melvilin
             End If
             j += 1
         End If
-        If found155 <> "" Then
-            If Not wasnote Then
-                fillrec("1 NOTE " & varinlitteral(gedouttext(80), found155), recsout(j))
-            Else
-                fillrec("1 CONT " & varinlitteral(gedouttext(80), found155), recsout(j))
+        For Each found As String In {found155, found175}
+            If found <> "" Then
+                If Not wasnote Then
+                    fillrec("1 NOTE " & varinlitteral(gedouttext(80), found), recsout(j))
+                Else
+                    fillrec("1 CONT " & varinlitteral(gedouttext(80), found), recsout(j))
+                End If
+                j += 1
             End If
-            j += 1
-        End If
+        Next
         If refernumb <> "" Then
             If Not wasnote Then
                 fillrec("1 NOTE Refentienummer:" & refernumb, recsout(j))
@@ -1944,11 +1937,11 @@ Module conv_out_melvilin
         Else
             birtnotes(numbirtnotes).data = recsin(i).data
         End If
-        ' Following tag-168 lines become level-3 tag-119 lines and tag-119 lines are kept as they
-        ' are. The first other tag is handed back to the main loop by stepping i back.
+        ' Following tag-168 lines below level 1 become level-3 tag-119 lines and tag-119 lines are
+        ' kept as they are. The first other tag is handed back to the main loop by stepping i back.
         While i < recsin.GetUpperBound(0)
             i = i + 1
-            If recsin(i).tag = 168 Then
+            If recsin(i).tag = 168 And recsin(i).level > 1 Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
@@ -1977,7 +1970,7 @@ Module conv_out_melvilin
         End If
         While i < recsin.GetUpperBound(0)
             i = i + 1
-            If recsin(i).tag = 168 Then
+            If recsin(i).tag = 168 And recsin(i).level > 1 Then
                 numbirtnotes += 1
                 birtnotes(numbirtnotes).level = 3
                 birtnotes(numbirtnotes).data = (recsin(i).data)
@@ -2007,7 +2000,7 @@ Module conv_out_melvilin
         End If
         While i < recsin.GetUpperBound(0)
             i = i + 1
-            If recsin(i).tag = 168 Then
+            If recsin(i).tag = 168 And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
@@ -2037,7 +2030,7 @@ Module conv_out_melvilin
         End If
         While i < recsin.GetUpperBound(0)
             i = i + 1
-            If recsin(i).tag = 168 Then
+            If recsin(i).tag = 168 And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
@@ -2066,7 +2059,7 @@ Module conv_out_melvilin
         End If
         While i < recsin.GetUpperBound(0)
             i = i + 1
-            If recsin(i).tag = 168 Then
+            If recsin(i).tag = 168 And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)

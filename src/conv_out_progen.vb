@@ -1529,7 +1529,7 @@ Module conv_out_progen
                     authortext = recsin(recnos).data
                 Case commonconstandstrucs.gedtags.TTEXT
                     textntext = recsin(recnos).data
-                Case commonconstandstrucs.gedtags.TEVEN
+                Case commonconstandstrucs.gedtags.TEVEN, commonconstandstrucs.gedtags.TPAGE
                     pagetext = recsin(recnos).data
                 Case commonconstandstrucs.gedtags.TOBJE
                     photntext = recsin(recnos).data

@@ -1537,6 +1537,7 @@ Module conv_uit_oedipus
         If asle <> "" Then publ3 += varinlitteral(gedouttext(78), asle)
         If repo <> "" Then publ3 += varinlitteral(gedouttext(79), repo)
         If sbtt <> "" Then publ3 += varinlitteral(gedouttext(80), sbtt)
+        If sckk <> "" Then publ3 += varinlitteral(gedouttext(80), sckk)
 
         If publ3 <> gedouttext(73) Then
             'change last charcter to a dot

@@ -152,10 +152,31 @@ Public Class OutputTests
         lines = WriteOut("radio_progen", "out_write.ged")
         Assert.Equal({"2 NOTE Bron: titel: Bevolkingsregister Utrecht."}, After(Rec(lines, "@F1@"), "1 SOUR", 1))
         ' A person's source keeps its note below it after a note of the person.
-        Assert.Equal({"2 NOTE Bron: titel: Burgerlijke stand Haarlem Gemeente Haarlem."}, After(Rec(lines, "@I1@"), "1 SOUR", 1))
+        Assert.StartsWith("2 NOTE Bron: titel: Burgerlijke stand Haarlem Gemeente Haarlem", After(Rec(lines, "@I1@"), "1 SOUR", 1)(0))
         lines = WriteOut("Radio_KSTableau", "out_write.ged")
         Assert.Single(lines, Function(l) l = "0 @F1@ FAM")
         Assert.Contains("1 SOUR Bevolkingsregister Utrecht", Rec(lines, "@F1@"))
+    End Sub
+
+    <Fact>
+    Public Sub SourcePagesGoIntoTheSourceNotes()
+        Assert.Equal({"2 NOTE Bron: titel: Burgerlijke stand Haarlem Gemeente Haarlem, pagina: ak", "3 CONC te 123."}, After(Rec(WriteOut("radio_progen", "out_write.ged"), "@I1@"), "1 SOUR", 2))
+        Assert.Contains("2 NOTE Bron: pagina: akte 123.", Rec(WriteOut("Radio_oedipus", "out_write.ged"), "@I1@"))
+        ' Melvilin moves each citation into a source record of its own.
+        Assert.Contains("1 NOTE pagina: akte 123,", Rec(WriteOut("radio_Melvilin", "out_write.ged"), "@I1bron0@"))
+    End Sub
+
+    <Fact>
+    Public Sub EventAndFamilyNotesKeepTheirContinuationsBelowThem()
+        Dim lines As String() = Nothing
+        For Each radio In {"radio_Melvilin", "Radio_KSTableau"}
+            lines = WriteOut(radio, "out_write.ged")
+            Dim willem = Rec(lines, "@I3@")
+            Assert.Equal({"3 CONT dat nu een museum is."}, After(willem, willem.First(Function(l) l.EndsWith("aan de Kleinzand,")), 1))
+            Assert.Contains("1 NOTE Willem werd smid.", willem)
+        Next
+        ' KSTableau writes the family note under the marriage.
+        Assert.Equal({"3 CONT de bruiloft was in Hotel De Wijnberg."}, After(Rec(lines, "@F1@"), "2 NOTE Getrouwd na een lange verloving;", 1))
     End Sub
 
     <Fact>
