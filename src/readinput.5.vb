@@ -108,7 +108,7 @@ Partial Public Class readinput
             ' Text after the tag of a record with an id ("0 @N1@ NOTE text") moves to a new
             ' level-1 line right below the 0-line; maakkortetags left a blank after every line.
             If Left((aa), 1) = "0" AndAlso Mid(aa, 3, 1) = "@" Then
-                concatstuff = Mid(aa, aa.LastIndexOf("@") + 3).Trim
+                concatstuff = Mid(aa, aa.IndexOf("@", 3) + 3).Trim
                 If InStr(concatstuff, " ") > 0 Then
                     insertline(inbuf, 2, inbufpos, 1)
                     inbuf(2) = Val(Left((aa), 1) + 1).ToString & " " & concatstuff & Mid(aa, InStr(aa, concatstuff) + Len(concatstuff) + 1)

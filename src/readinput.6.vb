@@ -424,6 +424,11 @@ Partial Public Class readinput
         Dim alloc As Boolean
         Dim msg As String
         With gsets.dc(dsn)
+            ' A list marks its pairs afresh: the marks of an earlier list may name families merged
+            ' away since.
+            If listonly Then
+                For famnum1 = 1 To .numrelations : .fams(famnum1).maybesameas.reset() : Next
+            End If
             aant = 0
             ' Passes repeat until numrelations stays the same. With zero relations the loop body
             ' never runs and changed stays False.

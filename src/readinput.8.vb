@@ -148,7 +148,7 @@ Partial Public Class readinput
 								sl(v) = .pers(.decodepersnum(huschilid(v), False)).expname(False)
 							Next 
 							
-							cont = varinlitteral(varinlitteral(varinlitteral(taalfile.getvalue("_dubrole", Nothing), .fams(j).id), c.ToString), "HUSB") & vbCr & taalfile.getvalue("_selpartner", Nothing)
+							cont = varinlitteral(varinlitteral(varinlitteral(taalfile.getvalue("_dubrole", Nothing), .fams(j).id), maxi.ToString), "HUSB") & vbCr & taalfile.getvalue("_selpartner", Nothing)
 							logsconsolelog(cont, 0, Nothing, False, False)
 							' This reports a change to the caller as soon as the prompt is shown,
 							' whatever option is picked.

@@ -41,11 +41,11 @@ Partial Public Class readinput
         line = line.Trim
         Dim testchr As String = Mid(line, 3, 1)
         If testchr = "@" Then
-            ' For a cross-reference line such as "0 @I1@ INDIVIDUAL", the last "@" is at index 5,
+            ' For a cross-reference line such as "0 @I1@ INDIVIDUAL", the "@" closing the id is at index 5,
             ' so plevel is "0 @I1@ " and ptype is "INDIVIDUAL", which becomes "INDI"; pdata stays
             ' empty.
-            plevel = Left(line, line.LastIndexOf("@") + 2)
-            ptype = Mid(line, line.LastIndexOf("@") + 3)
+            plevel = Left(line, line.IndexOf("@", 3) + 2)
+            ptype = Mid(line, line.IndexOf("@", 3) + 3)
             pdata = ""
         Else
             ' The level is the first two characters, one level digit plus its separator.

@@ -556,10 +556,10 @@ Partial Module subs_misc
                 newdate = baseyear.ToString
                 If basemonth > 0 Then
                     basedate = basedate.AddMonths(basemonth - 1)
-                    newdate = Format(basedate, "MMM yyyy")
+                    newdate = basedate.ToString("MMM yyyy", Globalization.CultureInfo.InvariantCulture)
                     If baseday > 0 Then
                         basedate = basedate.AddDays(baseday - 1)
-                        newdate = Format(basedate, "dd MMM yyyy")
+                        newdate = basedate.ToString("dd MMM yyyy", Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 

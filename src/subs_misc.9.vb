@@ -590,6 +590,11 @@ Partial Module subs_misc
         Dim tobemerged As Integer = Array.BinarySearch(gsets.dc(dsn).famsids,
                                           gsets.dc(dsn).fams2id)
 
+        ' People and associations that point to the second record are relinked to fams1 before
+        ' its members are cleaned, so a link turned into a repeat of one to fams1 goes.
+        dropfamrels(dsn, gsets.dc(dsn).fams2, gsets.dc(dsn).fams1)
+        gsets.dc(dsn).assosetfieldto("famnaar", gsets.dc(dsn).fams2id, gsets.dc(dsn).fams1id)
+
         'adapt indiv records
         For j = gsets.dc(dsn).fams(gsets.dc(dsn).fams1).numrecords To 1 Step -1
             'required with indirect referencing impacted records
@@ -615,11 +620,6 @@ Partial Module subs_misc
 
         Next
 
-
-        ' People and associations that point to the second record are relinked to fams1 before
-        ' fams2 is retired.
-        dropfamrels(dsn, gsets.dc(dsn).fams2, gsets.dc(dsn).fams1)
-        gsets.dc(dsn).assosetfieldto("famnaar", gsets.dc(dsn).fams2id, gsets.dc(dsn).fams1id)
 
         ' The "#" suffix marks fams2 as merged away. The checks at the top of this routine exit on
         ' that marker.

@@ -1,3 +1,4 @@
+Imports System.Windows.Forms
 ''' <summary>The rules the duplicate search and the file comparison rest on: calcdiv, calcmatch, brosys.</summary>
 Public Class CompareRuleTests
     ' Records as "level tag data"; element 0 stays unused, as in the program's record arrays.
@@ -73,5 +74,44 @@ Public Class CompareRuleTests
         Assert.True(subs_misc.rangesoverlap("5 MAY 1882", "EST 1882", overlap))
         Assert.True(subs_misc.rangesoverlap("12 JAN 1920", "1920", overlap))
         Assert.Equal("12 JAN 1920", overlap.Trim().ToUpper())
+    End Sub
+
+    ' formatdate writes the month in English whatever the machine's locale: under a Dutch one
+    ' "3 MAR 1850" stays a day, not a range.
+    <Fact>
+    Public Sub FormatdateKeepsTheDayUnderADutchLocale()
+        StartProgram()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("nl-NL")
+        Try
+            Assert.Equal("03 Mar 1850", subs_misc.formatdate("3 MAR 1850"))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    ' Repairing a family with two husbands and one wife (option 5): once the two are no duplicates,
+    ' the question which partner stays counts the husbands.
+    <Fact>
+    Public Sub PartnerQuestionCountsTheHusbands()
+        StartProgram()
+        Module1.menu1.activeoption = 5
+        cDeclares.procopt_automatic_merge = -1
+        Dim question As String = ""
+        ReadFile("slip_twohusb.ged", 1, Function(f As Form)
+                                             Dim d = TryCast(f, screen_dispdiv)
+                                             If d IsNot Nothing Then
+                                                 d.RadioButton4.Checked = True
+                                                 d.Button2.PerformClick()
+                                                 Return True
+                                             End If
+                                             Dim o = TryCast(f, screen_opts_conv)
+                                             If o IsNot Nothing AndAlso o.Problem.Text.Contains("HUSB") Then
+                                                 question = o.Problem.Text
+                                                 o.option2.Checked = True
+                                             End If
+                                             Return False
+                                         End Function)
+        Assert.Contains("heeft 2 personen in de rol HUSB", question)
     End Sub
 End Class

@@ -26,4 +26,17 @@ Public Class ReadTests
         Assert.StartsWith("Trijntje kwam uit Sneek", n2(2).data)
         Assert.EndsWith("en trouwde in Leeuwarden.", n2(2).data)
     End Sub
+
+    ' A NOTE record whose text on its 0-line holds an "@" (an e-mail address) keeps its text, and
+    ' the person keeps the pointer to it.
+    <Fact>
+    Public Sub NoteRecordWithAnAtInItsTextIsRead()
+        StartProgram()
+        Module1.menu1.activeoption = 0
+        ReadFile("r23_atnote.ged")
+        Dim s = Module1.gsets.dc(1)
+        Assert.Contains(s.pers(1).recs, Function(r) r.tag = gedtags.TNOTE AndAlso r.data = "@N1@")
+        Dim n1 = s.refs(s.decoderefsnum("@N1@ NOTE", True)).recs
+        Assert.Equal({"Foto's van p.visser@upcmail.nl in 2019,", "met de trouwakte."}, {n1(2).data, n1(3).data})
+    End Sub
 End Class

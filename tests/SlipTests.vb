@@ -113,6 +113,19 @@ Public Class SlipTests
         Assert.True(Module1.gsets.dc(1).pers(2).filtered)
     End Sub
 
+    ' Answers option 1's "Elimineren": merge mode 4, and the result saved in the general dialect.
+    Private Shared Function EliminateInMode4(f As Form) As Boolean
+        Dim o = TryCast(f, screen_opts_conv)
+        If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then o.option4.Checked = True
+        ' The ids of the saved file: sequential numbers.
+        If o IsNot Nothing AndAlso o.Problem.Text.Contains("identificaties") Then o.option3.Checked = True
+        Dim g = TryCast(f, screen_gedcom_out)
+        If g Is Nothing Then Return False
+        g.radio_general.Checked = True
+        g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
+        Return True
+    End Function
+
     ' Option 1 with "Elimineren", merge mode 4: two duplicate families that hold the same child are
     ' joined once (cleaning the child does not start that join again), and the merged Klaas, linked
     ' to two parent families, has them joined. No record makes askjoin report an unknown type (in
@@ -127,17 +140,7 @@ Public Class SlipTests
         Dim start = File.ReadAllText(log).Length
         Module1.menu1.eliminate.Checked = True
         Try
-            WithAnswers(Sub() cDeclares.ds.handlescreen(), Function(f As Form)
-                                                                 Dim o = TryCast(f, screen_opts_conv)
-                                                                 If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then o.option4.Checked = True
-                                                                 ' The ids of the saved file: sequential numbers.
-                                                                 If o IsNot Nothing AndAlso o.Problem.Text.Contains("identificaties") Then o.option3.Checked = True
-                                                                 Dim g = TryCast(f, screen_gedcom_out)
-                                                                 If g Is Nothing Then Return False
-                                                                 g.radio_general.Checked = True
-                                                                 g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
-                                                                 Return True
-                                                             End Function)
+            WithAnswers(Sub() cDeclares.ds.handlescreen(), AddressOf EliminateInMode4)
         Finally
             Module1.menu1.eliminate.Checked = False
             cDeclares.procopt_automatic_merge = -1
@@ -149,5 +152,30 @@ Public Class SlipTests
         Assert.Single(famc("@I3@"))
         Assert.Equal({"@F3@"}, famc("@I5@"))
         Assert.True(s.decodefamsnum("@F4@", False) < 0)
+    End Sub
+
+    ' Option 1 "Lijst maken", then "Elimineren" in merge mode 4, then "Lijst maken" again: the second
+    ' list runs, though the first one paired a family that was merged away since, and the partners
+    ' of the joined family hold its FAMS once.
+    <Fact>
+    Public Sub ListAfterEliminateRunsAndPartnersHoldOneFams()
+        StartProgram()
+        Module1.menu1.activeoption = 1
+        cDeclares.procopt_automatic_merge = -1
+        ReadFile("slip_dupfams.ged")
+        Module1.menu1.eliminate.Checked = False
+        Try
+            WithAnswers(Sub() cDeclares.ds.handlescreen())
+            Module1.menu1.eliminate.Checked = True
+            WithAnswers(Sub() cDeclares.ds.handlescreen(), AddressOf EliminateInMode4)
+            Module1.menu1.eliminate.Checked = False
+            ' What handlescreen runs for a list, here without its catch that ends the program.
+            WithAnswers(Sub() subs_misc.dodupin1a(1, cDeclares.commonequls, cDeclares.commonskips, False, 0))
+        Finally
+            Module1.menu1.eliminate.Checked = False
+            cDeclares.procopt_automatic_merge = -1
+        End Try
+        Dim s = Module1.gsets.dc(1)
+        Assert.Single(s.pers(s.decodepersnum("@I3@", False)).recs, Function(r) r.tag = gedtags.TFAMS)
     End Sub
 End Class
