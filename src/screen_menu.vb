@@ -30,7 +30,7 @@ Public Class screen_menu
 
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub mnuExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles MnuExit.Click
-        Me.Close()
+        Button2_Click(sender, e)
 
     End Sub
     Private Sub mnuContentsHelp_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles mnuContentsHelp.Click

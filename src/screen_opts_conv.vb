@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The option dialog of getparameter and the conversion questions: the question in Problem and up
-''' to seven options. OK hands the number of the checked option back in conv_procopt.
+''' to seven options. OK (or the close box) hands the number of the checked option back in
+''' conv_procopt.
 ''' </summary>
 Public Class screen_opts_conv
     Public languageactivated As Boolean = False
@@ -11,8 +12,12 @@ Public Class screen_opts_conv
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        ' The callers read the answer from conv_procopt after the dialog; it stays open until an
-        ' option is checked.
+        Me.Close()
+    End Sub
+
+    Private Sub screen_opts_conv_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+        ' The callers read the answer from conv_procopt after the dialog; closed by OK or by its
+        ' window's close box, it stays open until an option is checked.
         conv_procopt = 0
         If option1.Checked Then conv_procopt = 1
         If option2.Checked Then conv_procopt = 2
@@ -21,8 +26,7 @@ Public Class screen_opts_conv
         If option5.Checked Then conv_procopt = 5
         If option6.Checked Then conv_procopt = 6
         If Option7.Checked Then conv_procopt = 7
-        If conv_procopt = 0 Then Exit Sub
-        Me.Close()
+        e.Cancel = conv_procopt = 0
     End Sub
 
 End Class

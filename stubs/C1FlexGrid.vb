@@ -133,6 +133,20 @@ Namespace Global.C1.Win.C1FlexGrid
             MyBase.OnLeave(e)
         End Sub
 
+        ''' <summary>
+        ''' The program saves the bound table (AcceptChanges, WriteXml) without leaving the grid, for
+        ''' example after Escape in the new-row line; an all-empty row is dropped when it is
+        ''' committed, so it is not saved.
+        ''' </summary>
+        Protected Overrides Sub OnDataSourceChanged(ByVal e As System.EventArgs)
+            MyBase.OnDataSourceChanged(e)
+            AddHandler CType(DataSource, System.Data.DataSet).Tables(DataMember).RowChanged, AddressOf droponcommit
+        End Sub
+
+        Private Sub droponcommit(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs)
+            If e.Action = System.Data.DataRowAction.Commit AndAlso e.Row.RowState = System.Data.DataRowState.Unchanged AndAlso Array.TrueForAll(e.Row.ItemArray, Function(v) Convert.ToString(v) = "") Then e.Row.Table.Rows.Remove(e.Row)
+        End Sub
+
         Private Sub dropemptyrows()
             Dim lijst As IList = CType(BindingContext(DataSource, DataMember), System.Windows.Forms.CurrencyManager).List
             For i As Integer = lijst.Count - 1 To 0 Step -1

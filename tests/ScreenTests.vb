@@ -401,12 +401,13 @@ Public Class ScreenTests
         Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@", "@I5@", "@I6@"}, Marked())
     End Sub
 
-    ' Afsluiten asks whether to stop the program; after "No" the menu stays open.
+    ' Afsluiten, the button or the Bestand menu's, asks whether to stop the program; after "No"
+    ' the menu stays open.
     <Fact>
     Public Sub MenuAfsluitenNoKeepsTheMenuOpen()
         StartProgram()
         cDeclares.sizenow = New Drawing.Size(800, 580)
-        Dim menu As New screen_menu, result As DialogResult = DialogResult.Abort
+        Dim menu As New screen_menu, result As DialogResult = DialogResult.Abort, open As Boolean
         WithAnswers(Sub() dodialog(menu), Function(f)
             If f IsNot menu Then
                 If Not Answer(f, False) Then f.Close()
@@ -415,12 +416,15 @@ Public Class ScreenTests
             Later(f, Sub()
                 Activate(f)
                 menu.Button2.PerformClick()
+                menu.MnuExit.PerformClick()
+                open = menu.Visible
                 result = menu.DialogResult
                 menu.Close()
             End Sub)
             Return True
         End Function)
         menu.Dispose()
+        Assert.True(open)
         Assert.Equal(DialogResult.None, result)
     End Sub
 
@@ -494,22 +498,25 @@ Public Class ScreenTests
         Assert.Equal({"@F2@", "@F1@"}, families)
     End Sub
 
-    ' OK in screen_opts_conv with no option checked keeps the question open; the option then
-    ' checked is handed back.
+    ' OK in screen_opts_conv, or its close box, with no option checked keeps the question open;
+    ' the option then checked is handed back.
     <Fact>
     Public Sub OptionDialogWaitsForAnOption()
         StartProgram()
-        Dim answer As Integer = 0
+        Dim answer As Integer = 0, open As Boolean
         WithAnswers(Sub() getconvprocopt(answer, "Welke?", "een", "twee"), Function(f)
             Dim o = TryCast(f, screen_opts_conv)
             If o Is Nothing Then Return False
             Later(f, Sub()
                 o.Button2.PerformClick()
+                o.Close()
+                open = o.Visible
                 o.option2.Checked = True
                 o.Button2.PerformClick()
             End Sub)
             Return True
         End Function)
+        Assert.True(open)
         Assert.Equal(2, answer)
     End Sub
 
@@ -550,5 +557,30 @@ Public Class ScreenTests
         Assert.True(ok)
         Assert.Equal(0, asked)
         Assert.Equal({"mulder"}, merged.recs.Where(Function(r) r.tag = gedtags.TOCCU).Select(Function(r) r.data))
+    End Sub
+
+    ' A new-row line entered and left empty, also after typing and Escape, adds no row to the
+    ' choices file that "Gegevens gebruiken" saves.
+    <Fact>
+    Public Sub EmptyGridRowsAreNotSaved()
+        Dim gxl = ChoicesFile("scr_empty.GXL")
+        Try
+            Module1.keuzes = New updatekeuzes
+            Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
+            OnScreen(Module1.keuzes, Sub()
+                grid.Focus()
+                For i = 1 To 2
+                    grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("tag")
+                    grid.BeginEdit(True)
+                    grid.EditingControl.Text = "XY"
+                    grid.CancelEdit()
+                Next
+            End Sub, Module1.keuzes.Button1)
+        Finally
+            cDeclares.filenamekeuzes = ""
+        End Try
+        Dim ds As New dataset2
+        ds.ReadXml(gxl)
+        Assert.Equal(2, ds.handmatige_keuzes.Rows.Count)
     End Sub
 End Class
