@@ -36,7 +36,7 @@ Public Class FlowTests
     ''' Saves through screen_gedcom_out in the general dialect. OK is pressed from the message queue,
     ''' so the questions the writing asks are answered too.
     ''' </summary>
-    Private Shared Function SaveGeneral(f As Form) As Boolean
+    Friend Shared Function SaveGeneral(f As Form) As Boolean
         Dim g = TryCast(f, screen_gedcom_out)
         If g Is Nothing Then Return False
         g.radio_general.Checked = True

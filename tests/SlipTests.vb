@@ -119,11 +119,7 @@ Public Class SlipTests
         If o IsNot Nothing AndAlso o.Problem.Text.Contains("dubbelen") Then o.option4.Checked = True
         ' The ids of the saved file: sequential numbers.
         If o IsNot Nothing AndAlso o.Problem.Text.Contains("identificaties") Then o.option3.Checked = True
-        Dim g = TryCast(f, screen_gedcom_out)
-        If g Is Nothing Then Return False
-        g.radio_general.Checked = True
-        g.BeginInvoke(New MethodInvoker(AddressOf g.Button2.PerformClick))
-        Return True
+        Return FlowTests.SaveGeneral(f)
     End Function
 
     ' Option 1 with "Elimineren", merge mode 4: two duplicate families that hold the same child are
