@@ -256,10 +256,11 @@ Class writegedcomout
                                     ' FAMC/FAMS lines whose family number does not decode above 0,
                                     ' or whose family famsrecs drops (filter level 6, neither spouse
                                     ' left), are not written. The others get the output id. The mark
-                                    ' famsrecs sets on the family is left to the family pass.
+                                    ' famsrecs sets on the family is left to the family pass. Without
+                                    ' the filter famsrecs keeps every family and is not asked.
                                     Dim famnum As Integer = gsets.dc(sourceset).decodefamsnum(oldrecs(onerec).data, False)
                                     Dim famwritten As Boolean = famnum > 0
-                                    If famwritten Then
+                                    If famwritten And menuopt_procopt_privfilter Then
                                         Dim famfiltered As Boolean = gsets.dc(sourceset).fams(famnum).filtered
                                         famwritten = gsets.dc(sourceset).famsrecs(famnum, False, dialect_out, menuopt_procopt_privfilter) IsNot Nothing
                                         gsets.dc(sourceset).fams(famnum).filtered = famfiltered

@@ -144,14 +144,18 @@ Namespace Global.C1.Win.C1FlexGrid
         End Sub
 
         Private Sub droponcommit(ByVal sender As Object, ByVal e As System.Data.DataRowChangeEventArgs)
-            If e.Action = System.Data.DataRowAction.Commit AndAlso e.Row.RowState = System.Data.DataRowState.Unchanged AndAlso Array.TrueForAll(e.Row.ItemArray, Function(v) Convert.ToString(v) = "") Then e.Row.Table.Rows.Remove(e.Row)
+            If e.Action = System.Data.DataRowAction.Commit AndAlso e.Row.RowState = System.Data.DataRowState.Unchanged AndAlso isempty(e.Row) Then e.Row.Table.Rows.Remove(e.Row)
         End Sub
+
+        Private Shared Function isempty(ByVal row As System.Data.DataRow) As Boolean
+            Return Array.TrueForAll(row.ItemArray, Function(v) Convert.ToString(v) = "")
+        End Function
 
         Private Sub dropemptyrows()
             Dim lijst As IList = CType(BindingContext(DataSource, DataMember), System.Windows.Forms.CurrencyManager).List
             For i As Integer = lijst.Count - 1 To 0 Step -1
                 Dim drv As System.Data.DataRowView = lijst(i)
-                If Array.TrueForAll(drv.Row.ItemArray, Function(v) Convert.ToString(v) = "") Then
+                If isempty(drv.Row) Then
                     If drv.IsNew Then drv.CancelEdit() Else drv.Row.Table.Rows.Remove(drv.Row)
                 End If
             Next
