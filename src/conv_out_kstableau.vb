@@ -1021,7 +1021,7 @@ Module conv_out_kstableau
         birtnotes(numbirtnotes).level = 2
         birtnotes(numbirtnotes).tag = gedtags.TNOTE
 
-        birtnotes(numbirtnotes).data = ("(" & upfirst(gedouttext(7)) & ") " & recsin(i).data)
+        birtnotes(numbirtnotes).data = ("(" & upfirst(gedouttext(97)) & ") " & recsin(i).data)
 
         ' The first note gets a label. Further EVENT_NOTE lines below level 1 become level-3
         ' NOTE_TEXT continuations, and NOTE_TEXT lines are copied as they are.

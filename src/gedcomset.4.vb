@@ -209,7 +209,7 @@ Partial Public Structure gedcomset
                     fams(tmprels) = gsets.dc(dssn).fams(z)
                     fams(tmprels).recs = tmpr
                     With fams(tmprels)
-                        .recs(1).data = "@f" & dssn.ToString & "*" & Mid(.recs(1).data, 2)
+                        .recs(1).data = "@f" & dssn.ToString & "*" & Mid(.id, 2)
                         .id = .recs(1).data
                         .origid = .id
                         For y = 2 To .numrecords

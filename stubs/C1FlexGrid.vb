@@ -147,6 +147,15 @@ Namespace Global.C1.Win.C1FlexGrid
             If e.Action = System.Data.DataRowAction.Commit AndAlso e.Row.RowState = System.Data.DataRowState.Unchanged AndAlso isempty(e.Row) Then e.Row.Table.Rows.Remove(e.Row)
         End Sub
 
+        ''' <summary>
+        ''' Under Mono the DataGridView also adds rows to the table when a change of the table by the
+        ''' program (a reload, the commit of a save) moves it onto the new-row line; a row is added
+        ''' only while the user works in the grid.
+        ''' </summary>
+        Protected Overrides Sub OnUserAddedRow(ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
+            If ContainsFocus Then MyBase.OnUserAddedRow(e)
+        End Sub
+
         Private Shared Function isempty(ByVal row As System.Data.DataRow) As Boolean
             Return Array.TrueForAll(row.ItemArray, Function(v) Convert.ToString(v) = "")
         End Function

@@ -90,6 +90,23 @@ Public Class CompareRuleTests
         End Try
     End Sub
 
+    ' A numeric date read before any with a day above 12 is read day first, as it is once such a
+    ' date has been seen: formatdate runs first in a new application domain.
+    <Fact>
+    Public Sub FirstNumericDateIsReadDayFirst()
+        Dim domain = AppDomain.CreateDomain("fresh", Nothing, AppDomain.CurrentDomain.SetupInformation)
+        Try
+            domain.DoCallBack(AddressOf FormatFirstDate)
+            Assert.Equal("02 Apr 1880", domain.GetData("date"))
+        Finally
+            AppDomain.Unload(domain)
+        End Try
+    End Sub
+
+    Private Shared Sub FormatFirstDate()
+        AppDomain.CurrentDomain.SetData("date", subs_misc.formatdate("02-04-1880"))
+    End Sub
+
     ' Repairing a family with two husbands and one wife (option 5): once the two are no duplicates,
     ' the question which partner stays counts the husbands.
     <Fact>

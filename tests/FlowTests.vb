@@ -280,13 +280,21 @@ Public Class FlowTests
     End Sub
 
     ' Option 4: the second file is merged into the first in merge mode 4 (no questions); set 1 then
-    ' holds the persons of both, the three Jan Jansens and the two Maries merged.
+    ' holds the persons of both, the three Jan Jansens and the two Maries merged. An earlier write
+    ' that numbered the ids does not rename the copied families, so no link points to a missing one.
     <Fact>
     Public Sub Option4MergesSecondFileIntoFirst()
         StartProgram()
         Module1.menu1.activeoption = 0
         ReadFile("flow_a.ged")
-        RunOption(4, "flow_a.ged", "flow_b.ged", Merging(4, New List(Of String)))
+        cDeclares.idtorin = 3
+        Dim merge = Merging(4, New List(Of String)), missing = False
+        RunOption(4, "flow_a.ged", "flow_b.ged", Function(f As Form)
+                                                     Dim o = TryCast(f, screen_opts_conv)
+                                                     If o IsNot Nothing AndAlso o.Problem.Text.Contains("niet bestaat") Then missing = True
+                                                     Return merge(f)
+                                                 End Function)
+        Assert.False(missing)
         Dim s = Module1.gsets.dc(1)
         Dim names = s.pers.Skip(1).Take(s.numpersons).Select(Function(p) p.name).ToArray()
         Assert.Equal(5, names.Length)

@@ -179,6 +179,12 @@ Public Class OutputTests
         Assert.Equal({"3 CONT de bruiloft was in Hotel De Wijnberg."}, After(Rec(lines, "@F1@"), "2 NOTE Getrouwd na een lange verloving;", 1))
     End Sub
 
+    ' KSTableau labels the note of a baptism (CHR) as the baptism's, as Melvilin does.
+    <Fact>
+    Public Sub KSTableauLabelsABaptismNoteAsOne()
+        Assert.Contains("2 NOTE (Doop) Gedoopt in de kerk.", Rec(WriteOut("Radio_KSTableau", "out_write.ged"), "@I3@"))
+    End Sub
+
     <Fact>
     Public Sub WitnessEventsCarryTheTypeTag()
         Dim lines = WriteOut("radio_general", "out_asso.ged")

@@ -559,28 +559,46 @@ Public Class ScreenTests
         Assert.Equal({"mulder"}, merged.recs.Where(Function(r) r.tag = gedtags.TOCCU).Select(Function(r) r.data))
     End Sub
 
-    ' A new-row line entered and left empty, also after typing and Escape, adds no row to the
-    ' choices file that "Gegevens gebruiken" saves.
-    <Fact>
-    Public Sub EmptyGridRowsAreNotSaved()
-        Dim gxl = ChoicesFile("scr_empty.GXL")
+    ''' <summary>
+    ''' Opens updatekeuzes on a copy of scr_keuzes.GXL, runs work on its grid, saves with "Gegevens
+    ''' gebruiken" and returns the number of rows saved.
+    ''' </summary>
+    Private Shared Function SavedRows(name As String, work As Action(Of DataGridView)) As Integer
+        Dim gxl = ChoicesFile(name)
         Try
             Module1.keuzes = New updatekeuzes
             Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
-            OnScreen(Module1.keuzes, Sub()
-                grid.Focus()
-                For i = 1 To 2
-                    grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("tag")
-                    grid.BeginEdit(True)
-                    grid.EditingControl.Text = "XY"
-                    grid.CancelEdit()
-                Next
-            End Sub, Module1.keuzes.Button1)
+            OnScreen(Module1.keuzes, Sub() work(grid), Module1.keuzes.Button1)
         Finally
             cDeclares.filenamekeuzes = ""
         End Try
         Dim ds As New dataset2
         ds.ReadXml(gxl)
-        Assert.Equal(2, ds.handmatige_keuzes.Rows.Count)
+        Return ds.handmatige_keuzes.Rows.Count
+    End Function
+
+    ' A new-row line entered and left empty, also after typing and Escape, adds no row to the
+    ' choices file that "Gegevens gebruiken" saves.
+    <Fact>
+    Public Sub EmptyGridRowsAreNotSaved()
+        Assert.Equal(2, SavedRows("scr_empty.GXL", Sub(grid)
+            grid.Focus()
+            For i = 1 To 2
+                grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("tag")
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "XY"
+                grid.CancelEdit()
+            Next
+        End Sub))
+    End Sub
+
+    ' The grid reloaded as its window is activated again and saved without a click in it saves
+    ' only the rows of the file.
+    <Fact>
+    Public Sub ReloadedGridSavesOnlyItsRows()
+        Assert.Equal(2, SavedRows("scr_reload.GXL", Sub(grid)
+            Activate(Module1.keuzes)
+            Module1.keuzes.Button1.Focus()
+        End Sub))
     End Sub
 End Class
