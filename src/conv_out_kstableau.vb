@@ -191,12 +191,10 @@ Module conv_out_kstableau
                         proc_chrdate(i, j, recsin, recsout)
                     Case "INDI CHR NOTE", "INDI BAPM NOTE"
                         proc_chrnote(i, j, recsin, recsout)
-                    ' Cremation date and note text are appended to the last output record (j - 1)
-                    ' with no separator, and j does not advance.
                     Case "INDI CREM DATE"
-                        recsout(j - 1).data &= recsin(i).data
+                        proc_cremdate(i, j, recsin, recsout)
                     Case "INDI CREM NOTE"
-                        recsout(j - 1).data &= recsin(i).data
+                        proc_cremnote(i, j, recsin, recsout)
                     Case "INDI DEAT"
                         deatfound = True
                         recnochange(i, j, recsin, recsout)
@@ -1139,7 +1137,7 @@ Module conv_out_kstableau
 
         Do While i < recsin.GetUpperBound(0)
             i += 1
-            If recsin(i).tag = gedtags.TNOTE Then
+            If recsin(i).tag = gedtags.TNOTE And recsin(i).level > 1 Then
                 numdeatnotes += 1
                 deatnotes(numdeatnotes).level = 3
                 deatnotes(numdeatnotes).data = (recsin(i).data)
@@ -1387,8 +1385,12 @@ Module conv_out_kstableau
         famn = dsn
 
 
-        famno = CInt(Val(Right(recsin(i).data, recsin(i).data.LastIndexOf(" ") + 1)))
-        If Not gsets.dc(famn).fams(famno).husbid = indiid Then
+        famno = i
+        Do Until recsin(famno).tag = gedtags.TFAMS
+            famno -= 1
+        Loop
+        famno = gsets.dc(famn).decodefamsnum(recsin(famno).data)
+        If Not gsets.dc(famn).fams(famno).husbid = "@" & indiid & "@" Then
             pid = gsets.dc(famn).fams(famno).husbid
             namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(pid, False))).name)
         Else

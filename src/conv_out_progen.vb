@@ -1942,9 +1942,9 @@ Module conv_out_progen
         j = j + 1
     End Sub
     ''' <summary>
-    ''' Looks up the family by the number at the end of data and compares its husband id with indiid
-    ''' from the last INDI record. The written record is a level-1 NOTE wrapping the FAMS NOTE data
-    ''' in parentheses.
+    ''' Looks up the family of the FAMS line above the note and compares its husband id with indiid
+    ''' from the last INDI record. The written record is a level-1 NOTE naming the partner in
+    ''' parentheses before the FAMS NOTE data.
     ''' </summary>
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, _
              ByRef recsin() As commonconstandstrucs.gedcomrec, _
@@ -1953,9 +1953,12 @@ Module conv_out_progen
         Dim natoutput As String
         Dim idnum As String
         With gsets.dc(dsn)
-            ' Val yields 0 for a non-numeric tail, so the lookup then uses fams(0).
-            famrecnum = CInt(Val(Right(recsin(i).data, recsin(i).data.LastIndexOf(" ") + 1)))
-            If .fams(famrecnum).husbid <> indiid Then
+            famrecnum = i
+            Do Until recsin(famrecnum).tag = commonconstandstrucs.gedtags.TFAMS
+                famrecnum -= 1
+            Loop
+            famrecnum = .decodefamsnum(recsin(famrecnum).data)
+            If .fams(famrecnum).husbid <> "@" & indiid & "@" Then
                 idnum = .fams(famrecnum).husbid
                 natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
             Else
@@ -1966,7 +1969,7 @@ Module conv_out_progen
         End With
         recsout(j).level = 1
         recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
-        recsout(j).data = "(" & upfirst(varinlitteral(gedouttext(81), recsin(i).data)) & ") "
+        recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(56)), natoutput) & ") " & recsin(i).data
         j = j + 1
     End Sub
 End Module

@@ -1034,13 +1034,15 @@ Module conv_phpgedview
         Dim partnername As String
         Dim partnerid As String
         Dim k As Integer = dsn
-        ' This takes as many trailing characters as the last space's 0-based index plus one and
-        ' reads a leading number from them; for "x 12" that is Right(2), giving 12.
-        Dim fnum As Integer = Val(Microsoft.VisualBasic.Right(recsin(i).data, _
-        recsin(i).data.LastIndexOf(" ") + 1))
+        ' The family is the one of the FAMS line that the note stands under.
+        Dim fnum As Integer = i
+        Do Until recsin(fnum).tag = gedtags.TFAMS
+            fnum -= 1
+        Loop
+        fnum = gsets.dc(k).decodefamsnum(recsin(fnum).data)
         ' The partner is the husband unless the husband is the current individual in indiid; then
         ' it is the wife.
-        If gsets.dc(k).fams(fnum).husbid <> indiid Then
+        If gsets.dc(k).fams(fnum).husbid <> "@" & indiid & "@" Then
             partnerid = gsets.dc(k).fams(fnum).husbid
             partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(partnerid, False)).name)
         Else
@@ -1049,7 +1051,7 @@ Module conv_phpgedview
         End If
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
-        recsout(j).data = "(" & upfirst(varinlitteral(gedouttext(91), partnername)) & ") " & recsin(i).data
+        recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(91)), partnername) & ") " & recsin(i).data
         j = j + 1
     End Sub
 End Module

@@ -719,10 +719,14 @@ ontsn_einde:
         Dim partnername As String
 
         Dim idx As Integer = dsn
-        reclevin = Val(Right(recsin(i).data, recsin(i).data.LastIndexOf(" ") + 1))
+        reclevin = i
+        Do Until recsin(reclevin).tag = gedtags.TFAMS
+            reclevin -= 1
+        Loop
+        reclevin = gsets.dc(idx).decodefamsnum(recsin(reclevin).data)
         ' The partner is the husband unless the husband is the current individual, in which case
         ' it is the wife.
-        If gsets.dc(idx).fams(reclevin).husbid <> indiid Then
+        If gsets.dc(idx).fams(reclevin).husbid <> "@" & indiid & "@" Then
             partnerid = gsets.dc(idx).fams(reclevin).husbid
             partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(partnerid, False)).name)
         Else
@@ -731,7 +735,7 @@ ontsn_einde:
         End If
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
-        recsout(j).data = " (" & upfirst(varinlitteral(gedouttext(56), partnername)) & ")) " & recsin(i).data
+        recsout(j).data = " (" & varinlitteral(upfirst(gedouttext(56)), partnername) & ") " & recsin(i).data
         j += 1
     End Sub
 

@@ -609,13 +609,16 @@ Module conv_uit_oedipus
 
 
 
-        ' Val gives 0 when the extracted text does not start with digits, which selects fams(0).
-        Dim indinum As Integer = CInt(Val(Microsoft.VisualBasic.Right(recsin(i).data, recsin(i).data.LastIndexOf(" ") + 1)))
+        Dim indinum As Integer = i
+        Do Until recsin(indinum).tag = gedtags.TFAMS
+            indinum -= 1
+        Loop
         Dim partnerid, partnername As String
         With gsets.dc(dsn)
+            indinum = .decodefamsnum(recsin(indinum).data)
             ' The partner is whichever spouse is not the current individual, using indiid from the
             ' last INDI record. If the husband id equals indiid, the wife is named.
-            If .fams(indinum).husbid <> indiid Then
+            If .fams(indinum).husbid <> "@" & indiid & "@" Then
                 partnerid = .fams(indinum).husbid
                 partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
 

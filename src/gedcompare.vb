@@ -735,8 +735,8 @@ Friend Module cDeclares
     Public numsignsource_hzd As Integer = 1
     Public origprocopt_hzd As Integer = 2
     Public patrprocopt_hzd As Integer = 1
-    Public prevdagdeel As Integer = 3
-    Public prevjaardeel As Integer = 1
+    Public prevdagdeel As Integer = 1
+    Public prevjaardeel As Integer = 3
     Public prevmaanddeel As Integer = 2
     Public procopt_commonsource As Integer = 1
     Public procopt_completefams As Integer = 1

@@ -305,10 +305,9 @@ Partial Module subs_misc
                     If formatdate = "0:00:00" Then formatdate = ""
                     Exit Function
                 End If
-            ElseIf monthnum > 31 Then
+            ElseIf yearnum > 31 Then
                 monthnum1 = 3
                 baseyear = yearnum
-                Exit Function
             End If
             If baseyear <> -99 Then
                 If daynum > 12 And monthnum1 <> 1 Then
@@ -340,7 +339,7 @@ Partial Module subs_misc
                         If formatdate = "0:00:00" Then formatdate = ""
                         Exit Function
                     End If
-                ElseIf yearnum > 12 Then
+                ElseIf yearnum > 12 And monthnum1 <> 3 Then
                     yearnum1 = 3
                     baseday = yearnum
                 End If
@@ -487,12 +486,16 @@ Partial Module subs_misc
             ElseIf monthnum1 > 0 And daynum1 = 0 And yearnum1 = 0 Then
                 If prevdagdeel <> monthnum1 Then
                     yearnum1 = prevdagdeel
+                Else
+                    yearnum1 = prevjaardeel
                 End If
                 If yearnum1 = 1 Then baseday = daynum
                 If yearnum1 = 2 Then baseday = monthnum
                 If yearnum1 = 3 Then baseday = yearnum
                 If prevmaanddeel <> monthnum1 Then
                     daynum1 = prevmaanddeel
+                Else
+                    daynum1 = prevjaardeel
                 End If
                 If daynum1 = 1 Then basemonth = daynum
                 If daynum1 = 2 Then basemonth = monthnum

@@ -90,21 +90,23 @@ Public Class CompareRuleTests
         End Try
     End Sub
 
-    ' A numeric date read before any with a day above 12 is read day first, as it is once such a
-    ' date has been seen: formatdate runs first in a new application domain.
+    ' A numeric date that decides only its year takes the day's place from the last full date, and
+    ' the year's old place when the year now stands there: day first from the start, then year
+    ' first. formatdate runs in a new application domain, so no earlier test sets those places.
     <Fact>
-    Public Sub FirstNumericDateIsReadDayFirst()
+    Public Sub NumericDatesAreReadDayOrYearFirst()
         Dim domain = AppDomain.CreateDomain("fresh", Nothing, AppDomain.CurrentDomain.SetupInformation)
         Try
-            domain.DoCallBack(AddressOf FormatFirstDate)
-            Assert.Equal("02 Apr 1880", domain.GetData("date"))
+            domain.DoCallBack(AddressOf FormatDates)
+            Assert.Equal("02 Apr 1880|02 Apr 1880|12 Mar 1880", domain.GetData("dates"))
         Finally
             AppDomain.Unload(domain)
         End Try
     End Sub
 
-    Private Shared Sub FormatFirstDate()
-        AppDomain.CurrentDomain.SetData("date", subs_misc.formatdate("02-04-1880"))
+    Private Shared Sub FormatDates()
+        Dim dates = {"02-04-1880", "1880-04-02", "1880 MAR 12"}.Select(Function(d) subs_misc.formatdate(d))
+        AppDomain.CurrentDomain.SetData("dates", String.Join("|", dates))
     End Sub
 
     ' Repairing a family with two husbands and one wife (option 5): once the two are no duplicates,

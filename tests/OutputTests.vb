@@ -179,10 +179,22 @@ Public Class OutputTests
         Assert.Equal({"3 CONT de bruiloft was in Hotel De Wijnberg."}, After(Rec(lines, "@F1@"), "2 NOTE Getrouwd na een lange verloving;", 1))
     End Sub
 
-    ' KSTableau labels the note of a baptism (CHR) as the baptism's, as Melvilin does.
+    ' KSTableau labels the note of a baptism (CHR) and of a cremation as theirs, as Melvilin does,
+    ' and writes the cremation's date on a line of its own.
     <Fact>
-    Public Sub KSTableauLabelsABaptismNoteAsOne()
-        Assert.Contains("2 NOTE (Doop) Gedoopt in de kerk.", Rec(WriteOut("Radio_KSTableau", "out_write.ged"), "@I3@"))
+    Public Sub KSTableauLabelsBaptismAndCremationNotes()
+        Dim willem = Rec(WriteOut("Radio_KSTableau", "out_write.ged"), "@I3@")
+        Assert.Contains("2 NOTE (Doop) Gedoopt in de kerk.", willem)
+        Assert.Contains("2 NOTE (Crematie) Gecremeerd op Westerveld.", willem)
+        Assert.Equal({"2 DATE 08 Mar 1960", "2 PLAC Driehuis"}, After(willem, "1 CREM", 2))
+    End Sub
+
+    ' A note under a person's FAMS link is labelled with the other partner of that family.
+    <Fact>
+    Public Sub FamilyLinkNoteNamesThePartner()
+        For Each radio In {"Radio_KSTableau", "radio_progen", "radio_SDL", "Radio_phpgedview", "Radio_oedipus"}
+            Assert.Contains(Rec(WriteOut(radio, "out_write.ged"), "@I1@"), Function(l) l.StartsWith("1 NOTE") And l.Contains("(Relatie met Johanna Visser") And l.EndsWith(") Eerste huwelijk van Hendrik."))
+        Next
     End Sub
 
     <Fact>
