@@ -149,11 +149,26 @@ Namespace Global.C1.Win.C1FlexGrid
 
         ''' <summary>
         ''' Under Mono the DataGridView also adds rows to the table when a change of the table by the
-        ''' program (a reload, the commit of a save) moves it onto the new-row line; a row is added
-        ''' only while the user works in the grid.
+        ''' program (a reload, the commit of a save) moves it onto the new-row line, and a row that it
+        ''' adds itself stays its new row, so that no next row can be typed. A row is added here to
+        ''' the table, only while the user works in the grid, and the user types in it.
         ''' </summary>
         Protected Overrides Sub OnUserAddedRow(ByVal e As System.Windows.Forms.DataGridViewRowEventArgs)
-            If ContainsFocus Then MyBase.OnUserAddedRow(e)
+            If ContainsFocus Then
+                Dim col As Integer = CurrentCellAddress.X
+                Dim table As System.Data.DataTable = CType(DataSource, System.Data.DataSet).Tables(DataMember)
+                table.Rows.Add(table.NewRow())
+                CurrentCell = MyBase.Rows(NewRowIndex - 1).Cells(col)
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' Under Mono, Escape in a cell moves the focus out of the grid and a click does not bring it
+        ''' back; the click does so here.
+        ''' </summary>
+        Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Forms.MouseEventArgs)
+            If Not ContainsFocus Then Focus()
+            MyBase.OnMouseDown(e)
         End Sub
 
         Private Shared Function isempty(ByVal row As System.Data.DataRow) As Boolean

@@ -601,4 +601,26 @@ Public Class ScreenTests
             Module1.keuzes.Button1.Focus()
         End Sub))
     End Sub
+
+    ' Rows typed in turn into the new-row line are each saved, also after an Escape in that line,
+    ' which under Mono takes the focus to the form's first button until the next click in the grid.
+    <Fact>
+    Public Sub RowsTypedInTurnAreEachSaved()
+        Assert.Equal(4, SavedRows("scr_rows.GXL", Sub(grid)
+            Dim click = Sub()
+                            Dim r = grid.GetCellDisplayRectangle(0, grid.NewRowIndex, False)
+                            GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, r.X + 2, r.Y + 2, 0)})
+                        End Sub
+            For Each tag In {"BIRT", "DEAT"}
+                click()
+                Edit(grid, grid.CurrentCell.RowIndex, "tag", tag)
+                Edit(grid, grid.CurrentCell.RowIndex, "value1", "x")
+                click()
+                grid.BeginEdit(True)
+                grid.EditingControl.Text = "XY"
+                grid.CancelEdit()
+                Module1.keuzes.Button1.Focus()
+            Next
+        End Sub))
+    End Sub
 End Class
