@@ -122,9 +122,9 @@ Namespace Global.C1.Win.C1FlexGrid
 
         ''' <summary>
         ''' When the user leaves the grid (for example for a button that saves the table), the edit of
-        ''' the current row is ended, so the typed values are in the table. Under Mono the
-        ''' DataGridView adds a row to the table whenever its new-row line becomes the current row,
-        ''' also when nothing is typed in it; such empty rows are dropped here.
+        ''' the current row is ended, so the typed values are in the table. OnUserAddedRow adds a row
+        ''' to the table whenever the user enters the new-row line, also when nothing is typed in it;
+        ''' such empty rows are dropped here.
         ''' </summary>
         Protected Overrides Sub OnLeave(ByVal e As System.EventArgs)
             EndEdit()
@@ -179,9 +179,7 @@ Namespace Global.C1.Win.C1FlexGrid
             Dim lijst As IList = CType(BindingContext(DataSource, DataMember), System.Windows.Forms.CurrencyManager).List
             For i As Integer = lijst.Count - 1 To 0 Step -1
                 Dim drv As System.Data.DataRowView = lijst(i)
-                If isempty(drv.Row) Then
-                    If drv.IsNew Then drv.CancelEdit() Else drv.Row.Table.Rows.Remove(drv.Row)
-                End If
+                If isempty(drv.Row) Then drv.Row.Table.Rows.Remove(drv.Row)
             Next
         End Sub
     End Class
