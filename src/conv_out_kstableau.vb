@@ -1390,19 +1390,22 @@ Module conv_out_kstableau
             famno -= 1
         Loop
         famno = gsets.dc(famn).decodefamsnum(recsin(famno).data)
+        ' A family without another partner gives an empty id, and the note is written without a name.
         If Not gsets.dc(famn).fams(famno).husbid = "@" & indiid & "@" Then
             pid = gsets.dc(famn).fams(famno).husbid
-            namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(pid, False))).name)
+            If pid <> "" Then namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(pid, False))).name)
         Else
             did = gsets.dc(famn).fams(famno).wifeid
-            namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(did, False))).name)
+            If did <> "" Then namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(did, False))).name)
         End If
 
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
-        recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(56)), namex) & ") " & recsin(i).data
+        recsout(j).data = If(namex = "", "", "(" & varinlitteral(upfirst(gedouttext(56)), namex) & ") ") & recsin(i).data
 
         j += 1
+        ' The note's continuation lines follow it one level below it.
+        copycontinuations(i, j, recsin, recsout)
 
     End Sub
 

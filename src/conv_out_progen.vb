@@ -1958,18 +1958,21 @@ Module conv_out_progen
                 famrecnum -= 1
             Loop
             famrecnum = .decodefamsnum(recsin(famrecnum).data)
+            ' A family without another partner gives an empty id, and the note is written without a name.
             If .fams(famrecnum).husbid <> "@" & indiid & "@" Then
                 idnum = .fams(famrecnum).husbid
-                natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
+                If idnum <> "" Then natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
             Else
                 idnum = .fams(famrecnum).wifeid
-                natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
+                If idnum <> "" Then natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
             End If
 
         End With
         recsout(j).level = 1
         recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
-        recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(56)), natoutput) & ") " & recsin(i).data
+        recsout(j).data = If(natoutput = "", "", "(" & varinlitteral(upfirst(gedouttext(56)), natoutput) & ") ") & recsin(i).data
         j = j + 1
+        ' The note's continuation lines follow it one level below it.
+        copycontinuations(i, j, recsin, recsout)
     End Sub
 End Module

@@ -1041,17 +1041,19 @@ Module conv_phpgedview
         Loop
         fnum = gsets.dc(k).decodefamsnum(recsin(fnum).data)
         ' The partner is the husband unless the husband is the current individual in indiid; then
-        ' it is the wife.
+        ' it is the wife. A family without another partner gives an empty id, and no name.
         If gsets.dc(k).fams(fnum).husbid <> "@" & indiid & "@" Then
             partnerid = gsets.dc(k).fams(fnum).husbid
-            partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(partnerid, False)).name)
+            If partnerid <> "" Then partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(partnerid, False)).name)
         Else
             Dim tmpstr As String = gsets.dc(k).fams(fnum).wifeid
-            partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(tmpstr, False)).name)
+            If tmpstr <> "" Then partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(tmpstr, False)).name)
         End If
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
-        recsout(j).data = "(" & varinlitteral(upfirst(gedouttext(91)), partnername) & ") " & recsin(i).data
+        recsout(j).data = If(partnername = "", "", "(" & varinlitteral(upfirst(gedouttext(91)), partnername) & ") ") & recsin(i).data
         j = j + 1
+        ' The note's continuation lines follow it one level below it.
+        copycontinuations(i, j, recsin, recsout)
     End Sub
 End Module

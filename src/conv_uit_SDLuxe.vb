@@ -725,17 +725,22 @@ ontsn_einde:
         Loop
         reclevin = gsets.dc(idx).decodefamsnum(recsin(reclevin).data)
         ' The partner is the husband unless the husband is the current individual, in which case
-        ' it is the wife.
+        ' it is the wife. A family without another partner gives an empty id, and no name.
         If gsets.dc(idx).fams(reclevin).husbid <> "@" & indiid & "@" Then
             partnerid = gsets.dc(idx).fams(reclevin).husbid
-            partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(partnerid, False)).name)
+            If partnerid <> "" Then partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(partnerid, False)).name)
         Else
             Dim wifeid As String = gsets.dc(idx).fams(reclevin).wifeid
-            partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(wifeid, False)).name)
+            If wifeid <> "" Then partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(wifeid, False)).name)
         End If
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
-        recsout(j).data = " (" & varinlitteral(upfirst(gedouttext(56)), partnername) & ") " & recsin(i).data
+        recsout(j).data = If(partnername = "", " ", " (" & varinlitteral(upfirst(gedouttext(56)), partnername) & ") ") & recsin(i).data
+        ' SDLuxe files cannot contain CONTs: the note's continuation lines join it, as in proc_note.
+        Do While i < recsin.GetUpperBound(0) AndAlso (recsin(i + 1).tag = gedtags.TCONT Or recsin(i + 1).tag = gedtags.TCONC)
+            i += 1
+            recsout(j).data &= If(recsin(i).tag = gedtags.TCONC, "", " ") & recsin(i).data
+        Loop
         j += 1
     End Sub
 

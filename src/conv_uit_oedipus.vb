@@ -617,23 +617,26 @@ Module conv_uit_oedipus
         With gsets.dc(dsn)
             indinum = .decodefamsnum(recsin(indinum).data)
             ' The partner is whichever spouse is not the current individual, using indiid from the
-            ' last INDI record. If the husband id equals indiid, the wife is named.
+            ' last INDI record. If the husband id equals indiid, the wife is named. A family without
+            ' another partner gives an empty id, and no name.
             If .fams(indinum).husbid <> "@" & indiid & "@" Then
                 partnerid = .fams(indinum).husbid
-                partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
+                If partnerid <> "" Then partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
 
             Else
                 partnerid = .fams(indinum).wifeid
-                partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
+                If partnerid <> "" Then partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
 
             End If
 
 
             recsout(j).level = 1
             recsout(j).tag = 168
-            recsout(j).data = "(" + varinlitteral(upfirst(gedouttext(56)), partnername) + ":) " + recsin(i).data
+            recsout(j).data = If(partnername = "", "", "(" + varinlitteral(upfirst(gedouttext(56)), partnername) + ":) ") + recsin(i).data
 
             j += 1
+            ' The note's continuation lines follow it one level below it.
+            copycontinuations(i, j, recsin, recsout)
 
         End With
 

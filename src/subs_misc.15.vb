@@ -258,6 +258,18 @@ Partial Module subs_misc
         j += 1
     End Sub
     ''' <summary>
+    ''' Copies the CONT and CONC lines after record i at level 2, below a note written at level 1,
+    ''' and leaves i on the last line copied.
+    ''' </summary>
+    Sub copycontinuations(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As commonconstandstrucs.gedcomrec, ByRef recsout() As commonconstandstrucs.gedcomrec)
+        Do While i < recsin.GetUpperBound(0) AndAlso (recsin(i + 1).tag = commonconstandstrucs.gedtags.TCONT Or recsin(i + 1).tag = commonconstandstrucs.gedtags.TCONC)
+            i += 1
+            recsout(j) = recsin(i)
+            recsout(j).level = 2
+            j += 1
+        Loop
+    End Sub
+    ''' <summary>
     ''' Doubles every single quote in place, so "d'Arcy" becomes "d''Arcy" and "ab'" becomes "ab''".
     ''' A string without quotes comes back unchanged.
     ''' </summary>

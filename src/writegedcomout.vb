@@ -192,11 +192,12 @@ Class writegedcomout
                                     If oldrecs(minyear).tag = gedtags.TFAMS Then
                                         For minrec = minyear + 1 To oldrecs.GetUpperBound(0)
                                             If oldrecs(minrec).tag = gedtags.TFAMS Then
-                                                If gsets.dc(sourceset).decodefamsnum(oldrecs(minyear).data, False) > 0 And gsets.dc(sourceset).decodefamsnum(oldrecs(minrec).data, False) > 0 Then
+                                                If gsets.dc(sourceset).decodefamsnum(oldrecs(minyear).data, False) > 0 And gsets.dc(sourceset).decodefamsnum(oldrecs(minrec).data, False) > 0 And oldrecs(minyear + 1).level < 2 And (minrec = oldrecs.GetUpperBound(0) OrElse oldrecs(minrec + 1).level < 2) Then
                                                     ' An exchange sort on the family's calcminage puts
                                                     ' the larger value first, e.g. 50 before 30. FAMS
-                                                    ' whose number does not decode above 0 are never
-                                                    ' swapped.
+                                                    ' whose number does not decode above 0, and FAMS
+                                                    ' with lines below them (a note), are never
+                                                    ' swapped, so those lines stay under their own FAMS.
                                                     If gsets.dc(d).fams(gsets.dc(sourceset).decodefamsnum(oldrecs(minyear).data, False)).calcminage < gsets.dc(d).fams(gsets.dc(sourceset).decodefamsnum(oldrecs(minrec).data, False)).calcminage Then
                                                         Dim maxtempy As gedcomrec = oldrecs(minrec)
                                                         oldrecs(minrec) = oldrecs(minyear)

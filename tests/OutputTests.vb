@@ -189,12 +189,32 @@ Public Class OutputTests
         Assert.Equal({"2 DATE 08 Mar 1960", "2 PLAC Driehuis"}, After(willem, "1 CREM", 2))
     End Sub
 
-    ' A note under a person's FAMS link is labelled with the other partner of that family.
+    ' A note under a person's FAMS link is labelled with the other partner of that family, and its
+    ' continuation follows it one level below it (Stamboom de Luxe joins it to the note). A family
+    ' without another partner gives the note without a name.
     <Fact>
     Public Sub FamilyLinkNoteNamesThePartner()
         For Each radio In {"Radio_KSTableau", "radio_progen", "radio_SDL", "Radio_phpgedview", "Radio_oedipus"}
-            Assert.Contains(Rec(WriteOut(radio, "out_write.ged"), "@I1@"), Function(l) l.StartsWith("1 NOTE") And l.Contains("(Relatie met Johanna Visser") And l.EndsWith(") Eerste huwelijk van Hendrik."))
+            Dim lines = WriteOut(radio, "out_famsnote.ged")
+            Dim pieter = Rec(lines, "@I1@")
+            Dim note = Array.FindIndex(pieter, Function(l) l.StartsWith("1 NOTE") And l.Contains("(Relatie met Trijntje de Boer"))
+            If radio = "radio_SDL" Then
+                Assert.EndsWith(") Eerste huwelijk; Trijntje stierf jong.", pieter(note))
+            Else
+                Assert.EndsWith(") Eerste huwelijk;", pieter(note))
+                Assert.Equal("2 CONT Trijntje stierf jong.", pieter(note + 1))
+            End If
+            Assert.Contains(Rec(lines, "@I4@"), Function(l) l.StartsWith("1 NOTE") And l.Substring(6).Trim() = "Ongehuwd.")
         Next
+    End Sub
+
+    ' The FAMS lines are put in order of age, but one with a note below it keeps its place, so each
+    ' note stays under its own family.
+    <Fact>
+    Public Sub FamilyLinkNotesStayUnderTheirOwnFamily()
+        Dim pieter = Rec(WriteOut("radio_general", "out_famsnote.ged"), "@I1@")
+        Assert.Equal({"2 NOTE Tweede huwelijk."}, After(pieter, "1 FAMS @F2@", 1))
+        Assert.Equal({"2 NOTE Eerste huwelijk;", "3 CONT Trijntje stierf jong."}, After(pieter, "1 FAMS @F1@", 2))
     End Sub
 
     <Fact>
