@@ -1379,25 +1379,7 @@ Module conv_out_kstableau
     ''' is named, otherwise the wife.
     ''' </summary>
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
-        Dim famno As Integer
-        Dim namex, pid, did As String
-        Dim famn As Integer
-        famn = dsn
-
-
-        famno = i
-        Do Until recsin(famno).tag = gedtags.TFAMS
-            famno -= 1
-        Loop
-        famno = gsets.dc(famn).decodefamsnum(recsin(famno).data)
-        ' A family without another partner gives an empty id, and the note is written without a name.
-        If Not gsets.dc(famn).fams(famno).husbid = "@" & indiid & "@" Then
-            pid = gsets.dc(famn).fams(famno).husbid
-            If pid <> "" Then namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(pid, False))).name)
-        Else
-            did = gsets.dc(famn).fams(famno).wifeid
-            If did <> "" Then namex = unslash((gsets.dc(famn).pers(gsets.dc(famn).decodepersnum(did, False))).name)
-        End If
+        Dim namex As String = famspartnername(i, recsin, dsn, indiid)
 
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE

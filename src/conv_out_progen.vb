@@ -1949,25 +1949,7 @@ Module conv_out_progen
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, _
              ByRef recsin() As commonconstandstrucs.gedcomrec, _
              ByRef recsout() As commonconstandstrucs.gedcomrec)
-        Dim famrecnum As Integer
-        Dim natoutput As String
-        Dim idnum As String
-        With gsets.dc(dsn)
-            famrecnum = i
-            Do Until recsin(famrecnum).tag = commonconstandstrucs.gedtags.TFAMS
-                famrecnum -= 1
-            Loop
-            famrecnum = .decodefamsnum(recsin(famrecnum).data)
-            ' A family without another partner gives an empty id, and the note is written without a name.
-            If .fams(famrecnum).husbid <> "@" & indiid & "@" Then
-                idnum = .fams(famrecnum).husbid
-                If idnum <> "" Then natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
-            Else
-                idnum = .fams(famrecnum).wifeid
-                If idnum <> "" Then natoutput = unslash(.pers(.decodepersnum(idnum, False)).name)
-            End If
-
-        End With
+        Dim natoutput As String = famspartnername(i, recsin, dsn, indiid)
         recsout(j).level = 1
         recsout(j).tag = commonconstandstrucs.gedtags.TNOTE
         recsout(j).data = If(natoutput = "", "", "(" & varinlitteral(upfirst(gedouttext(56)), natoutput) & ") ") & recsin(i).data

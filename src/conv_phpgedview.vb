@@ -1031,24 +1031,7 @@ Module conv_phpgedview
     End Sub
 
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
-        Dim partnername As String
-        Dim partnerid As String
-        Dim k As Integer = dsn
-        ' The family is the one of the FAMS line that the note stands under.
-        Dim fnum As Integer = i
-        Do Until recsin(fnum).tag = gedtags.TFAMS
-            fnum -= 1
-        Loop
-        fnum = gsets.dc(k).decodefamsnum(recsin(fnum).data)
-        ' The partner is the husband unless the husband is the current individual in indiid; then
-        ' it is the wife. A family without another partner gives an empty id, and no name.
-        If gsets.dc(k).fams(fnum).husbid <> "@" & indiid & "@" Then
-            partnerid = gsets.dc(k).fams(fnum).husbid
-            If partnerid <> "" Then partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(partnerid, False)).name)
-        Else
-            Dim tmpstr As String = gsets.dc(k).fams(fnum).wifeid
-            If tmpstr <> "" Then partnername = unslash(gsets.dc(k).pers(gsets.dc(k).decodepersnum(tmpstr, False)).name)
-        End If
+        Dim partnername As String = famspartnername(i, recsin, dsn, indiid)
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
         recsout(j).data = If(partnername = "", "", "(" & varinlitteral(upfirst(gedouttext(91)), partnername) & ") ") & recsin(i).data

@@ -712,27 +712,7 @@ ontsn_einde:
     ''' the enclosing INDI, which the main loop sets when that record starts.
     ''' </summary>
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
-
-        Dim reclevin As Integer
-
-        Dim partnerid As String
-        Dim partnername As String
-
-        Dim idx As Integer = dsn
-        reclevin = i
-        Do Until recsin(reclevin).tag = gedtags.TFAMS
-            reclevin -= 1
-        Loop
-        reclevin = gsets.dc(idx).decodefamsnum(recsin(reclevin).data)
-        ' The partner is the husband unless the husband is the current individual, in which case
-        ' it is the wife. A family without another partner gives an empty id, and no name.
-        If gsets.dc(idx).fams(reclevin).husbid <> "@" & indiid & "@" Then
-            partnerid = gsets.dc(idx).fams(reclevin).husbid
-            If partnerid <> "" Then partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(partnerid, False)).name)
-        Else
-            Dim wifeid As String = gsets.dc(idx).fams(reclevin).wifeid
-            If wifeid <> "" Then partnername = unslash(gsets.dc(idx).pers(gsets.dc(idx).decodepersnum(wifeid, False)).name)
-        End If
+        Dim partnername As String = famspartnername(i, recsin, dsn, indiid)
         recsout(j).level = 1
         recsout(j).tag = gedtags.TNOTE
         recsout(j).data = If(partnername = "", " ", " (" & varinlitteral(upfirst(gedouttext(56)), partnername) & ") ") & recsin(i).data

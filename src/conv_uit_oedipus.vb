@@ -606,40 +606,13 @@ Module conv_uit_oedipus
     End Sub
 
     Private Sub proc_indifamsnote(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
-
-
-
-        Dim indinum As Integer = i
-        Do Until recsin(indinum).tag = gedtags.TFAMS
-            indinum -= 1
-        Loop
-        Dim partnerid, partnername As String
-        With gsets.dc(dsn)
-            indinum = .decodefamsnum(recsin(indinum).data)
-            ' The partner is whichever spouse is not the current individual, using indiid from the
-            ' last INDI record. If the husband id equals indiid, the wife is named. A family without
-            ' another partner gives an empty id, and no name.
-            If .fams(indinum).husbid <> "@" & indiid & "@" Then
-                partnerid = .fams(indinum).husbid
-                If partnerid <> "" Then partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
-
-            Else
-                partnerid = .fams(indinum).wifeid
-                If partnerid <> "" Then partnername = unslash(.pers(.decodepersnum(partnerid, False)).name)
-
-            End If
-
-
-            recsout(j).level = 1
-            recsout(j).tag = 168
-            recsout(j).data = If(partnername = "", "", "(" + varinlitteral(upfirst(gedouttext(56)), partnername) + ":) ") + recsin(i).data
-
-            j += 1
-            ' The note's continuation lines follow it one level below it.
-            copycontinuations(i, j, recsin, recsout)
-
-        End With
-
+        Dim partnername As String = famspartnername(i, recsin, dsn, indiid)
+        recsout(j).level = 1
+        recsout(j).tag = 168
+        recsout(j).data = If(partnername = "", "", "(" + varinlitteral(upfirst(gedouttext(56)), partnername) + ":) ") + recsin(i).data
+        j += 1
+        ' The note's continuation lines follow it one level below it.
+        copycontinuations(i, j, recsin, recsout)
     End Sub
 
     ''' <summary>

@@ -258,6 +258,22 @@ Partial Module subs_misc
         j += 1
     End Sub
     ''' <summary>
+    ''' Returns the name of the other partner in the family of the FAMS line above record i, for the
+    ''' person whose id (without the "@") is indiid, in data set dsn: the husband unless the husband
+    ''' is that person, then the wife. A family without another partner gives an empty name.
+    ''' </summary>
+    Function famspartnername(ByVal i As Integer, ByRef recsin() As commonconstandstrucs.gedcomrec, ByVal dsn As Integer, ByVal indiid As String) As String
+        Do Until recsin(i).tag = commonconstandstrucs.gedtags.TFAMS
+            i -= 1
+        Loop
+        With gsets.dc(dsn)
+            Dim famnum As Integer = .decodefamsnum(recsin(i).data)
+            Dim partnerid As String = If(.fams(famnum).husbid <> "@" & indiid & "@", .fams(famnum).husbid, .fams(famnum).wifeid)
+            If partnerid = "" Then Return ""
+            Return unslash(.pers(.decodepersnum(partnerid, False)).name)
+        End With
+    End Function
+    ''' <summary>
     ''' Copies the CONT and CONC lines after record i at level 2, below a note written at level 1,
     ''' and leaves i on the last line copied.
     ''' </summary>
