@@ -610,7 +610,7 @@ Partial Public Structure gedcomset
                     Case 152, 216 'detect parent (152=husband, 216=wife)
                         Dim parentcalcage As Integer
                         If decodepersnum(.recs(a).data, False) > 0 Then
-                            If Not pers(decodepersnum(.recs(a).data, False)).deatdate Is Nothing Then
+                            If pers(decodepersnum(.recs(a).data, False)).deatdate <> "" Then
 
                                 parentcalcage = Now.Year - calcdate(pers(decodepersnum(.recs(a).data, False)).deatdate).Year
                             Else

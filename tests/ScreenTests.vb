@@ -5,11 +5,11 @@ Imports System.Windows.Forms
 ''' living Lisa, the unrelated Kees Vos).
 ''' </summary>
 Public Class ScreenTests
-    Private Shared Sub ReadFamily()
+    Private Shared Sub ReadFamily(Optional file As String = "scr_family.ged")
         StartProgram()
         Module1.menu1.activeoption = 0
         cDeclares.sizenow = New Drawing.Size(800, 580)
-        ReadFile("scr_family.ged")
+        ReadFile(file)
     End Sub
 
     ''' <summary>
@@ -361,6 +361,20 @@ Public Class ScreenTests
         Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@", "@I7@"}, Marked())
     End Sub
 
+    ' With only the marriage criterion ticked, the families married less than 75 years ago are
+    ' hidden with their partners and children, also where a partner has no death record (F1 2001,
+    ' F3 1955); F2 (1920) is not.
+    <Fact>
+    Public Sub PrivacyFilterHidesRecentMarriagesWithALivingPartner()
+        ReadFamily("flt_marr.ged")
+        Dim p = New screen_filter
+        Module1.privacy = p
+        OnScreen(p, Sub()
+            p.procopt_filterborn.Checked = False : p.procopt_filterdead.Checked = False
+        End Sub, p.Button1)
+        Assert.Equal({"@I1@", "@I2@", "@I3@", "@I6@", "@I7@"}, Marked())
+    End Sub
+
     ' Verwijderen in the person list removes the chosen person once the user says yes; the persons
     ' after it are still found by their id.
     <Fact>
@@ -476,10 +490,7 @@ Public Class ScreenTests
     ' The date columns of both lists sort by date, also where the dates are written differently.
     <Fact>
     Public Sub ListsSortTheirDateColumnsByDate()
-        StartProgram()
-        Module1.menu1.activeoption = 0
-        cDeclares.sizenow = New Drawing.Size(800, 580)
-        ReadFile("scr_sort.ged")
+        ReadFamily("scr_sort.ged")
         Dim l = New screen_perslist, persons As String() = Nothing, families As String() = Nothing
         Module1.perslist = l
         OnScreen(l, Sub()
