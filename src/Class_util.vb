@@ -44,15 +44,15 @@ Public Class mysssl
     Public Sub restr(ByRef fnumdump)
 
 
-        issorted = LineInput(fnumdump)
-        members = LineInput(fnumdump)
+        Input(CInt(fnumdump), issorted)
+        Input(CInt(fnumdump), members)
         ' The arrays are sized exactly to the stored count, so the first later add grows them.
         ReDim keys(members - 1)
         ReDim values(members - 1)
         Dim index As Integer
         For index = 1 To members
-            keys(index - 1) = LineInput(fnumdump)
-            values(index - 1) = LineInput(fnumdump)
+            Input(CInt(fnumdump), keys(index - 1))
+            Input(CInt(fnumdump), values(index - 1))
 
         Next index
 
@@ -278,7 +278,7 @@ Public Class mysssl
         ' index advances only when the value differs, so after a removal the same position is
         ' tested again. Every entry with this key and value is dropped, while other values under
         ' the key stay.
-        Do While index <= members
+        Do While index < members
             'cycle down until either end of array, different key or same key and same value
             If keys(index) <> key Then
                 Exit Sub
@@ -348,14 +348,14 @@ Public Class mysisl
     Sub restr(ByRef fnumdump)
 
 
-        issorted = LineInput(fnumdump)
-        members = LineInput(fnumdump)
+        Input(CInt(fnumdump), issorted)
+        Input(CInt(fnumdump), members)
         ReDim keys(members - 1)
         ReDim values(members - 1)
         Dim index As Integer
         For index = 1 To members
-            keys(index - 1) = LineInput(fnumdump)
-            values(index - 1) = LineInput(fnumdump)
+            Input(CInt(fnumdump), keys(index - 1))
+            Input(CInt(fnumdump), values(index - 1))
 
         Next index
 
@@ -385,6 +385,7 @@ Public Class mysisl
 
     Public Sub add(ByRef key As String, ByRef value As Integer)
         members += 1
+        valuesorted = False
         Try
             keys(members - 1) = key
         Catch
