@@ -106,7 +106,7 @@ Public Class Screen_multopt
     End Sub
 
     Protected Overrides Sub OnClosing(ByVal e As CancelEventArgs)
-        If f4closing Then stopprog(False)
+        MyBase.OnClosing(e)
     End Sub
 
     Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
