@@ -32,7 +32,7 @@ Module con_out_gen
                     ' ASSO gives "INDI ASSO". Levels above 9 overflow the arrays.
                     If currentlevel = 0 Then level(0) = Mid([Enum].GetName(GetType(gedtags), recsin(i).tag), 2) : totallevel(0) = level(0) Else level(currentlevel) = Mid([Enum].GetName(GetType(gedtags), recsin(i).tag), 2) : totallevel(currentlevel) = totallevel(currentlevel - 1) & " " & level(currentlevel)
                     Select Case totallevel(currentlevel).ToUpper
-                        Case "INDI ASSO", "INDI _INQUBIRT", "INDI _INQURELA", "INDI _INQUCHIL", "INDI _INQUDEAT", "INDI _INQUVAR1", "INDI _INQUVAR2", "INDI _INQUVAR3", "INDI _INQUVAR1CAT", "INDI _INQUVAR2CAT", "INDI _INQUVAR3CAT", "INDI _HIDENOTE", "INDI _PRIVATE", "INDI _NOCHECK", "INDI _BOLD", "INDI _ITALIC", "INDI _UNDERLINE", "INDI _COLOR", "INDI _NOCOLOR", "INDI _REFERENCE", "FAM HUSB _QUAY", "FAM CHIL _QUAY", "FAM CHIL _QUAY"
+                        Case "INDI ASSO", "INDI _INQUBIRT", "INDI _INQURELA", "INDI _INQUCHIL", "INDI _INQUDEAT", "INDI _INQUVAR1", "INDI _INQUVAR2", "INDI _INQUVAR3", "INDI _INQUVAR1CAT", "INDI _INQUVAR2CAT", "INDI _INQUVAR3CAT", "INDI _HIDENOTE", "INDI _PRIVATE", "INDI _NOCHECK", "INDI _BOLD", "INDI _ITALIC", "INDI _UNDERLINE", "INDI _COLOR", "INDI _NOCOLOR", "INDI _REFERENCE", "FAM HUSB _QUAY", "FAM WIFE _QUAY", "FAM CHIL _QUAY"
                             procmelvilinspecials(i, j, recsin, recsout, totallevel(currentlevel))
                         Case Else
                             recnochange(i, j, recsin, recsout)

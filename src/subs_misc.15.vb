@@ -254,6 +254,7 @@ Partial Module subs_misc
     ''' </summary>
     Sub recnochange(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As commonconstandstrucs.gedcomrec, ByRef recsout() As commonconstandstrucs.gedcomrec)
         Dim k As Integer = i
+        If j > recsout.GetUpperBound(0) Then ReDim Preserve recsout(j)
         recsout(j) = recsin(i)
         j += 1
     End Sub
