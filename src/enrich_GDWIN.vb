@@ -256,7 +256,7 @@ Module enrich_GDWIN
                     toevtot = Mid(regel, regel.IndexOf(vbTab) + 2)
                     persid = gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(.husbid)).id
                     pachuw = gsets.dc(dsn).pers(gsets.dc(dsn).decodepersnum(.wifeid)).id
-                    If Not ((persid = "@I" + (Val(persnu1) + 1).ToString + "@") And (pachuw = "@I" + (Val(persnu2) + 1).ToString + "@")) Or (pachuw = "@I" + (Val(persnu1) + 1).ToString + "@") And (persid = "@I" + (Val(persnu2) + 1).ToString + "@") Then
+                    If Not (((persid = "@I" + (Val(persnu1) + 1).ToString + "@") And (pachuw = "@I" + (Val(persnu2) + 1).ToString + "@")) Or ((pachuw = "@I" + (Val(persnu1) + 1).ToString + "@") And (persid = "@I" + (Val(persnu2) + 1).ToString + "@"))) Then
                         ' Shows both the table's and the dataset's spouse ids before stopping.
                         MsgBox("Mismatch huweltab.text <-------------> gedcom" + vbCr + " bruid: @I" + (Val(persnu2) + 1).ToString + "@" + vbCr + " bruidegom: " + "@I" + (Val(persnu1) + 1).ToString + "@" + vbCr + " wife: " + pachuw + vbCr + " husb: " + persid)
                         stopprog(True)
@@ -276,7 +276,7 @@ Module enrich_GDWIN
         ' n, because later steps use relnum as the person's position.
         For relnum = 1 To gsets.dc(dsn).numpersons
             logsstatusbarupd(taalfile.getvalue("doingenrichment") + " " + gsets.dc(dsn).fsname, "persotab.txt", "pers " + relnum.ToString + "/" + gsets.dc(dsn).numpersons.ToString)
-            epsnum1 = 1 : epsnum2 = relnum
+            epsnum1 = dsn : epsnum2 = relnum
             regel = LineInput(filno).TrimStart(" "c)
             persnum1 = Left(regel, regel.IndexOf(vbTab)).Trim
             regel = Mid(regel, regel.IndexOf(vbTab) + 2).TrimStart(" "c)
