@@ -95,7 +95,7 @@ Public Module commonconstandstrucs
         ''' </summary>
         Public Function getvalues(ByVal num As Integer)
             If num > valuesgetupperbound Then Return Nothing
-            If InStr(values, vbNewLine) = 1 Then values = Left(values, 3)
+            If InStr(values, vbNewLine) = 1 Then values = Mid(values, 3)
             Dim i As Integer
             Dim at, from As Integer
             Try
@@ -112,7 +112,7 @@ Public Module commonconstandstrucs
         End Function
         Public Sub add(ByVal waarde As Object)
             If waarde = "" Then ' waarde nothing
-                End
+                Exit Sub
             End If
             ' An entry is only added when its text does not already occur anywhere in values, even
             ' as part of a longer entry. The count goes up only in that case.
@@ -158,9 +158,9 @@ Public Module commonconstandstrucs
             If values Is Nothing Then Return False
             Dim i As Integer
             For i = 1 To values.GetUpperBound(0)
-                If values(i) = lookfor Then Return False
+                If values(i) = lookfor Then Return True
             Next i
-            Return True
+            Return False
         End Function
     End Structure
     ''' <summary>
@@ -205,7 +205,7 @@ Public Module commonconstandstrucs
             Dim cloneit As New gedcomrec
             cloneit.level = level
             cloneit.tag = tag
-            cloneit.data = data.Clone
+            If data IsNot Nothing Then cloneit.data = data.Clone
             Return cloneit
         End Function
     End Structure
