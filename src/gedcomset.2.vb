@@ -117,7 +117,7 @@ Partial Public Structure gedcomset
         End If
         If equals(9) Then '' abirtdate is not null or "" , "12:00:00 AM"
             If pers(persnum).abirtdate = "12:00:00 AM" Then Return ""
-            s = s + pers(persnum).cchrdate.ToShortDateString ''wo rede
+            s = s + pers(persnum).cabirtdate.ToShortDateString ''wo rede
         End If
 
         If equals(12) Then  ''aanvullende data & not null or ""   aanvullende data kunnen zijn wijk, flat,beterf stadion etc
@@ -240,6 +240,8 @@ Partial Public Structure gedcomset
             End If
             relationsnamesfreqlist.trimtovalue()
         Next
+        If previouscrit <> "" And count > 1 Then relationsnamesfreqlist.add(previouscrit, count)
+        relationsnamesfreqlist.trimtovalue()
     End Sub
 
 #Region "relation freqlist search routines"
@@ -287,10 +289,10 @@ Partial Public Structure gedcomset
         itemstart = itemstart + 1
         '' search for end of group by rel
         itemend = item + 1 ''search key exact match is sorted dups
-        If itemend > Me.famsl_search.count Then '' unlikely
+        If itemend < Me.famsl_search.count Then '' not at bottom of list
             Do Until Me.famsl_search.keyatindex(itemend) <> rel
                 itemend = itemend + 1
-                If itemend > Me.famsl_search.count Then Exit Do '' exit if found bottom of list
+                If itemend >= Me.famsl_search.count Then Exit Do '' exit if found bottom of list
             Loop
         End If
         itemend = itemend - 1
@@ -517,6 +519,7 @@ Partial Public Structure gedcomset
                         lastlevel = 0
                         For p = 1 To famrecs.GetUpperBound(0)
                             reccopylen = reccopylen + 1 'increment last rec of output
+                            If reccopylen > reccopy.GetUpperBound(0) Then ReDim Preserve reccopy(reccopylen + 100)
                             reccopy(reccopylen).tag = famrecs(p).tag
                             reccopy(reccopylen).data = famrecs(p).data
                             Select Case reccopy(reccopylen).tag
@@ -708,11 +711,14 @@ nextusedi3:
         '' so will develop program know in props to use this and the rem tag0 morw in gedcomset.now
         Dim p As Integer
         p = 1
-        ' After a removal p still advances, so of two adjacent tag-0 records the second one is
-        ' kept. Index 0 is never checked.
+        ' After a removal p stays, so the record moved into position p is checked next. Index 0
+        ' is never checked.
         Do While p <= recsin.GetUpperBound(0)
-            If recsin(p).tag = 0 Then removegedcomrec(recsin, p)
-            p = p + 1
+            If recsin(p).tag = 0 Then
+                removegedcomrec(recsin, p)
+            Else
+                p = p + 1
+            End If
         Loop
         Return recsin
     End Function
