@@ -32,6 +32,7 @@ Partial Public Structure gedcomset
         If forcecalc Then
             For chilrecnum = 1 To numpersons
                 pers(chilrecnum).persagebeingcalculated = False
+                pers(chilrecnum).calcminage = -2
             Next chilrecnum
         End If
         Dim p = i
@@ -66,7 +67,7 @@ Partial Public Structure gedcomset
                                     Else
                                         If (generation >= maxgeneration) Then
                                             If chilnum > 0 Then
-                                                chilnum = loopage2(chilnum, forcecalc, generation, maxgeneration) + 10
+                                                chilnum = loopage2(chilnum, False, generation, maxgeneration) + 10
                                             End If
                                         End If
                                     End If
@@ -221,24 +222,25 @@ Partial Public Structure gedcomset
                             Dim haaknheck As Boolean = True
                             Dim tmpnotsameas As String
                             tmpnotsameas = .notsameas.values
-                            .notsameas.reset()
+                            .notsameas.values = ""
                             For x = 1 To tmpnotsameas.Length
-                                ' Only every other "@" is replaced by "@f" plus the file number.
+                                ' Only every other "@" is replaced by "@f", the file number and "*".
                                 ' The first "@" of each pair opens an id, and the second closes it
                                 ' and is copied as it is.
                                 If Mid(tmpnotsameas, x, 1) = "@" Then
                                     If haaknheck Then
-                                        .notsameas.add("@f" & dssn.ToString)
+                                        .notsameas.values &= "@f" & dssn.ToString & "*"
                                     Else
-                                        .notsameas.add(Mid(tmpnotsameas, x, 1))
+                                        .notsameas.values &= Mid(tmpnotsameas, x, 1)
                                     End If
                                     haaknheck = Not haaknheck
                                 Else
-                                    .notsameas.add(Mid(tmpnotsameas, x, 1))
+                                    .notsameas.values &= Mid(tmpnotsameas, x, 1)
                                 End If
                             Next
+                        Else
+                            .notsameas.reset()
                         End If
-                        .notsameas.reset()
                     End With
                 End If
 
@@ -285,6 +287,7 @@ Partial Public Structure gedcomset
         End If
 
         gsets.dc(dssn).famsids = Nothing
+        famsids = Nothing
 
         analyse()
 
@@ -439,7 +442,7 @@ Partial Public Structure gedcomset
                                             Exit While
                                         ElseIf gsets.dc(dsn).decodepersnum(.recs(recordx2).data, False) > 0 Then
                                             andereouderal = askjoin("De volgende personen zijn als manlijke partner bij dezelfde relatie vermeld. Geef aan wat te doen.", "person", .recs(recordx).data, .recs(recordx2).data, dsn, False, False, -1)
-                                            If stopproces Then Exit Sub
+                                            If stopproces Then isactive = False : Exit Sub
 
 
                                         End If
@@ -479,7 +482,7 @@ Partial Public Structure gedcomset
                                             andereouderal = askjoin("De volgende personen zijn als vrouwelijke partner bij dezelfde relatie vermeld. Geef aan wat te doen.", "person", .recs(recordx).data, .recs(recordx2).data, dsn, False, False, -1)
                                             If andereouderal Then Exit While
 
-                                            If stopproces Then Exit Sub
+                                            If stopproces Then isactive = False : Exit Sub
                                         End If
                                     End If
                                     recordx2 += 1
@@ -519,7 +522,7 @@ Partial Public Structure gedcomset
                                                 waarde2 = decodepersnum(.recs(recordx2).data, False)
 
 
-                                                If Not (gsets.dc(dsn).pers(waarde1).notsameas.contains(.recs(recordx2).data) And Not gsets.dc(dsn).pers(waarde2).notsameas.contains(.recs(recordx).data)) Then
+                                                If Not gsets.dc(dsn).pers(waarde1).notsameas.contains(.recs(recordx2).data) And Not gsets.dc(dsn).pers(waarde2).notsameas.contains(.recs(recordx).data) Then
                                                     Dim tmp1, tmp2 As String
 
                                                     ' Only the first word of a first name is compared,
