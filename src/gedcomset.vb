@@ -470,7 +470,7 @@ Partial Public Structure gedcomset
                ' Levels 1 and 2 keep everything except _PRIVATE records and the deeper lines under
                ' them.
                Case 1, 2
-                  Dim nfamss2(100) As commonconstandstrucs.gedcomrec
+                  Dim nfamss2(nfamss.GetUpperBound(0)) As commonconstandstrucs.gedcomrec
                   Dim wantlevel, tt, kk As Integer
                   Dim virtloopfound As Boolean
                   wantlevel = 99
@@ -490,7 +490,7 @@ Partial Public Structure gedcomset
                   Return CType(nfamss2.Clone, commonconstandstrucs.gedcomrec())
                ' Level 3 keeps the level 0 record plus the listed tags at any depth.
                Case 3
-                  Dim nfamss2(100) As commonconstandstrucs.gedcomrec
+                  Dim nfamss2(nfamss.GetUpperBound(0)) As commonconstandstrucs.gedcomrec
                   Dim tt, kk As Integer
                   For tt = 1 To nfamss.GetUpperBound(0)
                      If nfamss(tt).level = 0 Then
@@ -509,7 +509,7 @@ Partial Public Structure gedcomset
                ' Levels 4 and 5 keep only the level 0 record and husband, wife and child
                ' lines.
                Case 4, 5
-                  Dim nfamss2(100) As commonconstandstrucs.gedcomrec
+                  Dim nfamss2(nfamss.GetUpperBound(0)) As commonconstandstrucs.gedcomrec
                   Dim tt, kk As Integer
                   For tt = 1 To nfamss.GetUpperBound(0)
                      If nfamss(tt).level = 0 Then
@@ -533,7 +533,7 @@ Partial Public Structure gedcomset
                         Return Nothing
                      End If
                   End If
-                  Dim nfamss2(100) As commonconstandstrucs.gedcomrec
+                  Dim nfamss2(nfamss.GetUpperBound(0)) As commonconstandstrucs.gedcomrec
                   Dim tt, kk As Integer
                   Dim husb2 As Integer
                   For tt = 1 To nfamss.GetUpperBound(0)
@@ -684,8 +684,8 @@ Partial Public Structure gedcomset
             s += 1
          End While
          If final Then
-            refsresultrecs = convertrecsintermed(fams(famsno).recs, finaldial, famsno, dsn)
-            Return remtag0(refsresultrecs)
+            famsresultrecs = convertrecsintermed(nfamss, finaldial, famsno, dsn)
+            Return remtag0(famsresultrecs)
          Else
             Return remtag0(nfamss)
          End If
