@@ -145,6 +145,7 @@ Partial Structure famrecords
         Dim onderwerp As String
         ' These are reset first, so values from an earlier run do not carry over.
         startdate = "" 'Standaard is de waarde van een relatie een lege string. In logica wordt een lege string behandeld als laagste waarde
+        startplac = ""
         calcminage = -1
         maybegay = 0
         ' If no id is set yet, the data of the first record is used as the id.
@@ -218,7 +219,7 @@ Partial Structure famrecords
                         ' into MARB, and the owner is found by walking back to the nearest line
                         ' with level 1 or lower.
                         Select Case Left(recs(i).data, 6).Trim.ToUpper
-                            Case "RELIGI", "CURCH", "ORDI", "KERKEL"
+                            Case "RELIGI", "CURCH", "CHURCH", "ORDI", "KERKEL"
                                 t = i - 1
                                 Do While recs(t).level > 1
                                     t -= 1
@@ -249,7 +250,6 @@ Partial Structure famrecords
                         removegedcomrec(recs, t)
                     Case Else
                 End Select
-                t -= 1
             End If
         Next
         'Fam records in orde plaatsen
@@ -357,7 +357,7 @@ Partial Structure famrecords
         For i = 1 To hrecs.GetUpperBound(0)
             ' Only level 1 lines can match, so the level 0 header and sub-lines are never reported
             ' on their own. "*" takes any level 1 line that earlier calls have not yet used.
-            If Mid(hrecs(i).toprintline.Trim, 1, 6) = "1 " & ruletype Or (hrecs(i).level = 1 And ruletype = "*") Then
+            If Mid(hrecs(i).toprintline.Trim, 1, 6).Trim = "1 " & ruletype Or (hrecs(i).level = 1 And ruletype = "*") Then
                 itemfound = True
                 t = i
                 itemlines += 1
