@@ -85,13 +85,16 @@ Module language_support
                     arraytoset(i) = deftext_prev
                     deftext = temp_taal
                 End If
-                If deftext <> "" Then
+                If deftext <> "" And deftext <> "language file corrupt switched to defaults" Then
                     getarraylanvalue.SetValue(deftext, i)
                     taalfile.setstringarrayvalues(arraytosetname, getarraylanvalue, filenametaal)
                 End If
             End If
             ' Restarts the loop; Next moves i back to 1.
-            If deftext = "language file corrupt switched to defaults" Then i = 0
+            If deftext = "language file corrupt switched to defaults" Then
+                i = 0
+                deftext = ""
+            End If
         Next
         ' The caller's array is replaced by the translated one.
         arraytoset = getarraylanvalue
