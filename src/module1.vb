@@ -14,13 +14,15 @@ Module Module1
         ''' </summary>
         Public Shared dc() As gedcomset = {New gedcomset(0), New gedcomset(1), New gedcomset(2)}
     End Class
+    Private lockfile As String = ""
     <STAThread()> _
     Public Sub main()
 
         Try
             ' The exclusive lock on this file in the working directory makes a second copy fail
             ' here, show the message and end.
-            FileOpen(99, "textfile1.txt", OpenMode.Random, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
+            lockfile = IO.Path.GetFullPath("textfile1.txt")
+            FileOpen(99, lockfile, OpenMode.Random, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
         Catch ex As Exception
             MsgBox("Er mag maar één exemplaar van het programma tegelijk draaien")
             End
@@ -39,8 +41,9 @@ Module Module1
         Loop
     End Sub
     Sub initobjects()
-        ' Closes every file opened with FileOpen, including file 99 from main.
+        ' Closes every file opened with FileOpen, then opens file 99 from main again with its lock.
         FileClose()
+        If lockfile <> "" Then FileOpen(99, lockfile, OpenMode.Random, OpenAccess.ReadWrite, OpenShare.LockReadWrite)
         fread = New readinput
         ' The settings, language, report and log files all live in inidir, which defaults to the
         ' current directory.
