@@ -13,7 +13,6 @@ Partial Public Class readinput
         Dim herhaal As Boolean
         Dim herhaal2 As Boolean
         Dim bestand As String
-        Dim channel As Integer
         Dim eoffound As Boolean
         Dim foutje As Boolean
         Dim count, prtvar, processed, tel As Integer
@@ -73,7 +72,7 @@ Partial Public Class readinput
 
         channeldsn = FreeFile()
 
-        If gsets.dc(dsn).encode IsNot "ANSI" Then
+        If gsets.dc(dsn).encode <> "ANSI" Then
             logsstatusbarupd(taalfile.getvalue("_changeencoding"))
         End If
 
@@ -243,7 +242,7 @@ Partial Public Class readinput
         End If
 
 
-        FileClose(channeldsn, channel)
+        FileClose(channeldsn)
         IO.File.Delete("dum###dumchannel###")
         logsstatusbarupd(taalfile.getvalue("_checking"), " ", taalfile.getvalue("_dubids"))
 
