@@ -167,7 +167,7 @@ eind:
                 ReDim Preserve .recs(recnum)   'Het record naar de exacte lengte teruglezen
             Else : .recs = recsin
             End If
-            Dim recs(1000) As gedcomrec
+            Dim recs(Math.Max(1000, .recs.GetUpperBound(0) + 100)) As gedcomrec
             Dim i As Integer = 1
             Dim ii As Integer = 0
             Do While i <= .recs.GetUpperBound(0)
