@@ -185,8 +185,8 @@ Partial Public Class readinput
                 patstr = Mid(patstr, 4).Trim
                 hs = Left(hs, 7) & patstr
             End If
-        ElseIf oldtag = "AGE" Then
-            hs = Left(hs, 1) & " NOTE  Leeftijd " & Mid(hs, 8)
+        ElseIf oldtag.TrimEnd = "AGE" Then
+            hs = Left(hs, 1) & " NOTE  Leeftijd " & Mid(hs, 7)
         ElseIf oldtag = "TIME" Then
         Else
             If oldtag = "DEAT" Then
@@ -199,6 +199,7 @@ Partial Public Class readinput
                 ' slot so the following call returns it.
                 Mid(hs, 3, 4) = "MARR"
                 insertline(inbuf, inbufpos + 1, -1, 1)
+                inbuflen += 1
                 inbuf(inbufpos + 1) = "2 TYPE Partners"
             End If
         End If
@@ -351,7 +352,7 @@ Partial Public Class readinput
 
         ' For records with an id and for header lines of the form "0 XXXX", a CONC on the second
         ' line is handled as CONT.
-        If Mid(records(1), 3, 1) = "@" Or (records(1)).LastIndexOf(" ") = 2 Then
+        If Mid(records(1), 3, 1) = "@" Or (records(1)).LastIndexOf(" ") = 1 Then
             If Mid(records(2), 3, 4) = "CONC" Then
                 Mid(records(2), 3, 4) = "CONT"
             End If
