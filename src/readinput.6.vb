@@ -462,10 +462,11 @@ Partial Public Class readinput
                                                             bb += 1
                                                             ' The status is refreshed every 50 joins.
                                                             If bb Mod 50 = 0 Then dispstatus(dsn)
-                                                            ' maxchanges 0 means no limit. Exiting here skips
-                                                            ' the changed check below, so changed stays False
-                                                            ' after an early stop.
+                                                            ' maxchanges 0 means no limit. Before exiting here
+                                                            ' the changed check below is applied, so an early
+                                                            ' stop still reports the joins made.
                                                             If bb >= maxchanges And maxchanges > 0 Then
+                                                                If aant <> gsets.dc(dsn).numrelations Then changed = True
                                                                 Exit Sub
                                                             End If
                                                         End If
