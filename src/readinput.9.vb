@@ -77,7 +77,7 @@ Partial Public Class readinput
             Case "CHILD"
                 ptype = "CHIL"
             Case "CONCATENATION"
-                ptype = "CONT"
+                ptype = "CONC"
             Case "CONTINUED"
                 ptype = "CONT"
             Case "DEATH"
@@ -124,10 +124,10 @@ Partial Public Class readinput
         ' Dialect names match regardless of case.
         Select Case gsets.dc(dsn).dialect.ToUpper
             Case "NONE", "GENERAL", "GEDCOMPARE", "GENERATED", "GF2", "OEDIPUS"
-                ' Array.Copy needs dummy to hold all of recsin, so this path allows at most 1001
-                ' input elements; the ReDim then trims dummy to the input's size.
-                Array.Copy(recsin, dummy, recsin.Length)
+                ' Array.Copy needs dummy to hold all of recsin, so the ReDim first sizes dummy
+                ' to the input's size.
                 ReDim Preserve dummy(recsin.GetUpperBound(0))
+                Array.Copy(recsin, dummy, recsin.Length)
             Case "FTW", "LEGACY"
                 conv_in_FTW.conversion_in_FTW(gsets.dc(dsn).filename, recsin, dummy, dsn)
             Case "MELVILIN", "HANSSJAB"
@@ -145,16 +145,16 @@ Partial Public Class readinput
             Case "FAMYX"
                 conv_in_famyx.conversion_in_famyx(gsets.dc(dsn).filename, recsin, dummy)
             Case "IGI"
-                Array.Copy(recsin, dummy, recsin.Length)
                 ReDim Preserve dummy(recsin.GetUpperBound(0))
+                Array.Copy(recsin, dummy, recsin.Length)
             Case Else
                 ' The warning is logged once per data set; the records are still copied unchanged.
                 If Not gsets.dc(dsn).dialunsupmsgdone Then
                     logsconsolelog("Input dialect " & gsets.dc(dsn).dialect & " unsupported. Using default syntax", fnumlog)
                     gsets.dc(dsn).dialunsupmsgdone = True
                 End If
-                Array.Copy(recsin, dummy, recsin.Length)
                 ReDim Preserve dummy(recsin.GetUpperBound(0))
+                Array.Copy(recsin, dummy, recsin.Length)
         End Select
         Return dummy
     End Function
