@@ -67,11 +67,15 @@ Partial Public Class screen_dispdiv
     Private reg3 As String
     ''' <summary>
     ''' Runs on Load, Activated and GotFocus. The first call only sets up help and language and sets
-    ''' loaded. Every later call adds a new browser control to Panel2 and loads tempfile into it.
+    ''' loaded. Every later call replaces the browser control in Panel2 and loads tempfile into it.
     ''' </summary>
     Private Sub screen_open_activated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load, Me.Activated, Me.GotFocus
         Dim objc As Control
         If loaded Then
+            If ieForHosting IsNot Nothing Then
+                Panel2.Controls.Remove(ieForHosting)
+                ieForHosting.Dispose()
+            End If
             ieForHosting = New AxSHDocVw.AxWebBrowser
             ieForHosting.BeginInit()
             Panel2.Controls.AddRange(New Control() {ieForHosting})
