@@ -55,7 +55,7 @@ Partial Public Class screen_gedcom_out
 
     End Sub
     ''' <summary>
-    ''' This runs on every Activated and GotFocus. Each time it turns UTF-8 off, resets screenres,
+    ''' This runs on every Activated and GotFocus. Each time it takes UTF-8 from the check box, resets screenres,
     ''' and reloads the text box from filenamegedout.
     ''' </summary>
     Private Sub screen_open_activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated, MyBase.GotFocus
@@ -66,8 +66,7 @@ Partial Public Class screen_gedcom_out
             activatelanguage(Me, taalnaam)
         End If
         defaultlogscreen = Me
-        CheckBox2.Checked = False
-        achtbits = False
+        achtbits = CheckBox2.Checked
         screenres = 3
         ' Setting the text raises TextChanged, which can enable Button2 again right after it was
         ' disabled above.
@@ -152,7 +151,10 @@ Partial Public Class screen_gedcom_out
         If ged_out.Radio_HuMogen.Checked Then dialect_out = "HuMoGen"
         If ged_out.Radio_famyx.Checked Then dialect_out = "FamYx"
 
-        If dialect_out = "" Then Exit Sub
+        If dialect_out = "" Then
+            Me.Cursor = Cursors.Default : Button2.Enabled = True
+            Exit Sub
+        End If
         ' Only PROGEN, MELVILIN, PHP and OEDIPUS apply extra output options here; every other
         ' dialect goes straight to the write.
         Select Case dialect_out.ToUpper
@@ -181,6 +183,7 @@ Partial Public Class screen_gedcom_out
     Private Sub doit()
         If filenamegedout = "" Then
             logsconsolelog("Vult u eerst een naam voor het uitvoerbestand in", 0, Nothing, True, True)
+            Me.Cursor = Cursors.Default : Button2.Enabled = True
             Exit Sub
 
         End If
@@ -319,7 +322,7 @@ Partial Public Class screen_gedcom_out
     ''' Unless a path above has cleared f4closing, closing this window stops the program.
     ''' </summary>
     Protected Overrides Sub OnClosing(ByVal e As System.ComponentModel.CancelEventArgs)
-        If f4closing Then stopprog(False)
+        MyBase.OnClosing(e)
     End Sub
     Const modnum As Integer = 21
     ''' <summary>
