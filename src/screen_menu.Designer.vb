@@ -193,7 +193,7 @@ Partial Class screen_menu
         'RadioButton9
         '
         Me.RadioButton9.Font = New System.Drawing.Font("Verdana", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.HelpProvider1.SetHelpKeyword(Me.RadioButton9, "Open log")
+        Me.HelpProvider1.SetHelpKeyword(Me.RadioButton9, "Open rapport")
         Me.HelpProvider1.SetHelpNavigator(Me.RadioButton9, System.Windows.Forms.HelpNavigator.Topic)
         Me.RadioButton9.Location = New System.Drawing.Point(16, 224)
         Me.RadioButton9.Name = "RadioButton9"
@@ -247,7 +247,7 @@ Partial Class screen_menu
         'RadioButton7
         '
         Me.RadioButton7.Font = New System.Drawing.Font("Verdana", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.HelpProvider1.SetHelpKeyword(Me.RadioButton7, "Open rapport")
+        Me.HelpProvider1.SetHelpKeyword(Me.RadioButton7, "Open log")
         Me.HelpProvider1.SetHelpNavigator(Me.RadioButton7, System.Windows.Forms.HelpNavigator.Topic)
         Me.RadioButton7.Location = New System.Drawing.Point(16, 248)
         Me.RadioButton7.Name = "RadioButton7"
