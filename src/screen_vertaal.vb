@@ -68,9 +68,6 @@ Public Class screen_vertaal
         meslog.Visible = True
         meslog.Text = ""
         Button2.Enabled = True
-        ' This runs on every Activated and GotFocus, so Output is reset to the source text each
-        ' time.
-        Output.Text = input.Text
         logsconsolelog("", -1, Nothing, True, False)
         Output.Focus()
     End Sub
