@@ -130,6 +130,9 @@ Partial Module subs_misc
                     usesx = gsets.dc(dsn).pers1
                     gsets.dc(dsn).pers1 = gsets.dc(dsn).pers2
                     gsets.dc(dsn).pers2 = usesx
+                    Dim resswap As gedcomset.persrecords = resaantpers1
+                    resaantpers1 = resaantpers2
+                    resaantpers2 = resswap
                     use1 = True
                     use2 = False
                 End If
@@ -186,6 +189,7 @@ Partial Module subs_misc
                 If gc1(gedcomrec1).level = 1 Then
                     Select Case gc1(gedcomrec1).tag
                         Case 166, 198, 195
+                            Dim matched As Boolean = False
                             valueis1 = gc1(gedcomrec1).data
                             If gc2 Is Nothing = False Then
                                 For gedcomrec2 = 1 To gc2.GetUpperBound(0)
@@ -219,6 +223,7 @@ Partial Module subs_misc
                                                 recmerged.recsadd(gc1(gedcomrec1), 0)
                                             End If
                                         ElseIf gc1(gedcomrec1).tag = 198 Then
+                                            If CType(valueis1, String) = "" Then valueis1 = valueis2
                                             If CType(valueis1, String) = "U" And CType(valueis2, String) <> "U" Then
                                                 valueis1 = valueis2
                                             End If
@@ -238,6 +243,7 @@ Partial Module subs_misc
                                             recmerged.recsadd(gcx, 0)
                                         End If
 
+                                        matched = True
                                         removegedcomrec(gc1, gedcomrec1)
                                         removegedcomrec(gc2, gedcomrec2)
                                         Do Until gedcomrec1 > gc1.GetUpperBound(0)
@@ -263,7 +269,7 @@ Partial Module subs_misc
                             ' data, so the record is added and removed here. Its sub-records stay
                             ' behind and are copied one by one by the branch for records not at
                             ' level 1.
-                            If gedcomrec1 <= gc1.GetUpperBound(0) Then
+                            If matched = False AndAlso gedcomrec1 <= gc1.GetUpperBound(0) Then
                                 If valueis1 = gc1(gedcomrec1).data Then recmerged.recsadd(gc1(gedcomrec1), 0) : removegedcomrec(gc1, gedcomrec1)
                             End If
                             Continue Do
