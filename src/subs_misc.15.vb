@@ -19,7 +19,7 @@ Partial Module subs_misc
             sep = Microsoft.VisualBasic.Left(invar, 1)
             Select Case sep
                 Case "~", "_", " "
-                    If prefix(0) Is Nothing Then prefix(0) = " "
+                    If prefix(0) Is Nothing Then prefix(0) = " " Else If prefix(0).IndexOf(" ") < 0 Then prefix(0) += " "
                     invar = Mid(invar, 2)
                 Case "-"
                     If prefix(0) Is Nothing Then prefix(0) = "-" Else prefix(0) += "-"
@@ -40,7 +40,7 @@ Partial Module subs_misc
         End While
         ' Each pass cuts off one word into infix and collects the separators that follow it into
         ' the matching prefix slot, so prefix(i) is whatever comes after infix(i).
-        While invar.IndexOfAny(CType("/. ( )-~ ", Char())) >= 0
+        While invar.IndexOfAny(CType("/. ( )_-~ ", Char())) >= 0
             ReDim Preserve infix(UBound(infix) + 1), prefix(UBound(prefix) + 1)
             infix(infix.GetUpperBound(0)) = Microsoft.VisualBasic.Left(invar, invar.IndexOfAny(CType("/.( ) _-~", Char())))
             invar = Microsoft.VisualBasic.Mid(invar, invar.IndexOfAny(CType("/. ( )_-~", Char())) + 1)
@@ -73,6 +73,11 @@ Partial Module subs_misc
             End While
             If invar.Length = 0 Then Exit While
         End While
+        ' A last word without a trailing separator is still taken as a word.
+        If invar.Length > 0 Then
+            ReDim Preserve infix(UBound(infix) + 1), prefix(UBound(prefix) + 1)
+            infix(infix.GetUpperBound(0)) = invar
+        End If
         'prefix bepalen
         For i = 0 To prefix.GetUpperBound(0)
             ' Each separator run is reduced to at most one of each kind, in the fixed order space
@@ -107,6 +112,7 @@ Partial Module subs_misc
             If outstring2 = "" Then outstring2 = " "
             prefix(i) = outstring2
         Next
+        If invar.Length > 0 Then prefix(prefix.GetUpperBound(0)) = ""
         'infix bepalen
         For i = 1 To infix.GetUpperBound(0)
             inwaarde = infix(i)
@@ -133,6 +139,7 @@ Partial Module subs_misc
                 End If
             Else
                 inleidstring = inwaarde.Clone
+                isroman = False
                 ' Strips a leading run of Roman numeral letters. A word made only of them, such as
                 ' "ii" or "XIV", is written in capitals when it follows a space or slash.
                 Do While inleidstring.IndexOfAny(CType("|ivlxIVLX)", Char())) = 0
@@ -205,8 +212,8 @@ Partial Module subs_misc
         ' and the data is "@I1@". Parse errors are swallowed and the tag is left unchanged.
         If rec.level = 0 And Microsoft.VisualBasic.Right(value, 1) <> "@" Then
             Try
-                rec.tag = System.Enum.Parse(GetType(commonconstandstrucs.gedtags), "T" + Microsoft.VisualBasic.Mid(value, value.LastIndexOf("@") + 3))
-                rec.data = Microsoft.VisualBasic.Mid(value, 3, value.LastIndexOf("@")).Trim
+                rec.tag = System.Enum.Parse(GetType(commonconstandstrucs.gedtags), "T" + Microsoft.VisualBasic.Mid(value, value.LastIndexOf("@") + 3).Trim)
+                rec.data = Microsoft.VisualBasic.Mid(value, 3, Math.Max(value.LastIndexOf("@"), 0)).Trim
             Catch
             End Try
         Else
