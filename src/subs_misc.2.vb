@@ -56,6 +56,7 @@ Partial Module subs_misc
                 Dim bestjsame As Integer = 0
                 Dim bestpercsame As Double = 0
                 Dim fams1(), fams2(), fams3() As gedcomrec, thisone As Integer
+                thisone = 0
 
                 If i \ 250 * 250 = i Then
                     logsstatusbarupd("Schrijft lijst met beste matches. Bezig met relatie " + i.ToString + " van " + gsets.dc(dsn3).numrelations.ToString + " relaties")
@@ -87,6 +88,7 @@ Partial Module subs_misc
                     End If
                 Next
                 If bestjsame = 0 Then bestjsame = thisone
+                If bestjsame = 0 Then Continue For
 
                 s = "<div class=""newpage"">De volgende relaties beschrijven de beste match voor de relatie (links)  uit " + gsets.dc(dsn1).filename + " die gevonden is in " + gsets.dc(dsn2).filename + "</div>"
 
@@ -174,9 +176,9 @@ Partial Module subs_misc
                 commonequls(ik) = False
             Next
             For ik = 1 To 14
-                ' InStr matches substrings, so a pass string turns on every criterion number it
-                ' contains as text: "13" also turns on 1 and 3, and "14" also turns on 1 and 4.
-                If InStr(work1(ipresent), ik.ToString) > 0 Then
+                ' The pass string is split on spaces, so only whole criterion numbers are turned
+                ' on: "13" turns on 13 only.
+                If System.Array.IndexOf(work1(ipresent).Split(" "c), ik.ToString) >= 0 Then
                     commonequls(ik) = True
                 End If
             Next
