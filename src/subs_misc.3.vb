@@ -320,7 +320,7 @@ namesok:        If thesearenotgenerations(dsn, numa, numb) = False Then Return F
                 If domerge = 5 Then gsets.dc(dcl).refs(numa).id = ""
                 If domerge = 5 Then gsets.dc(dcl).refs(numa).recs(1).data = ""
                 If domerge = 6 Then gsets.dc(dcl).refs(numb).id = ""
-                If domerge = 6 Then gsets.dc(dcl).refs(numa).recs(1).data = ""
+                If domerge = 6 Then gsets.dc(dcl).refs(numb).recs(1).data = ""
             Case Else
                 logsconsolelog("niet herkend type in askjoin: " & type, 0, Nothing, True, True)
         End Select
