@@ -195,7 +195,7 @@ Partial Module subs_misc
 			Exit Function
 		End If
 		
-		meetp2criteria = False
+		meetp2criteria = True
 		
 	End Function
 	
@@ -488,6 +488,7 @@ Partial Module subs_misc
 		Dim optnr As Integer
 		Dim logtext As String
 		Dim oldcolor As Color
+		If conv_opt Is Nothing Then conv_opt = New screen_opts_conv
 
 		If Not conv_opt.languageactivated Then
 			conv_opt.languageactivated = True
