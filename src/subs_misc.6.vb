@@ -449,7 +449,7 @@ Partial Module subs_misc
         End If
 
         If Not sex1 = "" And Not sex2 = "" Then
-            If Not (sex1 = "U" Or sex2 = "U") Then Return "fout"
+            If sex1 <> sex2 And Not (sex1 = "U" Or sex2 = "U") Then Return "fout"
         End If
         ' Places and event types that differ pass only through a saved manual choice. There is no
         ' fuzzy match here.
