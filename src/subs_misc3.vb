@@ -134,10 +134,10 @@ Partial Module subs_misc
                 End If
                 jar = Val(jarestr)
                 ttt = Val(datestr)
-                ' Each month takes three characters, so a match at position p gives (2 + p) / 3;
-                ' "MAR" is found at 7, giving (2 + 7) / 3 = 3.
-                mnd = CInt((2 + InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", dinmhstr.ToUpper)) / 3)
-                If mnd = 0 Then mnd = CInt((2 + InStr("JANFEBMRTAPRMEIJUNJULAUGSEPOKTNOVDEC", dinmhstr.ToUpper)) / 3)
+                ' Each month takes three characters, so a match at position p gives (2 + p) \ 3;
+                ' "MAR" is found at 7, giving (2 + 7) \ 3 = 3, and no match gives 0.
+                mnd = CInt((2 + InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", dinmhstr.ToUpper)) \ 3)
+                If mnd = 0 Then mnd = CInt((2 + InStr("JANFEBMRTAPRMEIJUNJULAUGSEPOKTNOVDEC", dinmhstr.ToUpper)) \ 3)
 
             ElseIf dinmhstr <> "" Then
                 ' With two words, a month first means month and year ("MAR 1900"), a month second
@@ -445,15 +445,15 @@ Partial Module subs_misc
             For k = lines.GetUpperBound(0) To pos + numlines Step -1
                 lines(k) = lines(k - numlines)
             Next
-            ' fill the place with empty entries
-            For kl = 1 To numlines
-                lines(pos + kl - 1).level = 99
-                lines(pos + kl - 1).tag = 0
-                lines(pos + kl - 1).data = ""
-            Next
-            If linescount > -1 Then
-                linescount = linescount + numlines
-            End If
+        End If
+        ' fill the place with empty entries
+        For kl = 1 To numlines
+            lines(pos + kl - 1).level = 99
+            lines(pos + kl - 1).tag = 0
+            lines(pos + kl - 1).data = ""
+        Next
+        If linescount > -1 Then
+            linescount = linescount + numlines
         End If
 
     End Sub
