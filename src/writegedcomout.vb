@@ -646,7 +646,7 @@ Class writegedcomout
                 Dim fs2 As System.IO.FileStream
                 fs = New System.IO.FileStream(filenamegedout & "temp2", IO.FileMode.Open, IO.FileAccess.Read)
 
-                sr = New System.IO.StreamReader(fs)
+                sr = New System.IO.StreamReader(fs, System.Text.Encoding.Default)
 
                 fs2 = New System.IO.FileStream(filenamegedout, IO.FileMode.Create, IO.FileAccess.Write)
                 ' Encoding.UTF8 writes a byte-order mark at the start of the output file.
