@@ -145,7 +145,7 @@ Module conv_phpgedview
                     "INDI _INQUVAR1", "INDI _INQUVAR2", "INDI _INQUVAR3", _
                     "INDI _INQUVAR1CAT", "INDI _INQUVAR2CAT", "INDI _INQUVAR3CAT", "INDI _HIDENOTE", "INDI _PRIVATE", "INDI _NOCHECK", _
                     "INDI _BOLD", "INDI _ITALIC", "INDI _UNDERLINE", "INDI _COLOR", "INDI _NOCOLOR", "INDI _REFERENCE", _
-                    "FAM HUSB _QUAY", "FAM CHIL _QUAY", "FAM CHIL _QUAY"
+                    "FAM HUSB _QUAY", "FAM WIFE _QUAY", "FAM CHIL _QUAY"
                         procmelvilinspecials(i, j, recsin, recsout, totallevel(currentlevel))
 
 
