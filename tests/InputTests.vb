@@ -195,6 +195,11 @@ Public Class InputTests
         Assert.Contains("2 NOTE Godsdienst: NH", lines)
         AssertRun(lines, "1 MARR", "2 DATE 20 Apr 1880", "2 PLAC Zwolle", "1 MARB", "2 DATE 01 Apr 1880")
         Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
+        ' A family whose spouses the table lists in the other order is still the same family.
+        cDeclares.procopt_enrich = True
+        lines = ReadAndWrite("in_gdwin_rev/in_gdwin.ged")
+        cDeclares.procopt_enrich = False
+        Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
     End Sub
 
     <Fact>
