@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 ''' <summary>
-''' The jobs of the menu (issue 9), each run as the start screen runs it on the flow_*.ged samples:
+''' The jobs of the menu, each run as the start screen runs it on the flow_*.ged samples:
 ''' screen_files gets the names, then the routine its Continue button starts on its worker thread
 ''' runs here on the test's thread.
 ''' </summary>
@@ -82,8 +82,8 @@ Public Class FlowTests
     End Function
 
     ''' <summary>
-    ''' Reads the file name as option 0 does, then runs the start screen's menu loop as a user does
-    ''' (issue 19): pass n of the menu chooses option passes(n).opt, with the privacy box ticked when
+    ''' Reads the file name as option 0 does, then runs the start screen's menu loop as a user does:
+    ''' pass n of the menu chooses option passes(n).opt, with the privacy box ticked when
     ''' passes(n).level is above 0; the privacy filter then hides the persons named Smit at that
     ''' level, option 7's person list gets the ids in mark ticked, and screen_gedcom_out writes
     ''' passes(n).out in the general dialect with the original ids. After the last pass the menu is

@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 ''' <summary>
-''' The screens' jobs (issues 5-8): each screen is made and shown as the program does and its
+''' The screens' jobs: each screen is made and shown as the program does and its
 ''' buttons are pressed as a user does, mostly on scr_family.ged (three generations Bakker, the
 ''' living Lisa, the unrelated Kees Vos).
 ''' </summary>

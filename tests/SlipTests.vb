@@ -1,6 +1,6 @@
 Imports System.Windows.Forms
 ''' <summary>
-''' Slips in the core (issue 12): each test reads a small file through the program's own code and
+''' Slips in the core: each test reads a small file through the program's own code and
 ''' checks the step that went wrong.
 ''' </summary>
 Public Class SlipTests
