@@ -136,8 +136,8 @@ Partial Module subs_misc
                 ttt = Val(datestr)
                 ' Each month takes three characters, so a match at position p gives (2 + p) \ 3;
                 ' "MAR" is found at 7, giving (2 + 7) \ 3 = 3, and no match gives 0.
-                mnd = CInt((2 + InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", dinmhstr.ToUpper)) \ 3)
-                If mnd = 0 Then mnd = CInt((2 + InStr("JANFEBMRTAPRMEIJUNJULAUGSEPOKTNOVDEC", dinmhstr.ToUpper)) \ 3)
+                mnd = (2 + InStr("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", dinmhstr.ToUpper)) \ 3
+                If mnd = 0 Then mnd = (2 + InStr("JANFEBMRTAPRMEIJUNJULAUGSEPOKTNOVDEC", dinmhstr.ToUpper)) \ 3
 
             ElseIf dinmhstr <> "" Then
                 ' With two words, a month first means month and year ("MAR 1900"), a month second
