@@ -195,9 +195,17 @@ Public Class InputTests
         Assert.Contains("2 NOTE Godsdienst: NH", lines)
         AssertRun(lines, "1 MARR", "2 DATE 20 Apr 1880", "2 PLAC Zwolle", "1 MARB", "2 DATE 01 Apr 1880")
         Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
-        ' A family whose spouses the table lists in the other order is still the same family.
+        ' A family whose spouses the table lists in the other order is still the same family: a copy
+        ' of the tables with the two spouse numbers of marriage 0 swapped.
+        Dim rev = Path.Combine(workdir, "in_gdwin_rev")
+        Directory.CreateDirectory(rev)
+        For Each f In Directory.GetFiles(DataFile("in_gdwin"))
+            File.Copy(f, Path.Combine(rev, Path.GetFileName(f)), True)
+        Next
+        Dim huwel = Path.Combine(rev, "huweltab.txt")
+        File.WriteAllText(huwel, File.ReadAllText(huwel).Replace(vbTab & "1" & vbTab & "0" & vbTab, vbTab & "0" & vbTab & "1" & vbTab))
         cDeclares.procopt_enrich = True
-        lines = ReadAndWrite("in_gdwin_rev/in_gdwin.ged")
+        lines = ReadAndWrite(Path.Combine(rev, "in_gdwin.ged"))
         cDeclares.procopt_enrich = False
         Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
     End Sub

@@ -60,8 +60,8 @@ Public Class ReadTests
         StartProgram()
         Module1.menu1.activeoption = 0
         Dim name = Path.Combine(workdir, "rd_longnote.ged")
-        File.WriteAllLines(name, File.ReadAllLines(DataFile("family.ged")).TakeWhile(Function(l) l <> "0 TRLR").Concat({"0 @I4@ INDI", "1 NOTE @N1@"}).
-            Concat({"0 @N1@ NOTE Lang"}).Concat(Enumerable.Range(1, 1200).Select(Function(n) "1 CONT regel " & n)).Concat({"0 TRLR"}))
+        File.WriteAllLines(name, File.ReadAllLines(DataFile("family.ged")).TakeWhile(Function(l) l <> "0 TRLR").
+            Concat({"0 @I4@ INDI", "1 NOTE @N1@", "0 @N1@ NOTE Lang"}).Concat(Enumerable.Range(1, 1200).Select(Function(n) "1 CONT regel " & n)).Concat({"0 TRLR"}))
         ReadFile(name)
         Dim s = Module1.gsets.dc(1)
         Assert.Equal(1202, s.refs(s.decoderefsnum("@N1@ NOTE", True)).recs.GetUpperBound(0))
