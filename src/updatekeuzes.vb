@@ -43,10 +43,10 @@ Public Class updatekeuzes
         Me.Refresh()
     End Sub
     ''' <summary>
-    ''' This also runs on Activated and GotFocus, so the table is reloaded from filenamekeuzes each
-    ''' time the form regains focus.
+    ''' This runs once, as the form is shown, so the table is read from filenamekeuzes then and
+    ''' edits in the grid stay when the form is activated again.
     ''' </summary>
-    Private Sub updatekeuzes_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load, MyBase.Activated, MyBase.GotFocus
+    Private Sub updatekeuzes_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         f4closing = False
         defaultlogscreen = Me
         For Each Cntrl As Control In Me.Controls

@@ -603,14 +603,19 @@ Public Class ScreenTests
         End Sub))
     End Sub
 
-    ' The grid reloaded as its window is activated again and saved without a click in it saves
-    ' only the rows of the file.
+    ' An edit in the grid is kept when its window is activated again (after the About box, say),
+    ' and is saved with only the rows of the file.
     <Fact>
-    Public Sub ReloadedGridSavesOnlyItsRows()
+    Public Sub ReactivatedGridKeepsItsEditsAndSavesOnlyItsRows()
         Assert.Equal(2, SavedRows("scr_reload.GXL", Sub(grid)
+            grid.Focus()
+            Edit(grid, 1, "value1", "Kampen")
             Activate(Module1.keuzes)
             Module1.keuzes.Button1.Focus()
         End Sub))
+        Dim ds As New dataset2
+        ds.ReadXml(Path.Combine(workdir, "scr_reload.GXL"))
+        Assert.Equal("Kampen", ds.handmatige_keuzes.Rows(1)("value1"))
     End Sub
 
     ' Rows typed in turn into the new-row line are each saved, also after an Escape in that line,
