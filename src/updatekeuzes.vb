@@ -56,9 +56,10 @@ Public Class updatekeuzes
         Next
         Try
             ' ReadXml adds rows to those already present, so the table is emptied first to avoid
-            ' duplicate rows.
+            ' duplicate rows. The rows read are accepted, so RejectChanges goes back to them.
             Dataset21.handmatige_keuzes.Rows.Clear()
             Dataset21.ReadXml(filenamekeuzes, XmlReadMode.Auto)
+            Dataset21.AcceptChanges()
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
@@ -98,7 +99,7 @@ Public Class updatekeuzes
     End Sub
 
     Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
-        dataset11.RejectChanges()
+        Dataset21.RejectChanges()
         f4closing = False
         Me.Close()
     End Sub
@@ -106,7 +107,7 @@ Public Class updatekeuzes
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         aftresize()
         logsconsolelog("Het keuzebestand is door de gebruiker uitgeschakeld", 0, Nothing, True, False)
-        dataset11.RejectChanges()
+        Dataset21.RejectChanges()
         filenamekeuzes = ""
         f4closing = False
         Me.Close()

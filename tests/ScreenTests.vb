@@ -117,6 +117,21 @@ Public Class ScreenTests
         Dim ds As New dataset2
         ds.ReadXml(gxl)
         Assert.Equal({"ja", "ja"}, ds.handmatige_keuzes.Rows.Cast(Of Data.DataRow).Select(Function(r) r("gebruik bij inlezen")))
+        ' "Wijzigingen terugzetten" drops what was changed in the grid: as the form closes,
+        ' tagmetrules gets the tags of the file, not a tag typed there.
+        cDeclares.filenamekeuzes = gxl : cDeclares.tagmetrules = ""
+        Try
+            Module1.keuzes = New updatekeuzes
+            Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
+            OnScreen(Module1.keuzes, Sub()
+                grid.Focus()
+                Edit(grid, 0, "tag", "DEAT")
+                Module1.keuzes.Button2.Select()
+            End Sub, Module1.keuzes.Button2)
+        Finally
+            cDeclares.filenamekeuzes = ""
+        End Try
+        Assert.Equal("_OCCU__PLAC_", cDeclares.tagmetrules)
     End Sub
 
     ' A choices row marked "gebruik bij inlezen" is applied when the next file is read
