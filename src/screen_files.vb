@@ -75,9 +75,10 @@ Public Class screen_files
     End Function
 
     ''' <summary>
-    ''' Each enabled file field must name a file that opens for reading. Disabled fields are not
-    ''' checked. The first failure disables Button2, logs a message, moves focus to that field and
-    ''' skips the remaining checks.
+    ''' Each enabled file field must name a file that opens for reading; the log and report fields
+    ''' one that opens for appending, as the log writes do, so a new name is made there. Disabled
+    ''' fields are not checked. The first failure disables Button2, logs a message, moves focus to
+    ''' that field and skips the remaining checks.
     ''' </summary>
     Private Sub checkcontinue()
         Button2.Enabled = True
@@ -118,7 +119,7 @@ Public Class screen_files
             Dim fileNum As Integer
             Try
                 fileNum = FreeFile()
-                FileOpen(fileNum, logfile.Text, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
+                FileOpen(fileNum, logfile.Text, OpenMode.Append, OpenAccess.ReadWrite, OpenShare.Shared)
                 Dim flindin(0) As Integer
                 flindin(0) = fileNum
                 FileClose(flindin)
@@ -133,7 +134,7 @@ Public Class screen_files
             Dim fileNum As Integer
             Try
                 fileNum = FreeFile()
-                FileOpen(fileNum, reportfile.Text, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
+                FileOpen(fileNum, reportfile.Text, OpenMode.Append, OpenAccess.ReadWrite, OpenShare.Shared)
                 Dim flindin(0) As Integer
                 flindin(0) = fileNum
                 FileClose(flindin)

@@ -172,7 +172,7 @@ Public Class FlowTests
     End Sub
 
     ' A file name that names no file is refused when screen_files comes up: Continue is disabled and
-    ' the program's message shows.
+    ' the program's message shows. A new log file name is taken.
     <Fact>
     Public Sub WrongFileNameIsRefused()
         StartProgram()
@@ -186,7 +186,7 @@ Public Class FlowTests
         cDeclares.defaultlogscreen = Module1.files
         Module1.files.file1.Text = cDeclares.filename1 : Module1.files.file2.Text = ""
         Module1.files.logfile.Text = cDeclares.filenamelog : Module1.files.reportfile.Text = cDeclares.filenamerep
-        Dim refused As Boolean, shown As String = ""
+        Dim refused As Boolean, shown As String = "", taken As Boolean, keep = cDeclares.filenamelog
         WithAnswers(Sub() dodialog(Module1.files), Function(f As Form)
                                                          If f IsNot Module1.files Then Return False
                                                          ' The user leaves the name field.
@@ -194,11 +194,19 @@ Public Class FlowTests
                                                          Module1.files.logfile.Select()
                                                          refused = Not Module1.files.Button2.Enabled
                                                          shown = Module1.files.StatusBar1.Text
+                                                         ' With a right name and a log file that does not exist yet, the
+                                                         ' screen activated again (as by a window manager) takes them.
+                                                         Module1.files.file1.Text = DataFile("flow_a.ged")
+                                                         Module1.files.logfile.Text = Path.Combine(workdir, "flow_new.log.htm")
+                                                         GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Module1.files, {EventArgs.Empty})
+                                                         taken = Module1.files.Button2.Enabled
                                                          Module1.files.finished()
                                                          Return True
                                                      End Function)
+        cDeclares.filenamelog = keep
         Assert.True(refused)
         Assert.Contains("U dient een geldige naam voor bestand 1 op te geven", shown)
+        Assert.True(taken)
     End Sub
 
     ' Option 1 with "Elimineren": the family that holds the duplicate as a second husband asks which
