@@ -459,9 +459,9 @@ Module conv_out_kstableau
             Dim alternfamsover(2) As Integer
             Dim b As Integer
 
-            ' b ends as the highest index in recsout whose level is 0, and the event scan starts
+            ' b ends as the highest index before j whose level is 0, and the event scan starts
             ' from there.
-            For b = recsout.GetUpperBound(0) To 1 Step -1
+            For b = j - 1 To 1 Step -1
                 If recsout(b).level = 0 Then Exit For
             Next
 

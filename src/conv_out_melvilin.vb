@@ -923,14 +923,14 @@ Module conv_out_melvilin
         marrtype = ""
 
         ' Collects date, place and type of the family's tag-164 lines, starting from the last
-        ' level-0 line in recsout. The arrays hold two marriages; a third one throws.
+        ' level-0 line before j. The arrays hold two marriages; a third one throws.
         If procopt_completefams = 2 Then
             Dim types(2) As String
             Dim dates(2) As String
             Dim places(2) As String
             Dim marnum As Int32 = 0
             Dim trbsline(2) As Int32
-            For jh = recsout.GetUpperBound(0) To 1 Step -1
+            For jh = j - 1 To 1 Step -1
                 If recsout(jh).level = "0" Then Exit For
             Next
             For jh = jh To recsout.GetUpperBound(0)

@@ -335,8 +335,8 @@ Module conv_phpgedview
             Dim tmptyp(2), tmpdat(2), tmpplac(2) As String
             Dim tmptypnum As Integer = 0
             Dim tmptypl(2) As Integer
-            ' Start from the last level-0 record in recsout, the head of the family being closed.
-            For x = recsout.GetUpperBound(0) To 1 Step -1
+            ' Start from the last level-0 record before j, the head of the family being closed.
+            For x = j - 1 To 1 Step -1
                 If recsout(x).level = 0 Then Exit For
             Next
             ' At most two MARR records are collected, in slots 1 and 2 of the three-element
