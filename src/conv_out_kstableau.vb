@@ -1563,7 +1563,7 @@ Module conv_out_kstableau
             If Left(record, 3) = "BET" Then
                 datanotetext = gedouttext(110) & ": " & record
                 Dim end1f As Integer
-                Dim startf As Integer = 8
+                Dim startf As Integer = 1
                 end1f = InStr(record, "AND")
                 record = Left(record, end1f - 1) & "TO" & Mid(record, end1f + 3)
                 record = Left(record, startf - 1) & "FROM" & Mid(record, startf + 3)

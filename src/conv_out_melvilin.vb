@@ -2597,7 +2597,7 @@ Module conv_out_melvilin
         ElseIf rangeallowed = True Then
             If Left(record, 3) = "BET" Then
                 datanotetext = gedouttext(110) & ": " & record
-                Dim cpyf As Int32 = 8
+                Dim cpyf As Int32 = 1
                 Dim cpyt As Int32 = InStr(record, "AND")
 
                 record = Left(record, cpyt - 1) & "TO" & Mid(record, cpyt + 3)
