@@ -1580,8 +1580,8 @@ Module conv_out_kstableau
         End If
 
         If InStr(record, "FROM") > 0 Then
-            datanotetext = gedouttext(110) & ": " & Mid(record, 8)
-            Mid(record, InStr(record, "FROM"), 4) = "AFT"
+            datanotetext = gedouttext(110) & ": " & record
+            record = Left(record, InStr(record, "FROM") - 1) & "AFT" & Mid(record, InStr(record, "FROM") + 4)
             Exit Sub
         End If
 

@@ -129,6 +129,8 @@ Public Class OutputTests
         Assert.Contains("2 NOTE Getrouwd in de kerk", f1)
         Assert.Single(Rec(lines, "@F2@"), Function(l) l = "1 MARR")
         Assert.Single(Rec(lines, "@F3@"), Function(l) l = "2 TYPE Religious")
+        ' A period under a birth becomes its start as a lower bound; the note keeps the period.
+        Assert.Equal({"2 DATE AFT 1926 TO 1928", "2 NOTE (Geboorte) oorspronkelijke datum: FROM 1926 TO 1928"}, After(Rec(lines, "@I4@"), "1 BIRT", 2))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>
