@@ -294,7 +294,7 @@ Module conv_uit_SDLuxe
                         Case "INDI CREM PLAC"
                             recnochange(i, j, recsin, recsout)
                         Case "INDI CREM SOUR", "INDI CREM SOUR NOTE"
-                            proc_note(totallevel(currentlevel), i, ntcnt, recsin, notetemp, recsout, j)
+                            proc_sour(totallevel(currentlevel), i, j, recsin, recsout)
                         Case "INDI DEAT", "INDI DEAT CAUS", "INDI DEAT DATE"
                             recnochange(i, j, recsin, recsout)
                         Case "INDI DEAT NOTE"
@@ -349,7 +349,7 @@ Module conv_uit_SDLuxe
                         Case "INDI RESI PHON", "INDI RESI PLAC", "INDI RESI ROLE"
                             recnochange(i, j, recsin, recsout)
                         Case "INDI RESI SOUR", "INDI RESI SOUR NOTE"
-                            proc_note(totallevel(currentlevel), i, ntcnt, recsin, notetemp, recsout, j)
+                            proc_sour(totallevel(currentlevel), i, j, recsin, recsout)
                         Case "INDI RESI POST", "INDI RIN", "INDI SEX"
                             recnochange(i, j, recsin, recsout)
                         Case "INDI SOUR"

@@ -176,6 +176,10 @@ Public Class OutputTests
         Assert.Contains("2 NOTE Bron: pagina: akte 123.", Rec(WriteOut("Radio_oedipus", "out_write.ged"), "@I1@"))
         ' Melvilin moves each citation into a source record of its own.
         Assert.Contains("1 NOTE pagina: akte 123,", Rec(WriteOut("radio_Melvilin", "out_write.ged"), "@I1bron0@"))
+        ' Stamboom de Luxe folds the citation of a cremation or residence, page and all, into a note.
+        Dim hendrik = Rec(WriteOut("radio_SDL", "out_cremsour.ged"), "@I1@")
+        Assert.DoesNotContain(hendrik, Function(l) l.Contains("PAGE"))
+        Assert.Equal(2, hendrik.Count(Function(l) l.StartsWith("1 NOTE") And l.Contains("Bevolkingsregister Haarlem Pagina: ")))
     End Sub
 
     <Fact>
