@@ -679,7 +679,8 @@ ontsn_einde:
     End Sub
     ''' <summary>
     ''' Removes the section's first line and every deeper line after it from recsin. Nothing is
-    ''' written to recsout and j is not moved.
+    ''' written to recsout and j is not moved; i is left just before the line that follows the
+    ''' section, so the main loop goes on with that line.
     ''' </summary>
     Private Sub proc_drop(ByRef totallevelcurrentlevel As String, ByRef i As Integer, ByVal byrefntcnt As Integer, ByRef recsin() As gedcomrec, ByVal byrefnotetemp() As gedcomrec)
         'This procedure drops all records in this section
@@ -694,6 +695,7 @@ ontsn_einde:
             End If
             removegedcomrec(recsin, i)
         End While
+        i -= 1
     End Sub
 
     ''' <summary>
