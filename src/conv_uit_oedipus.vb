@@ -1097,8 +1097,8 @@ Module conv_uit_oedipus
         'controle op aanwezigheid hint op welke datanote nodig is
         Dim ii As Integer = i
 
-        Dim recindex As Integer = j - 1
-        Do Until recsout(recindex).level = "0"
+        Dim recindex As Integer = i - 1
+        Do Until recsin(recindex).level = "0"
             recindex -= 1
         Loop
         recindex += 1
