@@ -795,7 +795,7 @@ Module conv_uit_oedipus
             Dim countmarr As Integer = 0
             Dim marrlocation(2) As Integer
             Dim mi As Integer
-            For mi = recsout.GetUpperBound(0) To 1 Step -1
+            For mi = j - 1 To 1 Step -1
                 If recsout(mi).level = "0" Then Exit For
             Next
             For recindex = mi To recsout.GetUpperBound(0)

@@ -100,12 +100,13 @@ Public Class OutputTests
         Assert.Equal({"1 MARR", "2 TYPE Civil", "2 DATE 12 May 1924"}, Rec(lines, "@F1@").Skip(3).Take(3))
         Assert.Equal({"0 @F2@ FAM", "1 HUSB @I3@", "1 WIFE @I4@", "1 MARR", "2 TYPE Civil", "2 DATE ABT 1950"}, Rec(lines, "@F2@"))
         ' Completing the families gives a marriage with neither date nor place an unknown place,
-        ' here and in Melvilin and KSTableau alike.
+        ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
         cDeclares.procopt_completefams = 2
         Try
             For Each radio In {"Radio_phpgedview", "radio_Melvilin", "Radio_KSTableau"}
                 Assert.Equal({"2 PLAC onbekende plaats", "2 TYPE Civil"}, After(Rec(WriteOut(radio, "out_famsnote.ged"), "@F3@"), "1 MARR", 2))
             Next
+            Assert.Equal({"2 TYPE Civil", "2 PLAC datum en plaats onbekend"}, After(Rec(WriteOut("Radio_oedipus", "out_famsnote.ged"), "@F3@"), "1 MARR", 2))
         Finally
             cDeclares.procopt_completefams = procopt_completefams_def
         End Try
