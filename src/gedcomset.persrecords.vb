@@ -585,7 +585,7 @@ Partial Public Structure gedcomset
                     Else
                         deldate = calcdate(buridate)
                     End If
-                    If deldate.Year = 0 Then Return -1
+                    If deldate.Year = 1 Then Return -1
                     ' Only calendar years are compared: a death in December checked in January of
                     ' the next year already counts as 1.
                     Return Now.Year - deldate.Year

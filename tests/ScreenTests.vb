@@ -356,15 +356,15 @@ Public Class ScreenTests
     End Sub
 
     ' OK on screen_filter with its default settings marks the persons born less than 100 or dead
-    ' less than 50 years ago: Lisa (1985) and Johan (died 1990). The person list of option 5 shows
-    ' these marks and inverts them.
+    ' less than 50 years ago: Lisa (1985) and Johan (died 1990), and Kees, whose only date is an
+    ' unreadable death date. The person list of option 5 shows these marks and inverts them.
     <Fact>
     Public Sub PrivacyFilterMarksRecentPersonsAndTheListInvertsThem()
         ReadFamily()
         Module1.privacy = New screen_filter
         OnScreen(Module1.privacy, Sub()
         End Sub, Module1.privacy.Button1)
-        Assert.Equal({"@I5@", "@I6@"}, Marked())
+        Assert.Equal({"@I5@", "@I6@", "@I7@"}, Marked())
         Module1.menu1.activeoption = 5
         Dim l = New screen_perslist, shown As String() = Nothing
         Module1.perslist = l
@@ -372,8 +372,8 @@ Public Class ScreenTests
             shown = l.DataGridView1.Rows.Cast(Of DataGridViewRow).Where(Function(r) CBool(r.Cells("gemarkeerd").Value)).Select(Function(r) CStr(r.Cells("id").Value)).ToArray()
             l.Button6.PerformClick()
         End Sub, l.Button7)
-        Assert.Equal({"@I5@", "@I6@"}, shown)
-        Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@", "@I7@"}, Marked())
+        Assert.Equal({"@I5@", "@I6@", "@I7@"}, shown)
+        Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@"}, Marked())
     End Sub
 
     ' With only the marriage criterion ticked, the families married less than 75 years ago are
