@@ -63,7 +63,7 @@ Partial Module subs_misc
                 End While
                 ''5.40p
 
-                surnmpart = Mid(namein, InStr(namein, "/") + 1)
+                surnmpart = Mid(nm, InStr(nm, "/") + 1)
                 ' At least two slashes are known here, so this takes the text between the first
                 ' and second slash; anything after the second slash is not carried into the
                 ' result.

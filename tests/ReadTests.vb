@@ -40,8 +40,9 @@ Public Class ReadTests
         Assert.Equal({"Foto's van p.visser@upcmail.nl in 2019,", "met de trouwakte."}, {n1(2).data, n1(3).data})
     End Sub
 
-    ' Plain lines keep what they hold: a name without slashes keeps its text, a Dutch month gives
-    ' its own month, and a MARS line does not cost the family its last line.
+    ' Plain lines keep what they hold: a name without slashes keeps its text, brackets around the
+    ' slashes stay with the surname, a Dutch month gives its own month, and a MARS line does not
+    ' cost the family its last line.
     <Fact>
     Public Sub PlainLinesKeepTheirText()
         StartProgram()
@@ -50,6 +51,7 @@ Public Class ReadTests
         Dim s = Module1.gsets.dc(1)
         Dim jan = s.pers(s.decodepersnum("@I1@", False))
         Assert.Contains(jan.recs, Function(r) r.tag = gedtags.TNAME AndAlso r.data.Trim = "Jan")
+        Assert.Equal("Marie/(Pietersen)/", s.pers(s.decodepersnum("@I2@", False)).name)
         Assert.Equal(New Date(1900, 3, 5), jan.cbirtdate)
         Assert.Contains(s.fams(1).recs, Function(r) r.tag = gedtags.TNOTE AndAlso r.data = "Slotregel")
     End Sub
