@@ -358,10 +358,10 @@ Partial Module subs_misc
         j = j + 1
         If lowerlevs Then
             While i < recsin.GetUpperBound(0)
-                If recsin(i + 1).level <= recsout(j).level Then Exit While
+                If recsin(i + 1).level <= recsout(j - 1).level Then Exit While
                 i = i + 1
 
-                recsout(j).data = recsout(j).data & ",  " & System.Enum.GetName(GetType(gedtags), recsin(i).tag) & ": " & recsin(i).data
+                recsout(j - 1).data = recsout(j - 1).data & ",  " & System.Enum.GetName(GetType(gedtags), recsin(i).tag) & ": " & recsin(i).data
 
             End While
 
