@@ -387,10 +387,10 @@ Partial Module subs_misc
 
             If eerstevervroegdekind > eerstechilddat Then
                 If persoon.sex = "F" Then
-                    If eerstechilddat.Year - eerstevervroegdekind.Year > 55 Then Return False
+                    If eerstevervroegdekind.Year - eerstechilddat.Year > 55 Then Return False
                 End If
                 If persoon.sex = "M" Then
-                    If eerstechilddat.Year - eerstevervroegdekind.Year > 65 Then Return False
+                    If eerstevervroegdekind.Year - eerstechilddat.Year > 65 Then Return False
                 End If
             End If
             Return True

@@ -83,7 +83,8 @@ Public Class SlipTests
     End Sub
 
     ' Duplicates in one file without eliminating (option 1): the report lists the two families with
-    ' the same partners, and leaves out two persons whose first name is a forbidden one ("NN").
+    ' the same partners, and leaves out two persons whose first name is a forbidden one ("NN"), and
+    ' two families whose wife, born 1850, would have married at 74.
     <Fact>
     Public Sub OneFileReportListsDuplicateFamilies()
         StartProgram()
@@ -98,6 +99,7 @@ Public Class SlipTests
         Assert.Contains("dezelfde relatie kunnen betreffen", added)
         Assert.Contains("@F2@", added)
         Assert.DoesNotContain("@I6@", added)
+        Assert.DoesNotContain("@F4@", added)
     End Sub
 
     ' Splitting off a subset (option 7), as the person list does it: after the child is deleted there,
