@@ -368,8 +368,7 @@ Partial Module subs_misc
                 Try
                     chilp = .pers(.decodepersnum(relatie.chilid(i), False))
 
-                    If chilp.abirtdate <> "" Then lateststart(chilp.abirtdate, wstartdatum, s)
-                    wstartdatum = s
+                    If chilp.abirtdate <> "" Then lateststart(chilp.abirtdate, wstartdatum, s) : wstartdatum = s
                 Catch
                     ' The failing child id is passed to removeline and i is stepped back so the
                     ' same index is read again on the next pass.

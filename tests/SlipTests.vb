@@ -84,7 +84,8 @@ Public Class SlipTests
 
     ' Duplicates in one file without eliminating (option 1): the report lists the two families with
     ' the same partners, and leaves out two persons whose first name is a forbidden one ("NN"), and
-    ' two families whose wife, born 1850, would have married at 74.
+    ' two families whose wife, born 1850, would have married at 74 (their children have no birth
+    ' date).
     <Fact>
     Public Sub OneFileReportListsDuplicateFamilies()
         StartProgram()
