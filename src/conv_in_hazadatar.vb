@@ -121,8 +121,8 @@ Module conv_in_hazadatar
                 getinidata()
             End If
             actiondone = 0
-            ' The output has a fixed 1000 slots. A write past slot 1000 throws and ends in the
-            ' Catch below, and handlers write up to four slots ahead of j.
+            ' The output starts with 1000 slots; the main loop adds more before the handlers, which
+            ' write up to four slots ahead of j, can pass its end.
             ReDim recsout(1000)
             For i = 1 To recsout.GetUpperBound(0)
                 recsout(i).data = ""
@@ -158,6 +158,12 @@ Module conv_in_hazadatar
             livingfound = False
             isindi = False
             Do While i <= recsin.GetUpperBound(0)
+                If j + 4 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
                 ' Missing data becomes an empty string so the string tests here and in the
                 ' handlers can run on every record.
                 If recsin(i).data Is Nothing Then

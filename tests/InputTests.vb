@@ -43,6 +43,13 @@ Public Class InputTests
         Assert.True(False, "Not found in order: " & String.Join(" | ", run) & vbLf & String.Join(vbLf, lines))
     End Sub
 
+    ''' <summary>A copy of the sample with the given record added at its end. Returns the copy's path.</summary>
+    Private Shared Function WithRecord(name As String, record As IEnumerable(Of String)) As String
+        Dim copy = Path.Combine(workdir, "long_" & Path.GetFileName(name))
+        File.WriteAllLines(copy, File.ReadAllLines(DataFile(name)).TakeWhile(Function(l) l <> "0 TRLR").Concat(record).Concat({"0 TRLR"}))
+        Return copy
+    End Function
+
     ' The schema stands last in the header, where FTW puts it; the person after it is read too.
     <Fact>
     Public Sub FtwEventsSchemaAndAddress()
@@ -121,9 +128,13 @@ Public Class InputTests
     ' becomes a note one level below its line, and 1 _ALIV J a note after the line before it.
     <Fact>
     Public Sub HazaHeaderWithFixedOptions()
-        Dim lines = ReadAndWrite("in_haza_head.ged", Function(f) TypeOf f Is screen_opts_conv AndAlso DirectCast(f, screen_opts_conv).Problem.Text.Contains("set opties") AndAlso Pick(f, 1))
+        Dim fixedset As Func(Of Form, Boolean) = Function(f) TypeOf f Is screen_opts_conv AndAlso DirectCast(f, screen_opts_conv).Problem.Text.Contains("set opties") AndAlso Pick(f, 1)
+        Dim lines = ReadAndWrite("in_haza_head.ged", fixedset)
         AssertRun(lines, "2 PLAC Haarlem", "3 NOTE volgens doopboek")
         Assert.StartsWith("1 NOTE In leven volgens gegevens van", lines(Array.IndexOf(lines, "1 SEX F") + 1))
+        ' Each address becomes five lines, so this person's converted record passes 1000 lines.
+        lines = ReadAndWrite(WithRecord("in_haza_head.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 200).Select(Function(n) "1 ADDR Kerkstraat " & n & ", Haarlem"))), fixedset)
+        Assert.Equal(200, lines.Count(Function(l) l.StartsWith("2 PLAC Kerkstraat ")))
     End Sub
 
     <Fact>
