@@ -22,7 +22,8 @@ Module conv_in_FTW
     ''' <summary>
     ''' Expands each tag-221 record using the schema records of data set dsnin. A matching template
     ''' becomes a three-record note, and an unmatched one is kept as tag 168. All other records are
-    ''' copied as they are. Both arrays start at index 1, and the output has room for 1000 records.
+    ''' copied as they are. Both arrays start at index 1, and the output starts with room for 1000
+    ''' records and grows as they are added.
     ''' </summary>
     Function ftwresolveschema(ByVal dsnin As Integer, ByVal input() As gedcomrec) As gedcomrec()
 
@@ -35,6 +36,7 @@ Module conv_in_FTW
         Dim lvl1 As String
         j = 1
         For i = 1 To input.GetUpperBound(0)
+            If j + 2 > res.GetUpperBound(0) Then ReDim Preserve res(j + 1000)
             If input(i).level = 0 Then
                 lvl1 = Mid(System.Enum.GetName(GetType(gedtags), input(i).tag), 2) & " "
             End If
@@ -96,6 +98,7 @@ Module conv_in_FTW
                                 lvl = input(i + 1).level
                                 gsets.dc(p).refs(m).reffed = True
                                 For n = 1 To gsets.dc(p).refs(m).numrecords
+                                    If j > res.GetUpperBound(0) Then ReDim Preserve res(j)
                                     res(j) = gsets.dc(p).refs(m).recs(n)
                                     If n = 1 Then
                                         res(j).data = ""
@@ -124,6 +127,8 @@ Module conv_in_FTW
         Dim tempary() As gedcomrec
         Try
             ReDim sobtempary(0) 'tijdelijke array for sources and objects
+            ' The output starts with 1000 slots; the main loop adds more before the handlers, which
+            ' write up to three slots ahead of j, can pass its end.
             ReDim recsout(1000)
             ReDim tempary(0) 'tijdelijke array for chnages in evn
             ' data is preset to "" so concatenation and comparisons on unwritten slots never meet
@@ -147,6 +152,12 @@ Module conv_in_FTW
             livingfound = False
             isindi = False
             Do While i <= recsin.GetUpperBound(0)
+                If j + 4 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
                 actiondone = False
                 If recsin(i).data Is Nothing Then
                     recsin(i).data = ""
