@@ -24,6 +24,8 @@ Friend Module conv_in_reunion
         Try
 
             dsn = dsn
+            ' The output starts with 1000 slots; the main loop adds more before the handlers, which
+            ' write up to two slots ahead of j, can pass its end.
             ReDim recsout(1000)
 
             For i = 1 To recsout.GetUpperBound(0)
@@ -49,7 +51,12 @@ Friend Module conv_in_reunion
             ' i walks recsin and j is the next free slot in recsout; helpers advance both and
             ' leave i on the last record they consumed, because the loop adds one at the end.
             While i <= recsin.GetUpperBound(0)
-
+                If j + 2 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
 
                 ' A missing data value becomes an empty string so later ToLower and concatenation
                 ' calls do not fail on it.
@@ -469,6 +476,7 @@ Friend Module conv_in_reunion
                             ByRef recsin() As gedcomrec,
                             ByRef recsout() As gedcomrec)
 
+        If j > recsout.GetUpperBound(0) Then ReDim Preserve recsout(j)
         recsout(j) = recsin(i)
         j = j + 1
 
