@@ -15,8 +15,8 @@ Module conv_in_melvilin
     Public Sub conversion_in_melvilin(ByVal fsname As String, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec, ByVal dsnin As Integer)
         Try
             dsn = dsnin
-            ' Output has room for 1000 records from index 1; going past that throws, and the Catch
-            ' logs it and stops.
+            ' Output starts with room for 1000 records from index 1; the main loop adds more before
+            ' the handlers, which write up to two slots ahead of j, can pass its end.
             ReDim recsout(1000)
 
             For i = 1 To recsout.GetUpperBound(0)
@@ -36,6 +36,12 @@ Module conv_in_melvilin
             livingfound = False
             isindi = False
             While i <= recsin.GetUpperBound(0)
+                If j + 2 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
                 If i > recsin.GetUpperBound(0) Then
                     Exit While

@@ -96,6 +96,9 @@ Public Class InputTests
         Assert.Contains("1 TITL baron (1850)", lines)
         AssertRun(lines, "1 MARR", "2 NOTE vermoedelijke relatie")
         Assert.Contains("1 NOTE geen relatie", lines)
+        ' Each event with a value becomes two lines, so this person's converted record passes 1000 lines.
+        lines = ReadAndWrite(WithRecord("in_melvilin.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 600).Select(Function(n) "1 EVEN ambt " & n))))
+        Assert.Equal(600, lines.Count(Function(l) l.StartsWith("2 NOTE ambt ")))
     End Sub
 
     <Fact>
