@@ -18,7 +18,8 @@ Module conv_in_gdwin
 Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonconstandstrucs.gedcomrec, ByRef recsout() As commonconstandstrucs.gedcomrec)
         Try
             ' Output starts with room for 1000 records and j is the next free slot, counted from
-            ' 1. A write past index 1000 throws and ends in the Catch below.
+            ' 1. The main loop adds more before the handlers, which write at most one slot past j,
+            ' can pass its end.
             ReDim recsout(1000)
             For i = 1 To recsout.GetUpperBound(0)
                 recsout(i).data = ""
@@ -43,6 +44,12 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
 
             'conversions are independant of version
             While i <= recsin.GetUpperBound(0)
+                If j + 1 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
                 ' A missing data value is set to an empty string, so the copy and note handlers
                 ' always get a string.
                 If recsin(i).data Is Nothing Then

@@ -230,6 +230,9 @@ Public Class InputTests
         lines = ReadAndWrite(Path.Combine(rev, "in_gdwin.ged"))
         cDeclares.procopt_enrich = False
         Assert.Equal(3, lines.Count(Function(l) l.EndsWith(" FAM")))
+        ' A family whose long note is followed by a marriage, which gets a TYPE line too.
+        lines = ReadAndWrite(WithRecord("in_gdwin/in_gdwin.ged", {"0 @F9@ FAM", "1 HUSB @I3@", "1 WIFE @I4@"}.Concat(Enumerable.Range(1, 996).Select(Function(n) If(n = 1, "1 NOTE Kroniek", "2 CONT regel " & n))).Concat({"1 MARR"})))
+        AssertRun(lines, "1 MARR", "2 TYPE Civil", "0 TRLR")
     End Sub
 
     <Fact>
