@@ -29,7 +29,8 @@ Module conv_in_progen
         Try
             dsn = dsnin
 
-            ' Output starts with room for 1000 records, numbered from 1.
+            ' Output starts with room for 1000 records, numbered from 1. The main loop adds more
+            ' before the handlers, which write at most one slot past j, can pass its end.
             ReDim recsout(1000)
             For i = 1 To recsout.GetUpperBound(0)
                 recsout(i).data = ""
@@ -50,6 +51,12 @@ Module conv_in_progen
             ' The upper bound is read again on every pass because the PHON and ADDR handlers may
             ' insert records into recsin.
             Do While i <= recsin.GetUpperBound(0)
+                If j + 1 > recsout.GetUpperBound(0) Then
+                    ReDim Preserve recsout(j + 1000)
+                    For k As Integer = j To recsout.GetUpperBound(0)
+                        recsout(k).data = ""
+                    Next
+                End If
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
                 currentlevel = recsin(i).level
                 'get the right part for the current level, up till the first blank (does not matter for most code but for unknown tags there really is a blank between tag and actual data)

@@ -157,6 +157,9 @@ Public Class InputTests
         AssertRun(lines, "1 MARR", "2 DATE 04 Apr 1905", "2 TYPE Civil")
         Assert.Contains("2 NOTE Godsdienst: NH", lines)
         AssertRun(lines, "1 EVEN", "2 TYPE Living together")
+        ' A family whose long note is followed by a marriage, which gets a TYPE line too.
+        lines = ReadAndWrite(WithRecord("in_progen.ged", {"0 @F9@ FAM", "1 HUSB @I1@"}.Concat(Enumerable.Range(1, 997).Select(Function(n) If(n = 1, "1 NOTE Kroniek", "2 CONT regel " & n))).Concat({"1 MARR"})))
+        AssertRun(lines, "1 MARR", "2 TYPE Civil", "0 TRLR")
     End Sub
 
     <Fact>
