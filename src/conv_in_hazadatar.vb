@@ -230,8 +230,8 @@ Module conv_in_hazadatar
                             ' tell the first name from later ones.
                             Case "INDI"
                                 numnames = 0
-                                recnochange(i, j, recsin, recsout)
                                 procedure_deadoralive(i, j, recsin, recsout, isindi)
+                                recnochange(i, j, recsin, recsout)
                                 isindi = True
                             Case "INDI ADDR"
                                 proc_addr(fsname, i, j, recsin, recsout)
