@@ -152,12 +152,7 @@ Module conv_in_FTW
             livingfound = False
             isindi = False
             Do While i <= recsin.GetUpperBound(0)
-                If j + 4 > recsout.GetUpperBound(0) Then
-                    ReDim Preserve recsout(j + 1000)
-                    For k As Integer = j To recsout.GetUpperBound(0)
-                        recsout(k).data = ""
-                    Next
-                End If
+                growrecsout(recsout, j, 4)
                 actiondone = False
                 If recsin(i).data Is Nothing Then
                     recsin(i).data = ""

@@ -44,12 +44,7 @@ Public Sub conversion_in_gdwin(ByVal fsname As String, ByRef recsin() As commonc
 
             'conversions are independant of version
             While i <= recsin.GetUpperBound(0)
-                If j + 1 > recsout.GetUpperBound(0) Then
-                    ReDim Preserve recsout(j + 1000)
-                    For k As Integer = j To recsout.GetUpperBound(0)
-                        recsout(k).data = ""
-                    Next
-                End If
+                growrecsout(recsout, j, 1)
                 ' A missing data value is set to an empty string, so the copy and note handlers
                 ' always get a string.
                 If recsin(i).data Is Nothing Then

@@ -36,12 +36,7 @@ Module conv_in_melvilin
             livingfound = False
             isindi = False
             While i <= recsin.GetUpperBound(0)
-                If j + 2 > recsout.GetUpperBound(0) Then
-                    ReDim Preserve recsout(j + 1000)
-                    For k As Integer = j To recsout.GetUpperBound(0)
-                        recsout(k).data = ""
-                    Next
-                End If
+                growrecsout(recsout, j, 2)
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
                 If i > recsin.GetUpperBound(0) Then
                     Exit While

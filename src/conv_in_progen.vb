@@ -51,12 +51,7 @@ Module conv_in_progen
             ' The upper bound is read again on every pass because the PHON and ADDR handlers may
             ' insert records into recsin.
             Do While i <= recsin.GetUpperBound(0)
-                If j + 1 > recsout.GetUpperBound(0) Then
-                    ReDim Preserve recsout(j + 1000)
-                    For k As Integer = j To recsout.GetUpperBound(0)
-                        recsout(k).data = ""
-                    Next
-                End If
+                growrecsout(recsout, j, 1)
                 If recsin(i).data Is Nothing Then recsin(i).data = ""
                 currentlevel = recsin(i).level
                 'get the right part for the current level, up till the first blank (does not matter for most code but for unknown tags there really is a blank between tag and actual data)

@@ -51,12 +51,7 @@ Friend Module conv_in_reunion
             ' i walks recsin and j is the next free slot in recsout; helpers advance both and
             ' leave i on the last record they consumed, because the loop adds one at the end.
             While i <= recsin.GetUpperBound(0)
-                If j + 2 > recsout.GetUpperBound(0) Then
-                    ReDim Preserve recsout(j + 1000)
-                    For k As Integer = j To recsout.GetUpperBound(0)
-                        recsout(k).data = ""
-                    Next
-                End If
+                growrecsout(recsout, j, 2)
 
                 ' A missing data value becomes an empty string so later ToLower and concatenation
                 ' calls do not fail on it.

@@ -256,6 +256,18 @@ Partial Module subs_misc
         End If
     End Sub
     ''' <summary>
+    ''' Before a handler writes up to ahead slots past j: when those pass the end of recsout, it
+    ''' grows by 1000 slots and the slots from j on get empty data, as the input converters preset
+    ''' their first 1000.
+    ''' </summary>
+    Sub growrecsout(ByRef recsout() As commonconstandstrucs.gedcomrec, ByVal j As Integer, ByVal ahead As Integer)
+        If j + ahead <= recsout.GetUpperBound(0) Then Exit Sub
+        ReDim Preserve recsout(j + 1000)
+        For k As Integer = j To recsout.GetUpperBound(0)
+            recsout(k).data = ""
+        Next
+    End Sub
+    ''' <summary>
     ''' Copies record i to position j of the output. Because j is ByRef, the caller's j moves on,
     ''' while i is left unchanged.
     ''' </summary>
