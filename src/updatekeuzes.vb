@@ -117,8 +117,8 @@ Public Class updatekeuzes
     Private Sub updatekeuzes_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         ' tagmetrules holds each tag once between underscores; for example, NAME and BIRT give
         ' "_NAME__BIRT_". InStr returns 0 for a tag not yet listed. This runs on every close,
-        ' whichever button was used.
-        For Each dr As DataRow In Dataset21.handmatige_keuzes.Rows
+        ' whichever button was used. Select() leaves out the rows deleted in the grid.
+        For Each dr As DataRow In Dataset21.handmatige_keuzes.Select()
             If InStr(tagmetrules, "_" + dr("tag") + "_") <= 0 Then
                 tagmetrules += "_" + dr("tag") + "_"
             End If

@@ -132,6 +132,23 @@ Public Class ScreenTests
             cDeclares.filenamekeuzes = ""
         End Try
         Assert.Equal("_OCCU__PLAC_", cDeclares.tagmetrules)
+        ' Closed with the window's own button after a row was deleted (the Delete key), the form
+        ' closes and lists the tags of the rows left.
+        cDeclares.filenamekeuzes = gxl : cDeclares.tagmetrules = ""
+        Try
+            Module1.keuzes = New updatekeuzes
+            Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
+            OnScreen(Module1.keuzes, Sub()
+                grid.Focus()
+                grid.CurrentCell = grid.Rows(0).Cells("tag")
+                grid.Rows(0).Selected = True
+                GetType(DataGridView).GetMethod("ProcessDeleteKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {Keys.Delete})
+                Module1.keuzes.Close()
+            End Sub, Module1.keuzes.Button2)
+        Finally
+            cDeclares.filenamekeuzes = ""
+        End Try
+        Assert.Equal("_PLAC_", cDeclares.tagmetrules)
     End Sub
 
     ' A choices row marked "gebruik bij inlezen" is applied when the next file is read
