@@ -958,9 +958,9 @@ Module conv_out_melvilin
             ' placeholder place gedouttext(84).
             If marnum = 2 Then
                 For jh = 1 To 2
-                    If types(jh).ToUpper = "RELIGIOUS" And places(jh) Is Nothing And dates(jh) Is Nothing Then
+                    If UCase(types(jh)) = "RELIGIOUS" And places(jh) Is Nothing And dates(jh) Is Nothing Then
                         ih = 3 - jh
-                        If types(ih).ToUpper = "CIVIL" Then
+                        If UCase(types(ih)) = "CIVIL" Then
                             If dates(ih) IsNot Nothing Then
                                 insertgedcomrec(recsout, trbsline(jh) + 1, , 2)
                                 j = j + 2
