@@ -495,13 +495,13 @@ Module conv_out_kstableau
             ' has neither, both events get the placeholder place gedouttext(84).
             If alternfamcountr = 2 Then
                 For alt1 = 1 To 2
-                    If althus(alt1).ToUpper = "RELIGIOUS" And husbandmotherplace(alt1) Is Nothing And husbandmotherdate(alt1) Is Nothing Then
+                    If UCase(althus(alt1)) = "RELIGIOUS" And husbandmotherplace(alt1) Is Nothing And husbandmotherdate(alt1) Is Nothing Then
                         Dim alt2 As Integer
 
                         ' Maps 1 to 2 and 2 to 1, so alt2 is always the other event.
                         alt2 = 3 - alt1
 
-                        If althus(alt2).ToUpper = "CIVIL" Then 'inject date in other family event , if possible
+                        If UCase(althus(alt2)) = "CIVIL" Then 'inject date in other family event , if possible
                             If husbandmotherdate(alt2) Is Nothing = False Then
 
                                 ' Two slots open right after the religious event line, for the
