@@ -498,12 +498,12 @@ Elim_pers_at_rel_name:
                     ' And binds tighter than OrElse, so a candidate scoring perc_equalvalue or
                     ' more always passes. One scoring below that passes only if meetcriteria is
                     ' true and the score is above a third of perc_equalvalue. A true brosys always
-                    ' stops. With perc_equalvalue 60, a score of 30 needs meetcriteria and a score
-                    ' of 15 never passes. Exit For ends the scan of all remaining candidates of
-                    ' this person, not just this one.
+                    ' rejects. With perc_equalvalue 60, a score of 30 needs meetcriteria and a score
+                    ' of 15 never passes. Continue For drops only this candidate; the scan goes on
+                    ' with the remaining candidates of this person.
                     If Not (meetcriteria(dsn1, cim, scountb, dsn2, False) And mv > perc_equalvalue / 3) And mv < perc_equalvalue OrElse brosys(dsn1, cim, scountb, dsn2) Then
 
-                        Exit For
+                        Continue For
 
                     End If
 

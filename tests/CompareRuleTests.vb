@@ -57,10 +57,17 @@ Public Class CompareRuleTests
         Dim jan = s.decodepersnum("@I3@", False), klaas = s.decodepersnum("@I4@", False), piet = s.decodepersnum("@I1@", False)
         s.pers(jan).fatherid = "@I1@" : s.pers(jan).motherid = "@I2@"
         s.pers(klaas).fatherid = "@I1@" : s.pers(klaas).motherid = "@I2@"
+        Dim brother = s.decodepersnum("@I5@", False)
+        s.pers(brother).fatherid = "@I1@" : s.pers(brother).motherid = "@I2@"
         Assert.True(subs_misc.brosys(1, jan, klaas, 1))
         Assert.False(subs_misc.brosys(1, jan, piet, 1))
         Assert.Equal(100, subs_misc.calcmatch(jan, jan, 1, 1))
         Assert.True(subs_misc.calcmatch(jan, klaas, 1, 1) < cDeclares.perc_equalvalue)
+        ' The candidates getmatches keeps for Jan: his brother of the same name, listed before the
+        ' copy of Jan, is passed over and the copy stays.
+        Dim bmv1() As Integer = Nothing, bmv2() As Integer = Nothing
+        subs_misc.getmatches(1, 1, bmv1, bmv2, True, 1)
+        Assert.True(s.pers(jan).maybesameas.contains("@I6@"), s.pers(jan).maybesameas.values)
     End Sub
 
     ' rangesoverlap: a year with a qualifier is that year, not its January, so it overlaps a day
