@@ -309,7 +309,7 @@ skiploop:
         ElseIf beststart <> CDate(Nothing) Then
             minenddate = beststart
         End If
-        If secondstartdate <> CDate(Nothing) And (InStr(t(1), "ABT") > 0 Or InStr(t(1), "EST") > 0) Then
+        If secondstartdate <> CDate(Nothing) And (InStr(t(2), "ABT") > 0 Or InStr(t(2), "EST") > 0) Then
             If y(2) > 0 Then
                 firststartdate = DateAdd(DateInterval.Day, 15, secondstartdate)
             ElseIf j(2) > 0 Then
@@ -320,7 +320,7 @@ skiploop:
         ElseIf secondstartdate <> CDate(Nothing) Then
             firststartdate = secondstartdate
         End If
-        If bestend <> CDate(Nothing) And (InStr(t(1), "ABT") > 0 Or InStr(t(1), "EST") > 0) Then
+        If bestend <> CDate(Nothing) And (InStr(t(3), "ABT") > 0 Or InStr(t(3), "EST") > 0) Then
             If y(3) > 0 Then
                 maxstartdate = DateAdd(DateInterval.Day, -15, bestend)
             ElseIf j(3) > 0 Then

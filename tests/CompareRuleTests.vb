@@ -81,6 +81,11 @@ Public Class CompareRuleTests
         Assert.True(subs_misc.rangesoverlap("5 MAY 1882", "EST 1882", overlap))
         Assert.True(subs_misc.rangesoverlap("12 JAN 1920", "1920", overlap))
         Assert.Equal("12 JAN 1920", overlap.Trim().ToUpper())
+        ' An approximate date is widened by its own qualifier, not by the other date's: ten days
+        ' apart, an exact date and an approximate one overlap, in either order and at either end.
+        Assert.True(subs_misc.rangesoverlap("10 JAN 1850", "ABT 20 JAN 1850", overlap))
+        Assert.True(subs_misc.rangesoverlap("ABT 20 JAN 1850", "10 JAN 1850", overlap))
+        Assert.True(subs_misc.rangesoverlap("BETWEEN 1849 AND ABT 20 DEC 1850", "25 DEC 1850", overlap))
     End Sub
 
     ' formatdate writes the month in English whatever the machine's locale: under a Dutch one
