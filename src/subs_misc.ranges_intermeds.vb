@@ -332,7 +332,7 @@ skiploop:
             maxstartdate = bestend
         End If
         If secondenddate <> CDate(Nothing) And (InStr(t(4), "ABT") > 0 Or InStr(t(4), "EST") > 0) Then
-            If secondenddate <> CDate(Nothing) And (InStr(t(1), "ABT") > 0 Or InStr(t(1), "EST") > 0) Then
+            If secondenddate <> CDate(Nothing) And (InStr(t(4), "ABT") > 0 Or InStr(t(4), "EST") > 0) Then
                 If y(4) > 0 Then
                     firstenddate = DateAdd(DateInterval.Day, 15, secondenddate)
                 ElseIf j(4) > 0 Then

@@ -85,6 +85,7 @@ Public Class CompareRuleTests
         ' apart, an exact date and an approximate one overlap, in either order and at either end.
         Assert.True(subs_misc.rangesoverlap("10 JAN 1850", "ABT 20 JAN 1850", overlap))
         Assert.True(subs_misc.rangesoverlap("ABT 20 JAN 1850", "10 JAN 1850", overlap))
+        Assert.True(subs_misc.rangesoverlap("25 DEC 1850", "ABT 20 DEC 1850", overlap))
         Assert.True(subs_misc.rangesoverlap("BETWEEN 1849 AND ABT 20 DEC 1850", "25 DEC 1850", overlap))
     End Sub
 
