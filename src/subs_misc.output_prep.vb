@@ -199,7 +199,7 @@ Partial Module subs_misc
     Function famsnumtoidstring(ByVal famsnum As Integer, ByVal dsn As Integer) As String
         'convert sequential number of FAM to ID string for export
         Dim husbrin, wiferin, outstr As String
-        Dim husbseqnum, wifeseqnum As Integer
+        Dim husbseqnum, wifeseqnum, dsncounter As Integer
         If idtorin = -1 Then
             If dialect_out Is Nothing Then
                 idtorin = 2
@@ -252,7 +252,10 @@ Partial Module subs_misc
                 Return gsets.dc(dsn).fams(famsnum).origid
             End Try
         Else
-            ' Unlike person IDs, no offset for earlier data sets is added here.
+            ' As for person IDs, the family counts of all earlier data sets are added.
+            For dsncounter = 1 To dsn - 1
+                famsnum = famsnum + gsets.dc(dsncounter).numrelations
+            Next
             Return "@F" & famsnum.ToString & "@"
         End If
     End Function
