@@ -365,6 +365,8 @@ Module conv_in_FTW
                                         sobtempary(sobtempary.GetUpperBound(0)) = recsin(i)
                                     End If
                                 Loop
+                            Else
+                                recnochange(i, j, recsin, recsout)
                             End If
                         Case "FAM MARR TYPE"
                             If ((InStr(recsin(i).data.ToLower, "scheid") > 0) Or (InStr(recsin(i).data.ToLower, "divor") > 0)) Then
