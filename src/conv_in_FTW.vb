@@ -228,7 +228,7 @@ Module conv_in_FTW
                     Loop
                     ReDim Preserve recsin(recsin.GetUpperBound(0) + tempary.GetUpperBound(0))
                     For l = tempary.GetUpperBound(0) To 1 Step -1
-                        recsin(recsin.GetUpperBound(0) - l + 1) = tempary(l) 'add the record again
+                        recsin(recsin.GetUpperBound(0) - tempary.GetUpperBound(0) + l) = tempary(l) 'add the record again
                     Next
                     ReDim tempary(0)
                 End If

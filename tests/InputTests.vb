@@ -66,6 +66,8 @@ Public Class InputTests
         AssertRun(lines, "1 CHIL @I3@", "2 PEDI Adopted")
         ' A family event that is no divorce keeps its own EVEN line above its details.
         AssertRun(lines, "1 EVEN", "2 TYPE verloving", "2 DATE 1874")
+        ' A picture under a source citation moves to the person's end, above its own details.
+        AssertRun(lines, "1 OBJE", "2 FORM jpg", "2 FILE akte.jpg")
         ' Each address becomes three lines, so this person's converted record passes 1000 lines.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 400).Select(Function(n) "1 ADDR Dorpsweg " & n))))
         Assert.Equal(400, lines.Count(Function(l) l.StartsWith("3 CONT Dorpsweg ")))
