@@ -213,17 +213,18 @@ Module conv_in_FTW
                     Loop
                 End If
                 ' Copies this record and the ones after it, stopping once the next record is at
-                ' level 3 or less. Each copy is raised by level - 1, so a level-3 record becomes 1
-                ' and its level-4 child becomes 2. The copies are appended to the end of recsin
-                ' and processed again after everything else.
+                ' this record's level or less. Each copy is raised by level - 1, so a level-3
+                ' record becomes 1 and its level-4 child becomes 2. The copies are appended to the
+                ' end of recsin and processed again after everything else; the originals are not
+                ' written.
                 If (recsin(i).tag = 172 And recsin(i).level > 1) Then
                     Dim hlvl As Integer = recsin(i).level - 1
                     Dim l As Integer
-                    Do While i < recsin.GetUpperBound(0)
+                    Do While i <= recsin.GetUpperBound(0)
                         ReDim Preserve tempary(tempary.GetUpperBound(0) + 1)
                         tempary(tempary.GetUpperBound(0)) = recsin(i)
                         tempary(tempary.GetUpperBound(0)).level -= hlvl
-                        If recsin(i + 1).level <= 3 Then Exit Do
+                        If i = recsin.GetUpperBound(0) OrElse recsin(i + 1).level <= hlvl + 1 Then Exit Do
                         i += 1
                     Loop
                     ReDim Preserve recsin(recsin.GetUpperBound(0) + tempary.GetUpperBound(0))
@@ -231,6 +232,7 @@ Module conv_in_FTW
                         recsin(recsin.GetUpperBound(0) - tempary.GetUpperBound(0) + l) = tempary(l) 'add the record again
                     Next
                     ReDim tempary(0)
+                    actiondone = True
                 End If
                 If (actiondone = False) Then
                     Select Case totallevel(currentlevel)

@@ -68,6 +68,10 @@ Public Class InputTests
         AssertRun(lines, "1 EVEN", "2 TYPE verloving", "2 DATE 1874")
         ' A picture under a source citation moves to the person's end, above its own details.
         AssertRun(lines, "1 OBJE", "2 FORM jpg", "2 FILE akte.jpg")
+        ' Nothing of it stays at the old place, and a picture at a record's end or one level higher moves whole.
+        AssertRun(lines, "2 SOUR Doopboek Urk", "1 EVEN")
+        AssertRun(lines, "2 SOUR Akte", "1 OBJE", "2 FILE dood.jpg")
+        AssertRun(lines, "1 BURI", "1 OBJE", "2 FILE graf.jpg")
         ' Each address becomes three lines, so this person's converted record passes 1000 lines.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 400).Select(Function(n) "1 ADDR Dorpsweg " & n))))
         Assert.Equal(400, lines.Count(Function(l) l.StartsWith("3 CONT Dorpsweg ")))
