@@ -342,9 +342,9 @@ Module conv_in_FTW
                             recnochange(i, j, recsin, recsout)
                             recsout(j - 1).tag = 168
                         Case "FAM EVEN"
-                            ' The divorce test reads the next record's data and looks for "scheid"
-                            ' or "divor", ignoring case.
-                            If ((InStr(recsin(i + 1).data.ToLower, "scheid") > 0) Or (InStr(recsin(i + 1).data.ToLower, "divor") > 0)) Then
+                            ' The divorce test reads the next record's data, when there is one, and
+                            ' looks for "scheid" or "divor", ignoring case.
+                            If i < recsin.GetUpperBound(0) AndAlso ((InStr(recsin(i + 1).data.ToLower, "scheid") > 0) Or (InStr(recsin(i + 1).data.ToLower, "divor") > 0)) Then
                                 ' Each family gets one "1 DIV Y" header; FAM EVEN, FAM MARR TYPE
                                 ' and FAM DIV all feed the same list.
                                 If (sobtempary.GetUpperBound(0) = 0) Then

@@ -72,6 +72,9 @@ Public Class InputTests
         AssertRun(lines, "2 SOUR Doopboek Urk", "1 EVEN")
         AssertRun(lines, "2 SOUR Akte", "1 OBJE", "2 FILE dood.jpg")
         AssertRun(lines, "1 BURI", "1 OBJE", "2 FILE graf.jpg")
+        ' A family whose last line is an event with nothing below it.
+        lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @F2@ FAM", "1 HUSB @I3@", "1 EVEN"}))
+        AssertRun(lines, "1 EVEN", "0 TRLR")
         ' Each address becomes three lines, so this person's converted record passes 1000 lines.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 400).Select(Function(n) "1 ADDR Dorpsweg " & n))))
         Assert.Equal(400, lines.Count(Function(l) l.StartsWith("3 CONT Dorpsweg ")))
