@@ -447,32 +447,30 @@ Module conv_in_FTW
     End Sub
     ''' <summary>
     ''' "natural" writes nothing. When the next record has the same data, ignoring case, the pair
-    ''' collapses into one tag-177 record with the next record's level and data. Otherwise only this
-    ''' record is written, prefixed "(M) " for tag 78 and "(F) " for any other tag. For example,
-    ''' Adopted twice gives one "Adopted". Nothing is written when this is the last record.
+    ''' collapses into one tag-177 record with the next record's level and data. Otherwise, also when
+    ''' this is the last record, only this record is written, prefixed "(M) " for tag 78 and "(F) "
+    ''' for any other tag. For example, Adopted twice gives one "Adopted".
     ''' </summary>
     Private Sub procmfrel(ByRef i As Integer, ByRef j As Integer, ByRef recsin() As gedcomrec, ByRef recsout() As gedcomrec)
         Select Case recsin(i).data.ToLower()
             Case "natural"
 
             Case Else
-                If i < recsin.GetUpperBound(0) Then
-                    If recsin(i + 1).data.ToLower = recsin(i).data.ToLower Then
-                        i = i + 1
-                        recsout(j).level = recsin(i).level
-                        recsout(j).tag = 177
-                        recsout(j).data = recsin(i).data
-                        j = j + 1
+                If i < recsin.GetUpperBound(0) AndAlso recsin(i + 1).data.ToLower = recsin(i).data.ToLower Then
+                    i = i + 1
+                    recsout(j).level = recsin(i).level
+                    recsout(j).tag = 177
+                    recsout(j).data = recsin(i).data
+                    j = j + 1
+                Else
+                    recsout(j).level = recsin(i).level
+                    recsout(j).tag = 177
+                    If recsin(i).tag = 78 Then
+                        recsout(j).data = "(M) " & recsin(i).data
                     Else
-                        recsout(j).level = recsin(i).level
-                        recsout(j).tag = 177
-                        If recsin(i).tag = 78 Then
-                            recsout(j).data = "(M) " & recsin(i).data
-                        Else
-                            recsout(j).data = "(F) " & recsin(i).data
-                        End If
-                        j = j + 1
+                        recsout(j).data = "(F) " & recsin(i).data
                     End If
+                    j = j + 1
                 End If
         End Select
     End Sub

@@ -75,6 +75,9 @@ Public Class InputTests
         ' A family whose last line is an event with nothing below it.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @F2@ FAM", "1 HUSB @I3@", "1 EVEN"}))
         AssertRun(lines, "1 EVEN", "0 TRLR")
+        ' A family whose last line is a child's tie to the mother.
+        lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @F3@ FAM", "1 WIFE @I2@", "1 CHIL @I3@", "2 _FREL Natural", "2 _MREL Adopted"}))
+        AssertRun(lines, "2 PEDI (M) Adopted", "0 TRLR")
         ' Each address becomes three lines, so this person's converted record passes 1000 lines.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/"}.Concat(Enumerable.Range(1, 400).Select(Function(n) "1 ADDR Dorpsweg " & n))))
         Assert.Equal(400, lines.Count(Function(l) l.StartsWith("3 CONT Dorpsweg ")))
