@@ -1612,7 +1612,7 @@ Module conv_uit_oedipus
         Next
 
         'compose data in tekst
-        If ptr <> "" Or phon <> "" Or addr1 <> "" Or addr2 <> "" Or post <> "" Or stae <> "" Then
+        If ptr <> "" Or phon <> "" Or addr1 <> "" Or addr2 <> "" Or post <> "" Or stae <> "" Or cont <> "" Or date1 <> "" Then
             recsout(j).level = 1
             recsout(j).tag = 168
             recsout(j).data = "Adres: " + ptr
@@ -1630,7 +1630,8 @@ Module conv_uit_oedipus
         If date1 <> "" Then recsout(j).data += " (" + date1 + ")"
 
 
-        j = j + 1
+        ' Only a written address line is passed; a residence with none leaves slot j blank.
+        If recsout(j).level = 1 Then j = j + 1
 
         If sour <> "" Then
             recsout(j).level = 1
