@@ -1637,6 +1637,7 @@ Module conv_uit_oedipus
             recsout(j).level = 1
             recsout(j).tag = 168
             recsout(j).data = upfirst(gedouttext(72)) + " " + gedouttext(87) + ": " + sour
+            j = j + 1
         End If
 
 

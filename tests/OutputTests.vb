@@ -122,9 +122,10 @@ Public Class OutputTests
         Assert.Contains("2 SOUR Doopboek Amsterdam", Rec(lines, "@I1@"))
         Assert.Equal({"1 MARR", "2 TYPE Civil", "2 DATE ABT 1950"}, Rec(lines, "@F2@").Skip(3))
         ' A residence with only a date gets an address line of its date, one with only a note its
-        ' note alone; no blank line is left, so the bare baptism is dropped as at the end.
-        Assert.Equal({"1 NOTE Adres:  (1920)", "1 NOTE (woonplaats) Woonde bij zijn oom.", "1 NOTE Adres: Kerkstraat 5 Delft", "1 FAMS @F1@", "1 DEAT"},
-                     After(Rec(WriteOut("Radio_oedipus", "out_resi.ged"), "@I1@"), "2 DATE 02 Feb 1890", 5))
+        ' note alone; no blank line is left, so the bare baptism is dropped as at the end. A
+        ' residence's source follows its address line.
+        Assert.Equal({"1 NOTE Adres:  (1920)", "1 NOTE (woonplaats) Woonde bij zijn oom.", "1 NOTE Adres: Kerkstraat 5 Delft", "1 NOTE Bron woonplaats: Bevolkingsregister Delft", "1 FAMS @F1@", "1 DEAT"},
+                     After(Rec(WriteOut("Radio_oedipus", "out_resi.ged"), "@I1@"), "2 DATE 02 Feb 1890", 6))
     End Sub
 
     <Fact>
