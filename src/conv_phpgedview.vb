@@ -636,8 +636,8 @@ Module conv_phpgedview
             End If
             k = k + 1
         Loop
-        ' Only the presence of a date is used: text 67 replaces the date value in the note.
-        If tmpdat <> "" Then tmpdat = gedouttext(67)
+        ' A missing date is replaced by text 67 in the note.
+        If tmpdat = "" Then tmpdat = gedouttext(67)
         marrtext &= varinlitteral(gedouttext(68), tmpdat)
         If plac <> "" Then
             marrtext &= varinlitteral(gedouttext(69), plac)
