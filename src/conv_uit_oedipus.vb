@@ -1213,9 +1213,8 @@ Module conv_uit_oedipus
             recindex += 1
         Loop
 
-        ' The date value itself does not enter the text. A present date is replaced by
-        ' gedouttext(67), and the date part is appended even when it is empty.
-        If date1 <> "" Then date1 = gedouttext(67)
+        ' A missing date is replaced by gedouttext(67) in the text.
+        If date1 = "" Then date1 = gedouttext(67)
         datanotetext += (varinlitteral(gedouttext(68), date1))
         If plac <> "" Then datanotetext += (varinlitteral(gedouttext(69), plac))
         datanotetext += (varinlitteral(gedouttext(70), selnote))
