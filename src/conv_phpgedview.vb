@@ -545,7 +545,7 @@ Module conv_phpgedview
             If recsin(k).tag = gedtags.TMARB Then hasregis = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE REGISTERED" Then isregistered = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE RELIGIOUS" Then isreligious = True
-            If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE PARTNERS" Then isregistered = True
+            If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE PARTNERS" Then ispartners = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE CIVIL" Then iscivil = True
             If (Mid(System.Enum.GetName(GetType(gedtags), recsin(k).tag), 2) & " " & recsin(k).data).ToUpper = "TYPE UNKNOWN" Then unkname = True
 

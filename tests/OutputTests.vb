@@ -99,8 +99,9 @@ Public Class OutputTests
         Assert.Single(Rec(lines, "@I1@"), Function(l) l = "1 BIRT")
         Assert.Equal({"1 MARR", "2 TYPE Civil", "2 DATE 12 May 1924"}, Rec(lines, "@F1@").Skip(3).Take(3))
         Assert.Equal({"0 @F2@ FAM", "1 HUSB @I3@", "1 WIFE @I4@", "1 MARR", "2 TYPE Civil", "2 DATE ABT 1950"}, Rec(lines, "@F2@"))
-        ' A banns event becomes a family note that keeps its date and place.
-        Assert.Contains(Rec(WriteOut("Radio_phpgedview", "out_partners.ged"), "@F1@"), Function(l) l.StartsWith("2 NOTE Op 01 Mar 1990 te Delft: "))
+        ' A banns event becomes a family note that keeps its date and place, and names a
+        ' cohabitation (type Partners) as such.
+        Assert.Contains("2 NOTE Op 01 Mar 1990 te Delft: samenlevingscontract.", Rec(WriteOut("Radio_phpgedview", "out_partners.ged"), "@F1@"))
         ' Completing the families gives a marriage with neither date nor place an unknown place,
         ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
         cDeclares.procopt_completefams = 2
