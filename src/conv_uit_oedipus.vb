@@ -1109,16 +1109,16 @@ Module conv_uit_oedipus
             If recsin(recindex).tag = 161 Then fivar = True
             If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE REGISTERED" Then partnersfound = True
             If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE RELIGIOUS" Then relfound = True
-            If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE PARTNERS" Then partnersfound = True
+            If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE PARTNERS" Then uhusbfound = True
             If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE CIVIL" Then civilfound = True
             If (Mid(GetName(GetType(gedtags), recsin(recindex).tag), 2) + " " + recsin(recindex).data).ToUpper = "TYPE UNKNOWN" Then unknfound = True
             recindex += 1
         Loop
         'indien vastgesteld welk datanote nodig is dit nu bepalen
         If partnersfound = False And uhusbfound = False And relfound = False And civilfound = False Then unknfound = True
-        ' Religious or civil types give gedouttext(61), partners or registered types give 63, and
-        ' any other case gives 61. When tags 163 and 161 were both seen, the MARB text (datanote1)
-        ' uses 60, or 62 for partners, instead.
+        ' Religious or civil types give gedouttext(61), registered types give 63, partners types
+        ' give 64, and any other case gives 61. When tags 163 and 161 were both seen, the MARB
+        ' text (datanote1) uses 60, or 62 for registered or partners, instead.
         If relfound = True Or civilfound = True Then
             If uinfofound And fivar Then
                 datanote1 = gedouttext(60)

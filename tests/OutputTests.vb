@@ -129,8 +129,9 @@ Public Class OutputTests
         ' residence's source follows its address line.
         Assert.Equal({"1 NOTE Adres:  (1920)", "1 NOTE (woonplaats) Woonde bij zijn oom.", "1 NOTE Adres: Kerkstraat 5 Delft", "1 NOTE Bron woonplaats: Bevolkingsregister Delft", "1 FAMS @F1@", "1 DEAT"},
                      After(Rec(WriteOut("Radio_oedipus", "out_resi.ged"), "@I1@"), "2 DATE 02 Feb 1890", 6))
-        ' A banns event becomes a family note that keeps its date and place.
-        Assert.Contains(Rec(WriteOut("Radio_oedipus", "out_partners.ged"), "@F1@"), Function(l) l.StartsWith("2 NOTE Op 01 Mar 1990 te Delft: "))
+        ' A banns event becomes a family note that keeps its date and place, and names a
+        ' cohabitation (type Partners) as such.
+        Assert.Contains("2 NOTE Op 01 Mar 1990 te Delft: samenlevingscontract.", Rec(WriteOut("Radio_oedipus", "out_partners.ged"), "@F1@"))
     End Sub
 
     <Fact>
