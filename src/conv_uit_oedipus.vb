@@ -844,12 +844,19 @@ Module conv_uit_oedipus
                                 recsout(marrlocation(mi) + 2).tag = 168
                                 recsout(marrlocation(mi) + 2).data = gedouttext(58)
                             Else
+                                ' With neither on the civil marriage, both get gedouttext(59) as
+                                ' their place; the first insert moves a later marriage down.
                                 insertgedcomrec(recsout, marrlocation(l) + 1, -1, 1)
                                 j += 1
                                 recsout(marrlocation(l) + 1).level = 2
                                 recsout(marrlocation(l) + 1).tag = 180
                                 recsout(marrlocation(l) + 1).data = gedouttext(59)
+                                If marrlocation(l) < marrlocation(mi) Then marrlocation(mi) += 1
                                 insertgedcomrec(recsout, marrlocation(mi) + 1, -1, 1)
+                                j += 1
+                                recsout(marrlocation(mi) + 1).level = 2
+                                recsout(marrlocation(mi) + 1).tag = 180
+                                recsout(marrlocation(mi) + 1).data = gedouttext(59)
                             End If
                             Exit Do
                         End If
