@@ -403,6 +403,8 @@ Module conv_phpgedview
                                 recsout(tmptypl(y) + 1).level = 2
                                 recsout(tmptypl(y) + 1).tag = gedtags.TPLAC
                                 recsout(tmptypl(y) + 1).data = gedouttext(84)
+                                ' The first insert moves a later marriage down by one.
+                                If tmptypl(y) < tmptypl(x) Then tmptypl(x) += 1
                                 insertgedcomrec(recsout, tmptypl(x) + 1)
                                 recsout(tmptypl(x) + 1).level = 2
                                 recsout(tmptypl(x) + 1).tag = gedtags.TPLAC
