@@ -200,8 +200,8 @@ Partial Public Structure gedcomset
             ReDim rnummers(0)
         End If
 
-        ' The first build keys on id. The check below rebuilds keyed on origid whenever the bounds
-        ' disagree with refs or rnummers.
+        ' The first build keys on id. The check below rebuilds keyed on id as well whenever the
+        ' bounds disagree with refs or rnummers.
         If refsids Is Nothing Or forcerebuild Then
             ReDim rnummers(refs.GetUpperBound(0))
             ReDim refsids(refs.GetUpperBound(0))
@@ -217,7 +217,7 @@ Partial Public Structure gedcomset
             ReDim refsids(refs.GetUpperBound(0))
             refsids(0) = "@@" 'to start the sort with.
             For a = 1 To refs.GetUpperBound(0)
-                refsids(a) = refs(a).origid
+                refsids(a) = refs(a).id
                 rnummers(a) = a
             Next a
             Array.Sort(refsids, rnummers)

@@ -47,7 +47,8 @@ Public Class SlipTests
 
     ' Merging a second file (option 4) copies each file into set 0 and then merges duplicate ids:
     ' an association's relation and certainty are no ids and keep their values, and the merge mode
-    ' is given back after the duplicate persons.
+    ' is given back after the duplicate persons. A shared note copied from the first file is found
+    ' by its new id before and after the second file's notes are added.
     <Fact>
     Public Sub MergeCopyKeepsAssociationValuesAndMergeMode()
         StartProgram()
@@ -57,13 +58,19 @@ Public Class SlipTests
         Dim multimedia = cDeclares.multimedtooutput
         ReadFile("slip_asso.ged")
         cDeclares.multimedtooutput = multimedia
+        ReadFile("r16_note.ged", 2)
         Module1.gsets.dc(0) = New gedcomset(0)
         Module1.gsets.dc(0).adddata(1)
+        Assert.True(Module1.gsets.dc(0).decoderefsnum("@f1*N1@ NOTE") > 0)
+        Module1.gsets.dc(0).adddata(2)
         Module1.gsets.dc(0).dubpersid()
         Dim row = Module1.gsets.dc(0).dataset33.asstable.Rows(0)
         Assert.Equal("civil", row("rela"))
         Assert.Equal("2", row("quay"))
         Assert.Equal(-1, CInt(cDeclares.procopt_automatic_merge))
+        Dim s = Module1.gsets.dc(0)
+        Assert.Equal("Getuige bij het huwelijk", s.refs(s.decoderefsnum("@f1*N1@ NOTE")).recs(2).data)
+        Assert.Equal("@f2*N2@", s.refs(s.decoderefsnum("@f2*N2@ NOTE")).recs(1).data)
     End Sub
 
     ' Joining two families as checkduplrels asks it, in merge mode 4 (no questions): a level-1 line
