@@ -349,6 +349,7 @@ Partial Public Class readinput
 					zach = True
 					While zach
 						zach = False
+						curln = 0
 						
 						If Not lo Then
 							

@@ -20,7 +20,8 @@ Public Class SlipTests
     End Sub
 
     ' Two husbands in one family, repaired on reading (option 5): the duplicate question is asked,
-    ' and once it drops one husband the choice of the partner who stays is not asked as well.
+    ' and once it drops one husband the choice of the partner who stays is not asked as well. A
+    ' person who names one parent family twice loses only the repeat and keeps his other one.
     <Fact>
     Public Sub RepairAsksOnceAboutTwoHusbands()
         StartProgram()
@@ -43,6 +44,9 @@ Public Class SlipTests
                                              Return False
                                          End Function)
         Assert.Equal({"dubbel"}, asked)
+        ReadFile("slip_twofamc.ged")
+        Dim s = Module1.gsets.dc(1)
+        Assert.Equal({"@F2@", "@F1@"}, s.pers(s.decodepersnum("@I3@", False)).recs.Where(Function(r) r.tag = gedtags.TFAMC).Select(Function(r) r.data))
     End Sub
 
     ' Merging a second file (option 4) copies each file into set 0 and then merges duplicate ids:
