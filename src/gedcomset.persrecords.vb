@@ -250,7 +250,7 @@ Partial Public Structure gedcomset
                     If marrdates Is Nothing Then
                         If .hasfams Then
                             For Each myrec As gedcomrec In .recs
-                                If myrec.tag = gedtags.TFAMS Then
+                                If myrec.tag = gedtags.TFAMS AndAlso gsets.dc(dsn).decodefamsnum(myrec.data, False) > 0 Then
                                     For Each myrec2 As gedcomrec In gsets.dc(dsn).fams(gsets.dc(dsn).decodefamsnum(myrec.data, False)).recs
                                         With myrec2
                                             If .tag = gedtags.TDATE Then
