@@ -544,7 +544,7 @@ Partial Public Structure gedcomset
                     For ctr = 1 To Me.numrecords
                         ' Only a record whose whole data reads TYPE LIVING matches, in any letter
                         ' case.
-                        If .recs(ctr).data.ToUpper = "TYPE LIVING" Then Return True
+                        If .recs(ctr).data IsNot Nothing AndAlso .recs(ctr).data.ToUpper = "TYPE LIVING" Then Return True
                     Next
                     Return False
                 End With
