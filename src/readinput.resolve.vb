@@ -36,6 +36,7 @@ Partial Public Class readinput
             ' bare family id.
             .fams(famsno).recs(1).data = .fams(famsno).id
             For linenum = 2 To .fams(famsno).numrecords
+                If linenum > .fams(famsno).numrecords Then Exit For
                 ' Anything after the last "@" is cut off. LastIndexOf is zero-based, so adding 1
                 ' gives the length up to and including that "@". For example, "@I12@ xyz" becomes
                 ' "@I12@".
@@ -80,6 +81,7 @@ Partial Public Class readinput
                                 ' key, and the pointer line is dropped from the family.
                                 If refnum <= 0 Then 'non existing reference
                                     removegedcomrec(.fams(famsno).recs, linenum)
+                                    linenum -= 1
                                 End If
 
                             End If
@@ -108,6 +110,7 @@ Partial Public Class readinput
                     ' resolverefs builds for lookups.
                     .refs(refsno).id = .refs(refsno).recs(1).data & " " & Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), .refs(refsno).recs(1).tag), 2)
                     For linenum = 2 To .refs(refsno).numrecords
+                        If linenum > .refs(refsno).numrecords Then Exit For
 
                         If InStr(.refs(refsno).recs(linenum).data, "@") > 0 Then 'is it a dub @-mistake need to check for closing @
                             If InStr(Mid(.refs(refsno).recs(linenum).data, InStr(.refs(refsno).recs(linenum).data, "@") + 1), "@") > 0 Then 'yes dub @-mistake resolve it
@@ -119,6 +122,7 @@ Partial Public Class readinput
                                 refnum = resolverefs(dsn, .refs(refsno).recs(linenum))
                                 If refnum <= 0 Then ' non existing reference
                                     removegedcomrec(.refs(refsno).recs, linenum)
+                                    linenum -= 1
                                 End If
 
                             End If

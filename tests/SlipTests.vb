@@ -5,7 +5,8 @@ Imports System.Windows.Forms
 ''' </summary>
 Public Class SlipTests
     ' Reading repairs the shared records: of two records with one id the second gets "a" in its
-    ' pointer, and a pointer in a shared record that leads nowhere is dropped.
+    ' pointer, and a pointer in a shared record or a family that leads nowhere is dropped, while the
+    ' lines after it stay.
     <Fact>
     Public Sub ReadRenamesDuplicateRefIdAndDropsDanglingPointer()
         StartProgram()
@@ -17,6 +18,10 @@ Public Class SlipTests
         Assert.Equal("@N1a@", s.refs(n).recs(1).data)
         Dim r = s.refs(s.decoderefsnum("@R1@ REPO"))
         Assert.DoesNotContain(r.recs.Skip(1), Function(x) x.tag = gedtags.TOBJE)
+        Assert.Contains(r.recs, Function(x) x.tag = gedtags.TNOTE AndAlso x.data = "Gemeentearchief")
+        Dim f = s.fams(s.decodefamsnum("@F1@", False))
+        Assert.DoesNotContain(f.recs.Skip(1), Function(x) x.tag = gedtags.TNOTE)
+        Assert.Contains(f.recs, Function(x) x.tag = gedtags.TMARR)
     End Sub
 
     ' Two husbands in one family, repaired on reading (option 5): the duplicate question is asked,
