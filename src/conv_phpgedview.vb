@@ -372,9 +372,9 @@ Module conv_phpgedview
             ' 84.
             If tmptypnum = 2 Then
                 For x = 1 To 2
-                    If tmptyp(x).ToUpper = "RELIGIOUS" And tmpplac(x) Is Nothing And tmpdat(x) Is Nothing Then
+                    If UCase(tmptyp(x)) = "RELIGIOUS" And tmpplac(x) Is Nothing And tmpdat(x) Is Nothing Then
                         y = 3 - x
-                        If tmptyp(y).ToUpper = "CIVIL" Then
+                        If UCase(tmptyp(y)) = "CIVIL" Then
                             If Not tmpdat(y) Is Nothing Then
                                 insertgedcomrec(recsout, tmptypl(x) + 1, , 2)
                                 ' Every insert into recsout advances j by the inserted count, so j

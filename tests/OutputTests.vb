@@ -111,7 +111,7 @@ Public Class OutputTests
             Next
             Assert.Equal({"2 TYPE Civil", "2 PLAC datum en plaats onbekend"}, After(Rec(WriteOut("Radio_oedipus", "out_famsnote.ged"), "@F3@"), "1 MARR", 2))
             ' A family whose second marriage has no TYPE is written as it came instead of ending the program.
-            For Each radio In {"radio_Melvilin", "Radio_KSTableau"}
+            For Each radio In {"Radio_phpgedview", "radio_Melvilin", "Radio_KSTableau"}
                 Assert.Equal({"1 MARR", "2 PLAC Leiden"}, Rec(WriteOut(radio, "out_twomarr.ged"), "@F1@").Skip(7))
             Next
             ' A civil and a church marriage, neither with date or place, each get the unknown place.
