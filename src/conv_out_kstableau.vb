@@ -538,7 +538,8 @@ Module conv_out_kstableau
                                 recsout(alternfamsover(alt2) + 1).level = 2
                                 recsout(alternfamsover(alt2) + 1).tag = gedtags.TPLAC
                                 recsout(alternfamsover(alt2) + 1).data = gedouttext(84)
-
+                                ' The first insert moves a later event down by one.
+                                If alternfamsover(alt2) < alternfamsover(alt1) Then alternfamsover(alt1) += 1
                                 insertgedcomrec(recsout, alternfamsover(alt1) + 1, -1, 1)
 
                                 j += 1

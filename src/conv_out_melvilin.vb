@@ -993,7 +993,8 @@ Module conv_out_melvilin
                                 recsout(trbsline(ih) + 1).level = 2
                                 recsout(trbsline(ih) + 1).tag = 180
                                 recsout(trbsline(ih) + 1).data = gedouttext(84)
-
+                                ' The first insert moves a later marriage down by one.
+                                If trbsline(ih) < trbsline(jh) Then trbsline(jh) += 1
                                 insertgedcomrec(recsout, trbsline(jh) + 1)
                                 j += 1
                                 recsout(trbsline(jh) + 1).level = 2

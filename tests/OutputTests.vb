@@ -115,8 +115,10 @@ Public Class OutputTests
                 Assert.Equal({"1 MARR", "2 PLAC Leiden"}, Rec(WriteOut(radio, "out_twomarr.ged"), "@F1@").Skip(7))
             Next
             ' A civil and a church marriage, neither with date or place, each get the unknown place.
-            Assert.Equal({"1 MARR", "2 PLAC onbekende plaats", "2 TYPE civil", "1 MARR", "2 PLAC onbekende plaats", "2 TYPE Religious"},
-                         Rec(WriteOut("Radio_phpgedview", "out_ordi.ged"), "@F1@").Skip(3))
+            For Each radio In {"Radio_phpgedview", "radio_Melvilin", "Radio_KSTableau"}
+                Assert.Equal({"1 MARR", "2 PLAC onbekende plaats", "2 TYPE civil", "1 MARR", "2 PLAC onbekende plaats", "2 TYPE Religious"},
+                             Rec(WriteOut(radio, "out_ordi.ged"), "@F1@").Skip(3))
+            Next
             Assert.Equal({"1 MARR", "2 TYPE civil", "2 PLAC datum en plaats onbekend", "1 MARR", "2 TYPE Religious", "2 PLAC datum en plaats onbekend"},
                          Rec(WriteOut("Radio_oedipus", "out_ordi.ged"), "@F1@").Skip(3))
         Finally
