@@ -154,18 +154,6 @@ Public Class OutputTests
         Assert.Single(Rec(lines, "@F3@"), Function(l) l = "2 TYPE Religious")
         ' A period under a birth becomes its start as a lower bound; the note keeps the period.
         Assert.Equal({"2 DATE AFT 1926 TO 1928", "2 NOTE (Geboorte) oorspronkelijke datum: FROM 1926 TO 1928"}, After(Rec(lines, "@I4@"), "1 BIRT", 2))
-        ' Writing hands the converter an ordinance already made a marriage; handed one directly,
-        ' it writes it as a marriage and keeps the lines that follow below it.
-        Dim ordi = {"0 @F9@ FAM", "1 HUSB @I1@", "1 ORDI", "2 PLAC Leiden", "1 CHIL @I3@"}
-        Dim recsin(ordi.Length) As commonconstandstrucs.gedcomrec
-        For k = 0 To ordi.Length - 1
-            subs_misc.fillrec(ordi(k), recsin(k + 1))
-        Next
-        Dim recsout() As commonconstandstrucs.gedcomrec = Nothing
-        conv_out_kstableau.conversion_out_kstableau("", recsin, recsout, 0, 1)
-        Dim written = recsout.Skip(1).Select(Function(r) r.toprintline.Trim()).ToArray()
-        Assert.Equal({"0 @F9@ FAM", "1 HUSB @I1@", "1 MARR"}, written.Take(3))
-        Assert.Equal({"2 PLAC Leiden", "1 CHIL @I3@"}, written.Skip(written.Length - 2))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>

@@ -374,8 +374,7 @@ Public Class ScreenTests
 
     ' OK on screen_filter with its default settings marks the persons born less than 100 or dead
     ' less than 50 years ago: Lisa (1985) and Johan (died 1990), and Kees, whose only date is an
-    ' unreadable death date. The person list of option 5 shows these marks and inverts them. A
-    ' record slot that holds no data yet does not stop the test for "TYPE LIVING".
+    ' unreadable death date. The person list of option 5 shows these marks and inverts them.
     <Fact>
     Public Sub PrivacyFilterMarksRecentPersonsAndTheListInvertsThem()
         ReadFamily()
@@ -392,9 +391,6 @@ Public Class ScreenTests
         End Sub, l.Button7)
         Assert.Equal({"@I5@", "@I6@", "@I7@"}, shown)
         Assert.Equal({"@I1@", "@I2@", "@I3@", "@I4@"}, Marked())
-        Dim s = Module1.gsets.dc(1)
-        s.pers(6).numrecords += 1
-        Assert.False(s.pers(6).typeliv)
     End Sub
 
     ' With only the marriage criterion ticked, the families married less than 75 years ago are

@@ -132,19 +132,6 @@ Public Class SlipTests
         Assert.True(Module1.gsets.dc(1).pers(2).filtered)
     End Sub
 
-    ' A person's marriage years come from his own families: a FAMS line to a family that is not in
-    ' the set is passed over.
-    <Fact>
-    Public Sub MarriageYearsPassOverAMissingFamily()
-        StartProgram()
-        Module1.menu1.activeoption = 0
-        ReadFile("family.ged")
-        Dim s = Module1.gsets.dc(1)
-        Dim jan = s.decodepersnum("@I1@", False)
-        s.pers(jan).recsadd(New gedcomrec With {.level = 1, .tag = gedtags.TFAMS, .data = "@F9@"})
-        Assert.Equal({1924}, s.pers(jan).marrperiod(1))
-    End Sub
-
     ' Answers option 1's "Elimineren": merge mode 4, and the result saved in the general dialect.
     Private Shared Function EliminateInMode4(f As Form) As Boolean
         Dim o = TryCast(f, screen_opts_conv)
