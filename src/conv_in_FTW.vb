@@ -36,7 +36,7 @@ Module conv_in_FTW
         Dim lvl1 As String
         j = 1
         For i = 1 To input.GetUpperBound(0)
-            If j + 2 > res.GetUpperBound(0) Then ReDim Preserve res(j + 1000)
+            growrecsout(res, j, 2)
             If input(i).level = 0 Then
                 lvl1 = Mid(System.Enum.GetName(GetType(gedtags), input(i).tag), 2) & " "
             End If
@@ -98,7 +98,7 @@ Module conv_in_FTW
                                 lvl = input(i + 1).level
                                 gsets.dc(p).refs(m).reffed = True
                                 For n = 1 To gsets.dc(p).refs(m).numrecords
-                                    If j > res.GetUpperBound(0) Then ReDim Preserve res(j)
+                                    growrecsout(res, j, 0)
                                     res(j) = gsets.dc(p).refs(m).recs(n)
                                     If n = 1 Then
                                         res(j).data = ""

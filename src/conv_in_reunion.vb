@@ -464,20 +464,6 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' Copies record i to slot j and advances only j; the caller moves i.
-    ''' </summary>
-    Private Sub recnochange(ByRef i As Integer,
-                            ByRef j As Integer,
-                            ByRef recsin() As gedcomrec,
-                            ByRef recsout() As gedcomrec)
-
-        If j > recsout.GetUpperBound(0) Then ReDim Preserve recsout(j)
-        recsout(j) = recsin(i)
-        j = j + 1
-
-    End Sub
-
-    ''' <summary>
     ''' A title prefix or suffix becomes an EVEN, TYPE, NOTE group placed at output positions 2 to 4
     ''' rather than at j.
     ''' </summary>
