@@ -119,37 +119,37 @@ Public Class ScreenTests
         Assert.Equal({"ja", "ja"}, ds.handmatige_keuzes.Rows.Cast(Of Data.DataRow).Select(Function(r) r("gebruik bij inlezen")))
         ' "Wijzigingen terugzetten" drops what was changed in the grid: as the form closes,
         ' tagmetrules gets the tags of the file, not a tag typed there.
-        cDeclares.filenamekeuzes = gxl : cDeclares.tagmetrules = ""
-        Try
-            Module1.keuzes = New updatekeuzes
-            Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
-            OnScreen(Module1.keuzes, Sub()
-                grid.Focus()
-                Edit(grid, 0, "tag", "DEAT")
-                Module1.keuzes.Button2.Select()
-            End Sub, Module1.keuzes.Button2)
-        Finally
-            cDeclares.filenamekeuzes = ""
-        End Try
-        Assert.Equal("_OCCU__PLAC_", cDeclares.tagmetrules)
+        Assert.Equal("_OCCU__PLAC_", ClosedTags(gxl, Sub(grid)
+            grid.Focus()
+            Edit(grid, 0, "tag", "DEAT")
+            Module1.keuzes.Button2.Select()
+        End Sub))
         ' Closed with the window's own button after a row was deleted (the Delete key), the form
         ' closes and lists the tags of the rows left.
+        Assert.Equal("_PLAC_", ClosedTags(gxl, Sub(grid)
+            grid.Focus()
+            grid.CurrentCell = grid.Rows(0).Cells("tag")
+            grid.Rows(0).Selected = True
+            GetType(DataGridView).GetMethod("ProcessDeleteKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {Keys.Delete})
+            Module1.keuzes.Close()
+        End Sub))
+    End Sub
+
+    ''' <summary>
+    ''' The tags updatekeuzes on the choices file gxl leaves in tagmetrules as it closes, after work
+    ''' in its grid and then "Wijzigingen terugzetten".
+    ''' </summary>
+    Private Shared Function ClosedTags(gxl As String, work As Action(Of DataGridView)) As String
         cDeclares.filenamekeuzes = gxl : cDeclares.tagmetrules = ""
         Try
             Module1.keuzes = New updatekeuzes
             Dim grid As DataGridView = Module1.keuzes.C1FlexGrid1
-            OnScreen(Module1.keuzes, Sub()
-                grid.Focus()
-                grid.CurrentCell = grid.Rows(0).Cells("tag")
-                grid.Rows(0).Selected = True
-                GetType(DataGridView).GetMethod("ProcessDeleteKey", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, {Keys.Delete})
-                Module1.keuzes.Close()
-            End Sub, Module1.keuzes.Button2)
+            OnScreen(Module1.keuzes, Sub() work(grid), Module1.keuzes.Button2)
         Finally
             cDeclares.filenamekeuzes = ""
         End Try
-        Assert.Equal("_PLAC_", cDeclares.tagmetrules)
-    End Sub
+        Return cDeclares.tagmetrules
+    End Function
 
     ' A choices row marked "gebruik bij inlezen" is applied when the next file is read
     ' (execeerderekeuzes): Hendrik's occupation "backer" becomes "bakker".
