@@ -249,8 +249,8 @@ Partial Module subs_misc
         '             family id is only provided for the major name
         '             and there are situations where there is inconsistency in ways in which maiden and married names are allocated
         vader = gsets.dc(dsn).decodepersnum(gsets.dc(dsn).pers(i).fatherid, False)
-        moeder = gsets.dc(dsn).decodepersnum(gsets.dc(dsn2).pers(j).motherid, False)
-        gvader = gsets.dc(dsn).decodepersnum(gsets.dc(dsn2).pers(j).fatherid, False)
+        moeder = gsets.dc(dsn2).decodepersnum(gsets.dc(dsn2).pers(j).motherid, False)
+        gvader = gsets.dc(dsn2).decodepersnum(gsets.dc(dsn2).pers(j).fatherid, False)
         gmoeder = gsets.dc(dsn).decodepersnum(gsets.dc(dsn).pers(i).motherid, False)
         ' Parents only reject when both are known; a missing father or mother skips the check.
         If vader > 0 And gvader > 0 Then
