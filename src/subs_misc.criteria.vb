@@ -254,7 +254,7 @@ Partial Module subs_misc
         gmoeder = gsets.dc(dsn).decodepersnum(gsets.dc(dsn).pers(i).motherid, False)
         ' Parents only reject when both are known; a missing father or mother skips the check.
         If vader > 0 And gvader > 0 Then
-            If Not (gsets.dc(dsn).pers(vader).vnwimdex = gsets.dc(dsn).pers(gvader).vnwimdex And gsets.dc(dsn).pers(vader).anwimdex = gsets.dc(dsn2).pers(gvader).anwimdex And daterangesnotconflict(dsn, vader, gvader, dsn2, "") >= 0) Then
+            If Not (gsets.dc(dsn).pers(vader).vnwimdex = gsets.dc(dsn2).pers(gvader).vnwimdex And gsets.dc(dsn).pers(vader).anwimdex = gsets.dc(dsn2).pers(gvader).anwimdex And daterangesnotconflict(dsn, vader, gvader, dsn2, "") >= 0) Then
                 Return False
             End If
         End If
