@@ -261,7 +261,7 @@ Partial Module subs_misc
 
         ' Mothers must agree on both name codes and on date ranges, the same as fathers.
         If gmoeder > 0 And moeder > 0 Then
-            If Not (gsets.dc(dsn).pers(gmoeder).vnwimdex = gsets.dc(dsn).pers(moeder).vnwimdex And gsets.dc(dsn).pers(gmoeder).anwimdex = gsets.dc(dsn2).pers(moeder).anwimdex And daterangesnotconflict(dsn, gmoeder, moeder, dsn2, "") >= 0) Then
+            If Not (gsets.dc(dsn).pers(gmoeder).vnwimdex = gsets.dc(dsn2).pers(moeder).vnwimdex And gsets.dc(dsn).pers(gmoeder).anwimdex = gsets.dc(dsn2).pers(moeder).anwimdex And daterangesnotconflict(dsn, gmoeder, moeder, dsn2, "") >= 0) Then
                 Return False
             End If
         End If
