@@ -185,12 +185,7 @@ skiploop:
                 beststart = DateAdd(DateInterval.Month, j(1) - 1, beststart)
                 If y(1) > 0 Then
                     beststart = DateAdd(DateInterval.Day, y(1) - 1, beststart)
-                Else
-                    y(1) = 1
                 End If
-            Else
-                y(1) = 1
-                j(1) = 1
             End If
 
         End If
@@ -223,12 +218,7 @@ skiploop:
                 bestend = DateAdd(DateInterval.Month, j(3) - 1, bestend)
                 If y(3) > 0 Then
                     bestend = DateAdd(DateInterval.Day, y(3) - 1, bestend)
-                Else
-                    y(3) = 1
                 End If
-            Else
-                y(3) = 1
-                j(3) = 1
             End If
 
         End If
