@@ -197,18 +197,15 @@ skiploop:
                     secondstartdate = DateAdd(DateInterval.Day, y(2) - 1, secondstartdate)
                 Else
                     ' A month without a day ends on that month's last day, e.g. FEB 1900 gives 28
-                    ' Feb 1900. y(2) keeps that day for the widening and output steps below.
-                    y(2) = DateTime.DaysInMonth(i(2), j(2))
-                    secondstartdate = DateAdd(DateInterval.Day, y(2) - 1, secondstartdate)
+                    ' Feb 1900.
+                    secondstartdate = DateAdd(DateInterval.Day, DateTime.DaysInMonth(i(2), j(2)) - 1, secondstartdate)
                 End If
             Else
                 ' End fields 2 and 4 fill missing parts with the last possible day, so a bare year
                 ' ends on 31 Dec (11 months plus 30 days after 1 Jan). Start fields 1 and 3 use 1
                 ' Jan instead.
                 secondstartdate = DateAdd(DateInterval.Month, 11, secondstartdate)
-                j(2) = 12
                 secondstartdate = DateAdd(DateInterval.Day, 30, secondstartdate)
-                y(2) = 31
             End If
 
         End If
@@ -230,13 +227,10 @@ skiploop:
                     secondenddate = DateAdd(DateInterval.Day, y(4) - 1, secondenddate)
                 Else
                     secondenddate = DateAdd(DateInterval.Day, (DateTime.DaysInMonth(i(4), j(4)) - 1), secondenddate)
-                    y(4) = DateTime.DaysInMonth(i(4), j(4))
                 End If
             Else
                 secondenddate = DateAdd(DateInterval.Month, 11, secondenddate)
-                j(4) = 12
                 secondenddate = DateAdd(DateInterval.Day, 30, secondenddate)
-                y(4) = 31
             End If
         End If
 

@@ -87,11 +87,16 @@ Public Class CompareRuleTests
         Assert.True(subs_misc.rangesoverlap("ABT 20 JAN 1850", "10 JAN 1850", overlap))
         Assert.True(subs_misc.rangesoverlap("25 DEC 1850", "ABT 20 DEC 1850", overlap))
         Assert.True(subs_misc.rangesoverlap("BETWEEN 1849 AND ABT 20 DEC 1850", "25 DEC 1850", overlap))
-        ' An approximate year reaches two years back, an approximate month six months, not 15 days.
+        ' An approximate year reaches two years back and forth, an approximate month six months, not
+        ' 15 days.
         Assert.True(subs_misc.rangesoverlap("ABT 1850", "1849", overlap))
         Assert.True(subs_misc.rangesoverlap("1 JUN 1848", "EST 1850", overlap))
         Assert.True(subs_misc.rangesoverlap("ABT MAR 1850", "15 OCT 1849", overlap))
         Assert.False(subs_misc.rangesoverlap("ABT MAR 1850", "15 JUL 1849", overlap))
+        Assert.True(subs_misc.rangesoverlap("ABT 1850", "1851", overlap))
+        Assert.True(subs_misc.rangesoverlap("1 JUN 1852", "EST 1850", overlap))
+        Assert.True(subs_misc.rangesoverlap("ABT MAR 1850", "15 JUN 1850", overlap))
+        Assert.False(subs_misc.rangesoverlap("ABT 1850", "1853", overlap))
     End Sub
 
     ' formatdate writes the month in English whatever the machine's locale: under a Dutch one
