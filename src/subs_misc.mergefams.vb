@@ -294,7 +294,8 @@ Partial Module subs_misc
                                         End If
                                         If linetotest <> "" Then
                                             persrecfound.level = 1
-                                            persrecfound.tag = 213
+                                            persrecfound.tag = 125
+                                            persrecfound.data = linetotest
                                             thisfamrecord.recsadd(persrecfound)
                                         End If
 
