@@ -255,9 +255,9 @@ Partial Module subs_misc
                         Dim persrecfound As gedcomrec
                         Dim nl As Integer = 1
                         If Not (famrecs2 Is Nothing) Then
-                            Do Until nl >= famrecs2.GetUpperBound(0)
+                            Do Until nl > famrecs2.GetUpperBound(0)
                                 If famrecs2(nl).level = 1 Then
-                                    If famrecs2(nl).tag = 166 Then
+                                    If famrecs2(nl).tag = 125 Then
                                         linetobetested = _
                                         famrecs2(nl).data
                                         If linetotest <> "" And linetobetested <> "" Then

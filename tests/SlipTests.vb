@@ -96,8 +96,9 @@ Public Class SlipTests
         cDeclares.procopt_automatic_merge = -1
         Assert.True(ended)
         Assert.Contains(Module1.gsets.dc(1).fams(1).recs, Function(r) r.level = 1 AndAlso r.tag = gedtags.TDATE AndAlso r.data = "1924")
-        ' Both families have a level-1 date: the merged one keeps a date line with its value, and
-        ' gets no empty line that turns into a church ordinance.
+        ' Both families have a level-1 date: the first one is paired with the second family's date,
+        ' not with its name, and the merged family keeps a date line with the merged value, and no
+        ' empty line that turns into a church ordinance.
         cDeclares.procopt_automatic_merge = -1
         ReadFile("slip_famdates.ged")
         cDeclares.procopt_automatic_merge = 4
@@ -107,7 +108,9 @@ Public Class SlipTests
         Assert.True(ended)
         Dim merged = Module1.gsets.dc(1).fams(1).recs.Skip(1).Select(Function(r) r.level & " " & Mid([Enum].GetName(GetType(gedtags), r.tag), 2) & " " & r.data).ToArray()
         Assert.DoesNotContain("1 ORDI ", merged)
-        Assert.Contains("1 DATE 1924", merged)
+        Assert.Contains("1 DATE ABT 1924", merged)
+        Assert.DoesNotContain("1 DATE 1924", merged)
+        Assert.Contains("1 NAME Jansen-Pietersen", merged)
     End Sub
 
     ' Duplicates in one file without eliminating (option 1): the report lists the two families with
