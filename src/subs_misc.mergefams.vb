@@ -225,11 +225,11 @@ Partial Module subs_misc
                                             thisfamrecord.recsadd(idrecord)
                                         End If
 
-                                        ' Both matched lines are consumed. nl is stepped back so
-                                        ' that the line that slid into position nl is not skipped.
+                                        ' Both matched lines are consumed, and the line of the first
+                                        ' record that slid into position z2 is handled on its own.
                                         removegedcomrec(famrecs1, z2)
                                         removegedcomrec(famrecs2, nl)
-                                        nl -= 1
+                                        Continue While
                                     End If
 
                                 End If
@@ -301,7 +301,7 @@ Partial Module subs_misc
 
                                         removegedcomrec(famrecs1, z2)
                                         removegedcomrec(famrecs2, nl)
-                                        nl -= 1
+                                        Continue While
                                     End If
 
                                 End If

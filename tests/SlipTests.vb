@@ -96,9 +96,10 @@ Public Class SlipTests
         cDeclares.procopt_automatic_merge = -1
         Assert.True(ended)
         Assert.Contains(Module1.gsets.dc(1).fams(1).recs, Function(r) r.level = 1 AndAlso r.tag = gedtags.TDATE AndAlso r.data = "1924")
-        ' Both families have a level-1 date: the first one is paired with the second family's date,
-        ' not with its name, and the merged family keeps a date line with the merged value, and no
-        ' empty line that turns into a church ordinance.
+        ' Both families have a level-1 date: the first one is paired with the second family's first
+        ' date, not with its name, and the merged family keeps a date line with the merged value, and
+        ' no empty line that turns into a church ordinance. The second family's other date stays, and
+        ' so does the first family's line after its date.
         cDeclares.procopt_automatic_merge = -1
         ReadFile("slip_famdates.ged")
         cDeclares.procopt_automatic_merge = 4
@@ -111,6 +112,8 @@ Public Class SlipTests
         Assert.Contains("1 DATE ABT 1924", merged)
         Assert.DoesNotContain("1 DATE 1924", merged)
         Assert.Contains("1 NAME Jansen-Pietersen", merged)
+        Assert.Contains("1 DATE EST 1924", merged)
+        Assert.Contains("1 REFN 17", merged)
     End Sub
 
     ' Duplicates in one file without eliminating (option 1): the report lists the two families with
