@@ -201,7 +201,7 @@ Partial Module subs_misc
 
                                                 If addvaluetouse(recnum, "fams", famrecs2(nl).tag,
                                                 gsets.dc(dsn).fams1id, gsets.dc(dsn).fams2id,
-                                                linetotest, linetotest, thisfamrecord, _
+                                                linetotest, linetobetested, thisfamrecord, _
                                                  New persrecords, dsn) = False Then
                                                     oldfam1.makecopy(
                                                      gsets.dc(dsn).fams(gsets.dc(dsn).fams1), dsn)
