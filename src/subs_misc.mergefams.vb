@@ -222,6 +222,7 @@ Partial Module subs_misc
                                         If linetotest <> "" Then
                                             idrecord.level = 1
                                             idrecord.tag = 213
+                                            idrecord.data = linetotest
                                             thisfamrecord.recsadd(idrecord)
                                         End If
 
