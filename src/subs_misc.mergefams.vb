@@ -199,7 +199,7 @@ Partial Module subs_misc
                                         If linetotest <> "" And linetobetested <> "" Then
                                             If linetotest <> linetobetested Then
 
-                                                If addvaluetouse(recnum, "fams", famrecs2(nl).tag,
+                                                If addvaluetouse(recnum, "fams", 0,
                                                 gsets.dc(dsn).fams1id, gsets.dc(dsn).fams2id,
                                                 linetotest, linetobetested, thisfamrecord, _
                                                  New persrecords, dsn) = False Then
@@ -271,7 +271,7 @@ Partial Module subs_misc
                                                 If rangesoverlap(linetotest, linetobetested, overlaprange) = False Then
 
                                                     If addvaluetouse(recnum, "fams",
-                                                    famrecs2(nl).tag, gsets.dc(dsn).fams1id,
+                                                    0, gsets.dc(dsn).fams1id,
                                                     gsets.dc(dsn).fams2id, linetotest,
                                                     linetobetested, thisfamrecord,
                                                     New persrecords, dsn) = False Then

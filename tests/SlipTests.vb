@@ -114,6 +114,25 @@ Public Class SlipTests
         Assert.Contains("1 NAME Jansen-Pietersen", merged)
         Assert.Contains("1 DATE EST 1924", merged)
         Assert.Contains("1 REFN 17", merged)
+        ' Asked in merge mode 1 about two differing family dates, the user keeps the first value
+        ' shown: it stays the family's own date, not a date line under the family's child.
+        ReadFile("slip_famconf.ged")
+        cDeclares.procopt_automatic_merge = 1
+        Try
+            WithAnswers(Sub() askjoin("", "fams", "@F1@", "@F2@", 1, False, False),
+                        Function(f As Form)
+                            Dim d2 = TryCast(f, dupl2)
+                            If d2 Is Nothing Then Return False
+                            d2.ComboBox1.SelectedItem = "gebruiken" : d2.ComboBox2.SelectedItem = "weggooien"
+                            d2.BeginInvoke(New MethodInvoker(AddressOf d2.Button1.PerformClick))
+                            Return True
+                        End Function)
+        Finally
+            cDeclares.procopt_automatic_merge = -1
+        End Try
+        merged = Module1.gsets.dc(1).fams(1).recs.Skip(1).Select(Function(r) r.level & " " & Mid([Enum].GetName(GetType(gedtags), r.tag), 2) & " " & r.data).ToArray()
+        Assert.Contains("1 DATE 1930", merged)
+        Assert.DoesNotContain(merged, Function(l) l.StartsWith("2 DATE"))
     End Sub
 
     ' Duplicates in one file without eliminating (option 1): the report lists the two families with
