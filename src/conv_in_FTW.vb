@@ -395,6 +395,8 @@ Module conv_in_FTW
                                         sobtempary(sobtempary.GetUpperBound(0)) = recsin(i)
                                     End If
                                 Loop
+                            Else
+                                recnochange(i, j, recsin, recsout)
                             End If
                         Case "FAM DIV"
                             If (sobtempary.GetUpperBound(0) = 0) Then

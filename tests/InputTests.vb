@@ -63,6 +63,8 @@ Public Class InputTests
         Assert.Contains("1 REFN 1234ABCD", lines)
         AssertRun(lines, "1 RESI", "2 ADDR", "3 CONT Dorpsstraat 1, Urk")
         AssertRun(lines, "1 DIV Y", "2 DATE 1890")
+        ' A marriage whose type is no divorce keeps its type: a religious one is a church marriage.
+        AssertRun(lines, "1 MARB", "2 DATE 05 May 1875")
         AssertRun(lines, "1 CHIL @I3@", "2 PEDI Adopted")
         ' A family event that is no divorce keeps its own EVEN line above its details.
         AssertRun(lines, "1 EVEN", "2 TYPE verloving", "2 DATE 1874")
