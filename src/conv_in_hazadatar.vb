@@ -26,9 +26,9 @@ Module conv_in_hazadatar
     ''' <summary>
     ''' Moves text enclosed in a pair of '#' signs out of recsin(i).data into note records, one pair
     ''' at a time, until no usable pair is left. It runs before the main loop updates currentlevel
-    ''' and level for record i, so the NAME test below sees the tag of the record handled before
-    ''' this one. Option 1 adds a level+1 record with tag 201 and a level+2 note. Option 2 adds only
-    ''' a level+1 note. Option 3 or higher leaves the data as it is.
+    ''' and level for record i, so the NAME test below reads record i's own tag. Option 1 adds a
+    ''' level+1 record with tag 201 and a level+2 note. Option 2 adds only a level+1 note. Option 3
+    ''' or higher leaves the data as it is.
     ''' </summary>
     Sub checkdubnumsign(ByRef i As Integer, ByRef recsin() As gedcomrec)
         Dim quabeg As Integer
@@ -80,7 +80,7 @@ Module conv_in_hazadatar
                     ' Under a NAME, the extracted pair is appended at the end of the array at
                     ' levels 1 and 2 and taken out from behind the name record. i+2 is removed
                     ' before i+1 so that index i+1 still points at the intended record.
-                    If level(currentlevel) = "NAME" Then
+                    If recsin(i).tag = 166 Then
                         ReDim Preserve recsin(recsin.GetUpperBound(0) + 2)
                         recsin(recsin.GetUpperBound(0)) = recsin(i + 2)
                         recsin(recsin.GetUpperBound(0)).level = 2
@@ -95,7 +95,7 @@ Module conv_in_hazadatar
                     recsin(i + 1).tag = 168
                     recsin(i + 1).data = Mid(recsin(i).data, quabeg + 1, quaend - 1)
                     recsin(i).data = Left(recsin(i).data, quabeg - 1) + Mid(recsin(i).data, quabeg + quaend + 1)
-                    If level(currentlevel) = "NAME" Then
+                    If recsin(i).tag = 166 Then
                         ReDim Preserve recsin(recsin.GetUpperBound(0) + 1)
                         recsin(recsin.GetUpperBound(0)) = recsin(i + 1)
                         recsin(recsin.GetUpperBound(0)).level = 1

@@ -132,7 +132,10 @@ Public Class InputTests
             End Function)
         Assert.Equal(10, asked.Where(Function(q) Not q.Contains("gemeenschappelijke") AndAlso Not q.Contains("voortgezette") AndAlso Not q.Contains("verborgen") AndAlso Not q.Contains("identificaties")).Count())
         AssertRun(lines, "1 NAME Jan Pietersz/Haas/", "2 NOTE Patroniem", "1 NICK Johannes Haas")
-        AssertRun(lines, "1 OCCU bakker")
+        ' Text between # signs becomes a source note under its own line, and under a name one at the person's end.
+        AssertRun(lines, "1 OCCU bakker", "2 SOUR", "3 NOTE volgens akte")
+        AssertRun(lines, "1 NAME Trijn/Vos/", "1 SEX F")
+        AssertRun(lines, "1 FAMS @F1@", "1 SOUR", "2 NOTE ook Catharina")
         Assert.Contains(lines, Function(l) l.EndsWith("NOTE volgens akte"))
         AssertRun(lines, "2 DATE 01 May 1901", "2 NOTE Onwettig")
         AssertRun(lines, "1 CHR", "2 NOTE getuigen bij de doop: Piet Haas en  Klaas Haas")
