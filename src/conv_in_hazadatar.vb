@@ -609,11 +609,12 @@ Module conv_in_hazadatar
         If multimedtooutput = 2 Then
             dummy = recsin(i).level
             While i < recsin.GetUpperBound(0)
-                If recsin(i).level <= dummy Then
+                If recsin(i + 1).level <= dummy Then
                     Exit While
                 End If
                 i = i + 1
             End While
+            Exit Sub
         End If
         levelphot = recsin(i).level
         ' A level-0 record whose data starts with "@" is written with tag 172, followed by level-1

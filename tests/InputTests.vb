@@ -120,7 +120,7 @@ Public Class InputTests
     <Fact>
     Public Sub HazaDataOptionsAskedOneByOne()
         Dim asked As New List(Of String)
-        Dim lines = ReadAndWrite("in_haza.ged",
+        Dim answers As Func(Of Form, Boolean) =
             Function(f)
                 Dim c = TryCast(f, screen_opts_conv)
                 If c Is Nothing Then Return False
@@ -129,7 +129,10 @@ Public Class InputTests
                     If c.Problem.Text.Contains(q.Split("|"c)(0)) Then Return Pick(f, CInt(q.Split("|"c)(1)))
                 Next
                 Return False
-            End Function)
+            End Function
+        ' Multimedia option 1 takes pictures over.
+        cDeclares.multimedtooutput = 1
+        Dim lines = ReadAndWrite("in_haza.ged", answers)
         Assert.Equal(10, asked.Where(Function(q) Not q.Contains("gemeenschappelijke") AndAlso Not q.Contains("voortgezette") AndAlso Not q.Contains("verborgen") AndAlso Not q.Contains("identificaties")).Count())
         AssertRun(lines, "1 NAME Jan Pietersz/Haas/", "2 NOTE Patroniem", "1 NICK Johannes Haas")
         ' Text between # signs becomes a source note under its own line, and under a name one at the person's end.
@@ -147,6 +150,11 @@ Public Class InputTests
         Assert.Contains(lines, Function(l) l.StartsWith("1 NOTE In leven volgens gegevens van"))
         Assert.Contains("2 NOTE Nadere aanduiding hierbij: kerk", lines)
         AssertRun(lines, "1 DIV", "2 NOTE Betrokken instantie: Rechtbank Haarlem")
+        ' Option 2 leaves a picture out with its details.
+        cDeclares.multimedtooutput = 2
+        lines = ReadAndWrite("in_haza.ged", answers)
+        cDeclares.multimedtooutput = multimedtooutput_def
+        AssertRun(lines, "2 NOTE Rol dopeling", "1 FAMS @F1@")
     End Sub
 
     ' A header with just HAZA is converted too; with the fixed option set, text between # signs
