@@ -445,6 +445,10 @@ Friend Module conv_in_reunion
                         i = i + 1
                     End If
 
+                Case Else
+                    recnochange(i, j, recsin, recsout)
+                    i = i + 1
+
             End Select
 
             If i > recsin.GetUpperBound(0) Then
