@@ -372,10 +372,11 @@ Module conv_in_FTW
                             End If
                         Case "FAM MARR TYPE"
                             If ((InStr(recsin(i).data.ToLower, "scheid") > 0) Or (InStr(recsin(i).data.ToLower, "divor") > 0)) Then
-                                ' hlvl is one less than the TYPE level. With TYPE at level 2,
-                                ' every record up to the next level-1 record is taken and stored
-                                ' one level shallower, so a level-2 DATE is stored as level 1. The
-                                ' shift is written into recsin too.
+                                ' hlvl is one less than the TYPE level. Every record up to the
+                                ' next record at level hlvl or less is taken and stored so that
+                                ' the TYPE's siblings sit at level 2 under "1 DIV Y"; with TYPE at
+                                ' level 2 a level-2 DATE stays level 2. The shift is written into
+                                ' recsin too.
                                 Dim hlvl As Integer = recsin(i).level - 1
                                 If (sobtempary.GetUpperBound(0) = 0) Then
                                     ReDim sobtempary(1)
@@ -384,7 +385,7 @@ Module conv_in_FTW
                                 Do While (i + 1) <= recsin.GetUpperBound(0)
                                     If (recsin(i + 1).level <= hlvl) Then Exit Do
                                     i += 1
-                                    recsin(i).level -= hlvl
+                                    recsin(i).level -= hlvl - 1
                                     Dim g As Integer
                                     For g = 1 To sobtempary.GetUpperBound(0)
                                         If sobtempary(g).level = recsin(i).level And _

@@ -74,6 +74,9 @@ Public Class InputTests
         AssertRun(lines, "2 SOUR Doopboek Urk", "1 EVEN")
         AssertRun(lines, "2 SOUR Akte", "1 OBJE", "2 FILE dood.jpg")
         AssertRun(lines, "1 BURI", "1 OBJE", "2 FILE graf.jpg")
+        ' A marriage typed as a divorce gives its details to the divorce, one level below it.
+        lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @F4@ FAM", "1 HUSB @I3@", "1 MARR", "2 TYPE Divorced", "2 DATE 1910", "2 PLAC Urk"}))
+        AssertRun(lines, "1 DIV Y", "2 DATE 1910", "2 PLAC Urk")
         ' A family whose last line is an event with nothing below it.
         lines = ReadAndWrite(WithRecord("in_ftw.ged", {"0 @F2@ FAM", "1 HUSB @I3@", "1 EVEN"}))
         AssertRun(lines, "1 EVEN", "0 TRLR")
