@@ -257,8 +257,7 @@ Friend Module conv_in_reunion
     End Sub
 
     ''' <summary>
-    ''' Turns a parent relation into a PEDI record; "natural" writes nothing, and a relation in the
-    ''' last position is dropped.
+    ''' Turns a parent relation into a PEDI record; "natural" writes nothing.
     ''' </summary>
     Private Sub procmfrel(ByRef i As Integer,
                           ByRef j As Integer,
@@ -271,28 +270,26 @@ Friend Module conv_in_reunion
             Case "natural"
 
             Case Else
-                If i < recsin.GetUpperBound(0) Then
-                    ' When the next record has the same value, ignoring case, one unprefixed PEDI
-                    ' is written from it and it is skipped.
-                    If recsin(i + 1).data.ToLower = recsin(i).data.ToLower Then
-                        i = i + 1
-                        recsout(j).level = recsin(i).level
-                        recsout(j).tag = gedtags.TPEDI
-                        recsout(j).data = recsin(i).data
-                        j = j + 1
+                ' When the next record has the same value, ignoring case, one unprefixed PEDI
+                ' is written from it and it is skipped.
+                If i < recsin.GetUpperBound(0) AndAlso recsin(i + 1).data.ToLower = recsin(i).data.ToLower Then
+                    i = i + 1
+                    recsout(j).level = recsin(i).level
+                    recsout(j).tag = gedtags.TPEDI
+                    recsout(j).data = recsin(i).data
+                    j = j + 1
+                Else
+                    recsout(j).level = recsin(i).level
+                    recsout(j).tag = gedtags.TPEDI
+                    ' Otherwise, also when this is the last record, the value is marked "(M) "
+                    ' for a _MREL tag and "(F) " for any other tag.
+                    If recsin(i).tag = gedtags.T_MREL Then
+                        recsout(j).data = "(M) " & recsin(i).data
                     Else
-                        recsout(j).level = recsin(i).level
-                        recsout(j).tag = gedtags.TPEDI
-                        ' Otherwise the value is marked "(M) " for a _MREL tag and "(F) " for any
-                        ' other tag.
-                        If recsin(i).tag = gedtags.T_MREL Then
-                            recsout(j).data = "(M) " & recsin(i).data
-                        Else
-                            recsout(j).data = "(F) " & recsin(i).data
-                        End If
-                        j = j + 1
-
+                        recsout(j).data = "(F) " & recsin(i).data
                     End If
+                    j = j + 1
+
                 End If
 
         End Select

@@ -210,6 +210,9 @@ Public Class InputTests
         AssertRun(lines, "1 DIV", "2 DATE 1995")
         AssertRun(lines, "1 CHIL @I3@", "2 PEDI (F) adopted")
         AssertRun(lines, "1 RESI Assen", "2 NOTE Assen", "2 DATE 1990")
+        ' A family whose last line is a child's tie to the mother.
+        lines = ReadAndWrite(WithRecord("in_reunion.ged", {"0 @F3@ FAM", "1 WIFE @I2@", "1 CHIL @I3@", "2 _FREL natural", "2 _MREL adopted"}))
+        AssertRun(lines, "2 PEDI (M) adopted", "0 TRLR")
         ' A note of 1200 lines, and a person whose addresses of three lines each take it past 1000 lines.
         lines = ReadAndWrite(WithRecord("in_reunion.ged", {"0 @I9@ INDI", "1 NAME Klaas /Lang/", "1 NOTE @N9@"}.Concat(Enumerable.Range(1, 400).Select(Function(n) "1 ADDR Veldweg " & n)).
             Concat({"0 @N9@ NOTE Kroniek"}).Concat(Enumerable.Range(1, 1200).Select(Function(n) "1 CONT regel " & n))))
