@@ -1644,7 +1644,7 @@ Module conv_out_kstableau
 
         ' Each month takes three characters of the table, so month m starts at character 1 + (m -
         ' 1) * 3. For March (m = 3) that is character 7.
-        smdato = Mid("JANFEBMARAPRMAYJUNJULAUGSEPOKTNOVDEC", 1 + (mdato - 1) * 3, 3)
+        smdato = Mid("JANFEBMARAPRMAYJUNJULAUGSEPOCTNOVDEC", 1 + (mdato - 1) * 3, 3)
         datetostring = ddato.ToString & " " & smdato & " " & adato.ToString
     End Function
 

@@ -154,6 +154,8 @@ Public Class OutputTests
         Assert.Single(Rec(lines, "@F3@"), Function(l) l = "2 TYPE Religious")
         ' A period under a birth becomes its start as a lower bound; the note keeps the period.
         Assert.Equal({"2 DATE AFT 1926 TO 1928", "2 NOTE (Geboorte) oorspronkelijke datum: FROM 1926 TO 1928"}, After(Rec(lines, "@I4@"), "1 BIRT", 2))
+        ' A date that stands in for an open BET is written with the GEDCOM month OCT, not OKT.
+        Assert.Equal({"2 DATE ABT 1 OCT 1850"}, After(Rec(WriteOut("Radio_KSTableau", "out_ksdates.ged"), "@I1@"), "1 BIRT", 1))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>
