@@ -896,7 +896,7 @@ Module conv_phpgedview
         Dim reftyp As String = ""
         Dim resnr As String = ""
         Dim text As String = ""
-        Dim refs() As gedcomrec
+        Dim refs(0) As gedcomrec
         ' A pointer value of the form @...@ fetches the linked records from the data set;
         ' otherwise the following level-2 and deeper records are copied into refs from index 1.
         If recsin(i).data Like "@*@" Then

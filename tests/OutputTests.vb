@@ -102,6 +102,8 @@ Public Class OutputTests
         ' A banns event becomes a family note that keeps its date and place, and names a
         ' cohabitation (type Partners) as such.
         Assert.Contains("2 NOTE Op 01 Mar 1990 te Delft: samenlevingscontract.", Rec(WriteOut("Radio_phpgedview", "out_partners.ged"), "@F1@"))
+        ' A residence with nothing below it is written as it came instead of ending the program.
+        Assert.Equal({"1 RESI", "1 FAMS @F1@"}, After(Rec(WriteOut("Radio_phpgedview", "out_bareresi.ged"), "@I1@"), "1 SEX M", 2))
         ' Completing the families gives a marriage with neither date nor place an unknown place,
         ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
         cDeclares.procopt_completefams = 2
