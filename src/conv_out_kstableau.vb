@@ -104,6 +104,7 @@ Module conv_out_kstableau
                         recsout(j).tag = gedtags.TMARR
                         recsout(j + 1).level = 2
                         recsout(j + 1).tag = gedtags.TTYPE
+                        recsout(j + 1).data = "Religious"
                         j += 2
                     Case "FAM"
                         ' Each new level-0 record first flushes the individual or family still

@@ -81,7 +81,7 @@ Module conv_phpgedview
                         insertgedcomrec(recsin, i + 1)
                         recsin(i + 1).level = 2
                         recsin(i + 1).tag = gedtags.TTYPE
-                        recsin(i + 1).data = "Religous"
+                        recsin(i + 1).data = "Religious"
 
                         ' The record now carries the MARR tag; stepping i back cancels the
                         ' increment below, so the same record is matched again under its new path.
