@@ -1576,7 +1576,7 @@ Module conv_out_kstableau
                 Exit Sub
             ElseIf InStr(record, " TO ") > 0 Then
 
-                record = "FROM" & record
+                record = "FROM " & record
                 Exit Sub
 
             End If
