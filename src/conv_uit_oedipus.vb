@@ -1623,6 +1623,7 @@ Module conv_uit_oedipus
             recsout(j).tag = 168
             recsout(j).data = "Adres: " + ptr
         End If
+        If addr1 <> "" Then recsout(j).data += " " + addr1
         If phon <> "" Then recsout(j).data += " " + phon
         ' Only one of addr2 and stae is added, and addr2 wins.
         If addr2 <> "" Then

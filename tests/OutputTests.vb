@@ -135,8 +135,8 @@ Public Class OutputTests
         Assert.Equal({"1 MARR", "2 TYPE Civil", "2 DATE ABT 1950"}, Rec(lines, "@F2@").Skip(3))
         ' A residence with only a date gets an address line of its date, one with only a note its
         ' note alone; no blank line is left, so the bare baptism is dropped as at the end. A
-        ' residence's source follows its address line.
-        Assert.Equal({"1 NOTE Adres:  (1920)", "1 NOTE (woonplaats) Woonde bij zijn oom.", "1 NOTE Adres: Kerkstraat 5 Delft", "1 NOTE Bron woonplaats: Bevolkingsregister Delft", "1 FAMS @F1@", "1 DEAT"},
+        ' residence's source follows its address line, and its second street line follows the first.
+        Assert.Equal({"1 NOTE Adres:  (1920)", "1 NOTE (woonplaats) Woonde bij zijn oom.", "1 NOTE Adres: Kerkstraat 5 bij de kerk Delft", "1 NOTE Bron woonplaats: Bevolkingsregister Delft", "1 FAMS @F1@", "1 DEAT"},
                      After(Rec(WriteOut("Radio_oedipus", "out_resi.ged"), "@I1@"), "2 DATE 02 Feb 1890", 6))
         ' A banns event becomes a family note that keeps its date and place, and names a
         ' cohabitation (type Partners) as such.
