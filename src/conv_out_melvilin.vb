@@ -2950,7 +2950,7 @@ Module conv_out_melvilin
                 ' no folder.
                 If recsin(i).data.LastIndexOf("\") > 0 Then
                     recsout(j) = recsin(i)
-                    recsout(j).data = Mid(recsin(i).data, recsin(i).data.LastIndexOf("\") + 1)
+                    recsout(j).data = Mid(recsin(i).data, recsin(i).data.LastIndexOf("\") + 2)
                     j = j + 1
                 Else
                     recnochange(i, j, recsin, recsout)
@@ -2961,7 +2961,7 @@ Module conv_out_melvilin
                 gedini.setvalue("multimedpathname_ald", multimedpathname_ald, fnameini)
                 If recsin(i).data.LastIndexOf("\") > 0 Then
                     recsout(j) = recsin(i)
-                    recsout(j).data = (multimedpathname_ald & Mid(recsin(i).data, recsin(i).data.LastIndexOf("\") + 1))
+                    recsout(j).data = (multimedpathname_ald & Mid(recsin(i).data, recsin(i).data.LastIndexOf("\") + 2))
                 Else
                     recsout(j) = recsin(i)
                     recsout(j).data = (multimedpathname_ald & recsin(i).data)

@@ -69,6 +69,24 @@ Public Class OutputTests
         Assert.Contains("2 SOUR @I1bron0@", Rec(lines, "@I1@"))
         Assert.Contains(Rec(lines, "@I1bron0@"), Function(l) l.StartsWith("1 TEXT") And l.EndsWith("Doopboek Amsterdam"))
         Assert.Equal({"1 MARR", "2 TYPE Religious"}, Rec(lines, "@F3@").Skip(1).Take(2))
+        ' With the stored settings, media path option 2 cuts the folder off a media file without
+        ' the folder's backslash.
+        Dim keep = cDeclares.optsetout
+        cDeclares.optsetout = -1
+        Try
+            For Each opt In {2}
+                gedini.setvalue("multimedpathprocopt_ald", opt.ToString, fnameini)
+                Module1.menu1.activeoption = 0
+                ReadFile("out_resi.ged")
+                Module1.menu1.activeoption = 6
+                fread.resolverefsfase1(1, False)
+                lines = WriteSet1("Melvilin", Path.Combine(workdir, "out_media.ged")).Select(Function(l) l.Trim()).ToArray()
+                Assert.Contains(If(opt = 2, "2 FILE grietje.jpg", "2 FILE materiaal\grietje.jpg"), Rec(lines, "@I2@"))
+            Next
+        Finally
+            gedini.setvalue("multimedpathprocopt_ald", multimedpathprocopt_ald_def.ToString, fnameini)
+            cDeclares.optsetout = keep
+        End Try
     End Sub
 
     <Fact>
