@@ -2957,7 +2957,7 @@ Module conv_out_melvilin
                 End If
 
             Case 3
-                multimedpathname_ald = InputBox(varinlitteral(upfirst(CType(multimedpathname_ald_question, String)), recsin(i).data), , multimedpathname_ald)
+                multimedpathname_ald = InputBox(varinlitteral(upfirst(getlanvalue(multimedpathname_ald_question, "multimedpathname_ald_question", filenametaal)), recsin(i).data), , multimedpathname_ald)
                 gedini.setvalue("multimedpathname_ald", multimedpathname_ald, fnameini)
                 If recsin(i).data.LastIndexOf("\") > 0 Then
                     recsout(j) = recsin(i)

@@ -69,12 +69,13 @@ Public Class OutputTests
         Assert.Contains("2 SOUR @I1bron0@", Rec(lines, "@I1@"))
         Assert.Contains(Rec(lines, "@I1bron0@"), Function(l) l.StartsWith("1 TEXT") And l.EndsWith("Doopboek Amsterdam"))
         Assert.Equal({"1 MARR", "2 TYPE Religious"}, Rec(lines, "@F3@").Skip(1).Take(2))
-        ' With the stored settings, media path option 2 cuts the folder off a media file without
-        ' the folder's backslash.
+        ' With the stored settings, media path option 2 cuts the folder off a media file and
+        ' option 3 asks a folder to put in its place, both without the old folder's backslash.
         Dim keep = cDeclares.optsetout
         cDeclares.optsetout = -1
+        taalfile.setvalue("multimedpathname_ald_question", "In welke map staat *#bestand#*?")
         Try
-            For Each opt In {2}
+            For Each opt In {2, 3}
                 gedini.setvalue("multimedpathprocopt_ald", opt.ToString, fnameini)
                 Module1.menu1.activeoption = 0
                 ReadFile("out_resi.ged")
