@@ -2490,10 +2490,11 @@ Module conv_out_melvilin
                 Case 181 : cens = recsin3(refnum).data
                 Case 94
                     addepdress = recsin3(refnum).data
-                    ' A tag-119 line directly after the address is skipped.
+                    ' A tag-119 line directly after the address is joined to it.
                     If refnum < recsin3.GetUpperBound(0) Then
                         If recsin3(refnum + 1).tag = 119 Then
                             refnum += 1
+                            addepdress = addepdress & " " & recsin3(refnum).data
                         End If
                     End If
             End Select

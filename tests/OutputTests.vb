@@ -69,6 +69,8 @@ Public Class OutputTests
         Assert.Contains("2 SOUR @I1bron0@", Rec(lines, "@I1@"))
         Assert.Contains(Rec(lines, "@I1bron0@"), Function(l) l.StartsWith("1 TEXT") And l.EndsWith("Doopboek Amsterdam"))
         Assert.Equal({"1 MARR", "2 TYPE Religious"}, Rec(lines, "@F3@").Skip(1).Take(2))
+        ' The second line of a residence's street address joins the first.
+        Assert.Contains("2 ADDR Kerkstraat 5 bij de kerk", Rec(WriteOut("radio_Melvilin", "out_resi.ged"), "@I1@"))
         ' With the stored settings, media path option 2 cuts the folder off a media file and
         ' option 3 asks a folder to put in its place, both without the old folder's backslash.
         Dim keep = cDeclares.optsetout
