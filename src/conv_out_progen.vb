@@ -998,9 +998,9 @@ Module conv_out_progen
                 Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(indi).tag), 2)) = "2 PLAC" Then
                 plactext = recsin(indi).data
             ElseIf recsin(indi).tag = commonconstandstrucs.gedtags.TNOTE Then
-                ' A NOTE pointer, with data ending in "@", is copied through as a record. Its data
-                ' is also added to the CONT text.
-                If Right(recsin(indi).data, 1) = "@" Then Call recnochange(indi, j, recsin, recsout)
+                ' A NOTE pointer, with data ending in "@", is copied through as a record, kept
+                ' with the sources so it follows the MARR line. Its data is also added to the CONT text.
+                If Right(recsin(indi).data, 1) = "@" Then Call recnochange(indi, sour.GetUpperBound(0) + 1, recsin, sour)
                 addtext = addtext & vbCr & recsin(indi).data
             ElseIf (recsin(indi).level.ToString & " " & _
                 Mid(System.Enum.GetName(GetType(commonconstandstrucs.gedtags), recsin(indi).tag), 2)) = "2 WITN" Then

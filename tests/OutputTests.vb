@@ -102,6 +102,8 @@ Public Class OutputTests
         Dim f2 = Rec(lines, "@F2@")
         Assert.Contains("2 DATE 01-01-1950", f2)
         Assert.Contains("2 CONT Omstreeks 01-01-1950", f2)
+        ' A marriage note that ends in a pointer is copied below the marriage, not above it.
+        Assert.Equal({"1 WIFE @I2@", "1 MARR", "2 NOTE", "2 CONT Zie ook @N1@", "2 NOTE Zie ook @N1@"}, Rec(WriteOut("radio_progen", "out_resi.ged"), "@F1@").Skip(2))
     End Sub
 
     <Fact>
