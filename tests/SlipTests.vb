@@ -88,26 +88,25 @@ Public Class SlipTests
     Public Sub FamilyJoinTakesOverLineOnlyFirstHas()
         StartProgram()
         Module1.menu1.activeoption = 0
-        cDeclares.procopt_automatic_merge = -1
-        ReadFile("slip_famjoin.ged")
-        cDeclares.procopt_automatic_merge = 4
-        Dim join = Threading.Tasks.Task.Run(Function() askjoin("", "fams", "@F1@", "@F2@", 1, False, False))
-        Dim ended = join.Wait(10000)
-        cDeclares.procopt_automatic_merge = -1
-        Assert.True(ended)
+        ' Reads the file and joins its two families in merge mode 4; tells whether the join ended.
+        Dim joinInMode4 = Function(name As String) As Boolean
+                              cDeclares.procopt_automatic_merge = -1
+                              ReadFile(name)
+                              cDeclares.procopt_automatic_merge = 4
+                              Dim ended = Threading.Tasks.Task.Run(Function() askjoin("", "fams", "@F1@", "@F2@", 1, False, False)).Wait(10000)
+                              cDeclares.procopt_automatic_merge = -1
+                              Return ended
+                          End Function
+        ' The lines of the joined family below its head, as "level TAG data".
+        Dim joinedLines = Function() Module1.gsets.dc(1).fams(1).recs.Skip(1).Select(Function(r) r.level & " " & Mid([Enum].GetName(GetType(gedtags), r.tag), 2) & " " & r.data).ToArray()
+        Assert.True(joinInMode4("slip_famjoin.ged"))
         Assert.Contains(Module1.gsets.dc(1).fams(1).recs, Function(r) r.level = 1 AndAlso r.tag = gedtags.TDATE AndAlso r.data = "1924")
         ' Both families have a level-1 date: the first one is paired with the second family's first
         ' date, not with its name, and the merged family keeps a date line with the merged value, and
         ' no empty line that turns into a church ordinance. The second family's other date stays, and
         ' so does the first family's line after its date.
-        cDeclares.procopt_automatic_merge = -1
-        ReadFile("slip_famdates.ged")
-        cDeclares.procopt_automatic_merge = 4
-        join = Threading.Tasks.Task.Run(Function() askjoin("", "fams", "@F1@", "@F2@", 1, False, False))
-        ended = join.Wait(10000)
-        cDeclares.procopt_automatic_merge = -1
-        Assert.True(ended)
-        Dim merged = Module1.gsets.dc(1).fams(1).recs.Skip(1).Select(Function(r) r.level & " " & Mid([Enum].GetName(GetType(gedtags), r.tag), 2) & " " & r.data).ToArray()
+        Assert.True(joinInMode4("slip_famdates.ged"))
+        Dim merged = joinedLines()
         Assert.DoesNotContain("1 ORDI ", merged)
         Assert.Contains("1 DATE ABT 1924", merged)
         Assert.DoesNotContain("1 DATE 1924", merged)
@@ -130,7 +129,7 @@ Public Class SlipTests
         Finally
             cDeclares.procopt_automatic_merge = -1
         End Try
-        merged = Module1.gsets.dc(1).fams(1).recs.Skip(1).Select(Function(r) r.level & " " & Mid([Enum].GetName(GetType(gedtags), r.tag), 2) & " " & r.data).ToArray()
+        merged = joinedLines()
         Assert.Contains("1 DATE 1930", merged)
         Assert.DoesNotContain(merged, Function(l) l.StartsWith("2 DATE"))
     End Sub
