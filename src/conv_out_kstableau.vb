@@ -1299,7 +1299,7 @@ Module conv_out_kstableau
 
                         recsout(cjind).data = alia2 & alia1
                     Catch
-                        recsout(cjind).data = recsout(cjind).data & "(" & recsin(i + jind).data & ") " & recsout(cjind).data
+                        recsout(cjind).data = recsout(cjind).data & " (" & recsin(i + jind).data & ")"
 
                     End Try
 

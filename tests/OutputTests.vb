@@ -180,7 +180,10 @@ Public Class OutputTests
         ' A period under a birth becomes its start as a lower bound; the note keeps the period.
         Assert.Equal({"2 DATE AFT 1926 TO 1928", "2 NOTE (Geboorte) oorspronkelijke datum: FROM 1926 TO 1928"}, After(Rec(lines, "@I4@"), "1 BIRT", 2))
         ' A date that stands in for an open BET is written with the GEDCOM month OCT, not OKT.
-        Assert.Equal({"2 DATE ABT 1 OCT 1850"}, After(Rec(WriteOut("Radio_KSTableau", "out_ksdates.ged"), "@I1@"), "1 BIRT", 1))
+        lines = WriteOut("Radio_KSTableau", "out_ksdates.ged")
+        Assert.Equal({"2 DATE ABT 1 OCT 1850"}, After(Rec(lines, "@I1@"), "1 BIRT", 1))
+        ' An extra name goes into the name in parentheses, also after a name without slashes.
+        Assert.Equal({"Piet (Pietje)", "M"}, Rec(lines, "@I2@").Skip(1).Take(2).Select(Function(l) l.Substring(6).Trim()))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>
