@@ -1251,9 +1251,9 @@ Module conv_out_kstableau
         Dim alia1, alia2 As String
         recnochange(i, j, recsin, recsout)
         Dim jind As Integer = 1
+        Dim cjind = j - 1
 
         Do Until i + jind > recsin.GetUpperBound(0) OrElse recsin(i + jind).level <> 2
-            Dim cjind = j - 1
 
             Select Case recsin(i + jind).tag
 

@@ -182,8 +182,10 @@ Public Class OutputTests
         ' A date that stands in for an open BET is written with the GEDCOM month OCT, not OKT.
         lines = WriteOut("Radio_KSTableau", "out_ksdates.ged")
         Assert.Equal({"2 DATE ABT 1 OCT 1850"}, After(Rec(lines, "@I1@"), "1 BIRT", 1))
-        ' An extra name goes into the name in parentheses, also after a name without slashes.
+        ' An extra name goes into the name in parentheses: after a name without slashes, and into
+        ' the name itself, not into a note of the name that comes before it.
         Assert.Equal({"Piet (Pietje)", "M"}, Rec(lines, "@I2@").Skip(1).Take(2).Select(Function(l) l.Substring(6).Trim()))
+        Assert.Equal({"1 NAME Jan (Jantje)/Smit/", "2 NOTE (Kenmerk) roepnaam", "1 SEX M"}, Rec(lines, "@I3@").Skip(1).Take(3))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>
