@@ -723,6 +723,7 @@ Module conv_phpgedview
                         End If
                     Loop
                 Else
+                    recsout(j).level = 1
                     recsout(j).tag = gedtags.TMARL
                     j = j + 1
                     i = i + 1

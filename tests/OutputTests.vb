@@ -127,6 +127,8 @@ Public Class OutputTests
         Assert.Contains("2 NOTE Op 01 Mar 1990 te Delft: samenlevingscontract.", Rec(WriteOut("Radio_phpgedview", "out_partners.ged"), "@F1@"))
         ' A residence with nothing below it is written as it came instead of ending the program.
         Assert.Equal({"1 RESI", "1 FAMS @F1@"}, After(Rec(WriteOut("Radio_phpgedview", "out_bareresi.ged"), "@I1@"), "1 SEX M", 2))
+        ' A licence without its own TYPE in a civil family stays a level-1 event of that family.
+        Assert.Equal({"1 MARR", "2 DATE 03 Jun 1925", "2 TYPE civil", "1 MARL", "2 DATE 01 May 1925"}, Rec(WriteOut("Radio_phpgedview", "out_twomarr.ged"), "@F2@").Skip(3))
         ' Completing the families gives a marriage with neither date nor place an unknown place,
         ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
         cDeclares.procopt_completefams = 2
