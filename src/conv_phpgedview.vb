@@ -655,6 +655,7 @@ Module conv_phpgedview
 
         Select Case varopt
             Case 1
+                recsout(j).level = 1
                 recsout(j).tag = gedtags.TMARL
                 j = j + 1
                 i = i + 1

@@ -129,6 +129,22 @@ Public Class OutputTests
         Assert.Equal({"1 RESI", "1 FAMS @F1@"}, After(Rec(WriteOut("Radio_phpgedview", "out_bareresi.ged"), "@I1@"), "1 SEX M", 2))
         ' A licence without its own TYPE in a civil family stays a level-1 event of that family.
         Assert.Equal({"1 MARR", "2 DATE 03 Jun 1925", "2 TYPE civil", "1 MARL", "2 DATE 01 May 1925"}, Rec(WriteOut("Radio_phpgedview", "out_twomarr.ged"), "@F2@").Skip(3))
+        ' So does it with the stored licence option 1, which keeps every licence as an event.
+        Dim keep = cDeclares.optsetout
+        cDeclares.optsetout = -1
+        gedini.setvalue("fammarloutprocopt_pgv", "1", fnameini)
+        Try
+            Module1.menu1.activeoption = 0
+            ReadFile("out_twomarr.ged")
+            Module1.menu1.activeoption = 6
+            fread.resolverefsfase1(1, False)
+            lines = WriteSet1("PHP", Path.Combine(workdir, "out_marl.ged")).Select(Function(l) l.Trim()).ToArray()
+            Assert.Equal({"1 MARL", "2 DATE 01 May 1925"}, Rec(lines, "@F2@").Skip(6))
+        Finally
+            gedini.setvalue("fammarloutprocopt_pgv", fammarloutprocopt_pgv_def.ToString, fnameini)
+            cDeclares.fammarloutprocopt_pgv = fammarloutprocopt_pgv_def
+            cDeclares.optsetout = keep
+        End Try
         ' Completing the families gives a marriage with neither date nor place an unknown place,
         ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
         cDeclares.procopt_completefams = 2
