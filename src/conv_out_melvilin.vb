@@ -799,6 +799,8 @@ Module conv_out_melvilin
                 While recsout(pofs).tag <> 110
                     pofs -= 1
                 End While
+                ' The note goes directly below the christening line, so that it belongs to it.
+                pofs += 1
                 insertgedcomrec(recsout, pofs)
                 recsout(pofs).level = 2
                 recsout(pofs).tag = 168

@@ -76,6 +76,7 @@ Public Class OutputTests
         Dim keep = cDeclares.optsetout
         cDeclares.optsetout = -1
         taalfile.setvalue("multimedpathname_ald_question", "In welke map staat *#bestand#*?")
+        gedini.setvalue("chrrelioutprocopt_ald", "4", fnameini)
         Try
             For Each opt In {2, 3}
                 gedini.setvalue("multimedpathprocopt_ald", opt.ToString, fnameini)
@@ -85,9 +86,12 @@ Public Class OutputTests
                 fread.resolverefsfase1(1, False)
                 lines = WriteSet1("Melvilin", Path.Combine(workdir, "out_media.ged")).Select(Function(l) l.Trim()).ToArray()
                 Assert.Contains(If(opt = 2, "2 FILE grietje.jpg", "2 FILE materiaal\grietje.jpg"), Rec(lines, "@I2@"))
+                ' Christening religion option 4 puts the religion as a note below the christening.
+                Assert.Equal({"2 NOTE hervormd"}, After(Rec(lines, "@I2@"), "1 CHR", 1))
             Next
         Finally
             gedini.setvalue("multimedpathprocopt_ald", multimedpathprocopt_ald_def.ToString, fnameini)
+            gedini.setvalue("chrrelioutprocopt_ald", chrrelioutprocopt_ald_def.ToString, fnameini)
             cDeclares.optsetout = keep
         End Try
     End Sub
