@@ -1265,7 +1265,7 @@ Module conv_out_kstableau
 
                     Do While i < recsin.GetUpperBound(0)
                         jind += 1
-                        If recsin(i + jind).tag = gedtags.TNOTE Then
+                        If recsin(i + jind).tag = gedtags.TNOTE And recsin(i + jind).level = 2 Then
                             recsout(j).level = 3
 
                             recsout(j).data = (recsin(i + jind).data)

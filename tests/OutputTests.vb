@@ -208,6 +208,8 @@ Public Class OutputTests
         ' the name itself, not into a note of the name that comes before it.
         Assert.Equal({"Piet (Pietje)", "M"}, Rec(lines, "@I2@").Skip(1).Take(2).Select(Function(l) l.Substring(6).Trim()))
         Assert.Equal({"1 NAME Jan (Jantje)/Smit/", "2 NOTE (Kenmerk) roepnaam", "1 SEX M"}, Rec(lines, "@I3@").Skip(1).Take(3))
+        ' A note of the person that follows a note of the name stays the person's.
+        Assert.Equal({"2 NOTE (Kenmerk) roepnaam", "1 NOTE timmerman"}, Rec(lines, "@I4@").Skip(2).Take(2))
     End Sub
 
     ''' <summary>The lines that follow the first line of the record equal to line.</summary>
