@@ -42,6 +42,24 @@ Public Class OutputTests
         Return lines.Skip(start).Take(1).Concat(lines.Skip(start + 1).TakeWhile(Function(l) Not l.StartsWith("0 "))).ToArray()
     End Function
 
+    ''' <summary>
+    ''' Reads the sample and writes it in the dialect through WriteSet1 with the stored settings, as
+    ''' when no option set is chosen. Returns the trimmed lines.
+    ''' </summary>
+    Private Function WriteStored(dialect As String, sample As String) As String()
+        Dim keep = cDeclares.optsetout
+        cDeclares.optsetout = -1
+        Try
+            Module1.menu1.activeoption = 0
+            ReadFile(sample)
+            Module1.menu1.activeoption = 6
+            fread.resolverefsfase1(1, False)
+            Return WriteSet1(dialect, Path.Combine(workdir, "stored_" & sample)).Select(Function(l) l.Trim()).ToArray()
+        Finally
+            cDeclares.optsetout = keep
+        End Try
+    End Function
+
     <Fact>
     Public Sub GeneralWritesPersonsFamiliesNotesAndSources()
         Dim lines = WriteOut("radio_general")
@@ -73,18 +91,12 @@ Public Class OutputTests
         Assert.Contains("2 ADDR Kerkstraat 5 bij de kerk", Rec(WriteOut("radio_Melvilin", "out_resi.ged"), "@I1@"))
         ' With the stored settings, media path option 2 cuts the folder off a media file and
         ' option 3 asks a folder to put in its place, both without the old folder's backslash.
-        Dim keep = cDeclares.optsetout
-        cDeclares.optsetout = -1
         taalfile.setvalue("multimedpathname_ald_question", "In welke map staat *#bestand#*?")
         gedini.setvalue("chrrelioutprocopt_ald", "4", fnameini)
         Try
             For Each opt In {2, 3}
                 gedini.setvalue("multimedpathprocopt_ald", opt.ToString, fnameini)
-                Module1.menu1.activeoption = 0
-                ReadFile("out_resi.ged")
-                Module1.menu1.activeoption = 6
-                fread.resolverefsfase1(1, False)
-                lines = WriteSet1("Melvilin", Path.Combine(workdir, "out_media.ged")).Select(Function(l) l.Trim()).ToArray()
+                lines = WriteStored("Melvilin", "out_resi.ged")
                 Assert.Contains(If(opt = 2, "2 FILE grietje.jpg", "2 FILE materiaal\grietje.jpg"), Rec(lines, "@I2@"))
                 ' Christening religion option 4 puts the religion as a note below the christening.
                 Assert.Equal({"2 NOTE hervormd"}, After(Rec(lines, "@I2@"), "1 CHR", 1))
@@ -92,7 +104,6 @@ Public Class OutputTests
         Finally
             gedini.setvalue("multimedpathprocopt_ald", multimedpathprocopt_ald_def.ToString, fnameini)
             gedini.setvalue("chrrelioutprocopt_ald", chrrelioutprocopt_ald_def.ToString, fnameini)
-            cDeclares.optsetout = keep
         End Try
     End Sub
 
@@ -134,20 +145,12 @@ Public Class OutputTests
         ' A licence without its own TYPE in a civil family stays a level-1 event of that family.
         Assert.Equal({"1 MARR", "2 DATE 03 Jun 1925", "2 TYPE civil", "1 MARL", "2 DATE 01 May 1925"}, Rec(WriteOut("Radio_phpgedview", "out_twomarr.ged"), "@F2@").Skip(3))
         ' So does it with the stored licence option 1, which keeps every licence as an event.
-        Dim keep = cDeclares.optsetout
-        cDeclares.optsetout = -1
         gedini.setvalue("fammarloutprocopt_pgv", "1", fnameini)
         Try
-            Module1.menu1.activeoption = 0
-            ReadFile("out_twomarr.ged")
-            Module1.menu1.activeoption = 6
-            fread.resolverefsfase1(1, False)
-            lines = WriteSet1("PHP", Path.Combine(workdir, "out_marl.ged")).Select(Function(l) l.Trim()).ToArray()
-            Assert.Equal({"1 MARL", "2 DATE 01 May 1925"}, Rec(lines, "@F2@").Skip(6))
+            Assert.Equal({"1 MARL", "2 DATE 01 May 1925"}, Rec(WriteStored("PHP", "out_twomarr.ged"), "@F2@").Skip(6))
         Finally
             gedini.setvalue("fammarloutprocopt_pgv", fammarloutprocopt_pgv_def.ToString, fnameini)
             cDeclares.fammarloutprocopt_pgv = fammarloutprocopt_pgv_def
-            cDeclares.optsetout = keep
         End Try
         ' Completing the families gives a marriage with neither date nor place an unknown place,
         ' here and in Melvilin and KSTableau alike, and in Oedipus in its own words.
